@@ -1,0 +1,128 @@
+Imports Grasshopper
+Imports Grasshopper.Kernel
+Imports Grasshopper.Kernel.Types
+Imports Rhino.Geometry
+Imports System.Collections.Generic
+
+Namespace SolidComponents
+''' <summary>
+''' Compute the intersection between two sets of planar closed curves (regions)
+''' </summary>
+Public Class Component_CurveBooleanIntersection
+  Inherits GH_Component
+
+#Region "Component Construction"
+  ''' <summary>
+  ''' Initializes a new instance of the Component_CurveBooleanIntersection class.
+  ''' </summary>
+  Public Sub New()
+    MyBase.New("Region Intersection", "RInt", "Intersection between two sets of planar closed curves (regions)", "Intersect", "Shape")
+  End Sub
+
+  Protected Overrides Sub RegisterInputParams(pManager As GH_Component.GH_InputParamManager)
+    pManager.AddCurveParameter("Curves A", "A", "First set of regions.", GH_ParamAccess.list)
+    pManager.AddCurveParameter("Curves B", "B", "Second set of regions.", GH_ParamAccess.list)
+    pManager.AddPlaneParameter("Plane", "P", "Optional plane for boolean solution", GH_ParamAccess.item)
+    pManager.Param(2).Optional = True
+  End Sub
+
+  Protected Overrides Sub RegisterOutputParams(pManager As GH_Component.GH_OutputParamManager)
+    pManager.AddCurveParameter("Result", "R", "Result outlines of boolean intersection (A and B)", GH_ParamAccess.list)
+  End Sub
+#End Region
+
+#Region "Input and output"
+  Protected Overrides Sub SolveInstance(access As IGH_DataAccess)
+    Dim crvs_01_in As New List(Of GH_Curve)
+    Dim crvs_02_in As New List(Of GH_Curve)
+    If Not access.GetDataList(0, crvs_01_in) Then Return
+    If Not access.GetDataList(1, crvs_02_in) Then Return
+
+    Dim crvs_01 As New List(Of Curve)(crvs_01_in.Count)
+    Dim crvs_02 As New List(Of Curve)(crvs_02_in.Count)
+    For Each crv_gh As GH_Curve In crvs_01_in
+      If crv_gh IsNot Nothing Then crvs_01.Add(crv_gh.Value)
+    Next
+    For Each crv_gh As GH_Curve In crvs_02_in
+      If crv_gh IsNot Nothing Then crvs_02.Add(crv_gh.Value)
+    Next
+
+    '// If either list is empty, then there is nothing to process
+    If crvs_01.Count = 0 OrElse crvs_02.Count = 0 Then
+      ' The solve returns without output or message when either list has no non-null curves.
+      Return
+    End If
+
+    '// Check plane input
+    Dim plane As Plane = Plane.Unset
+    access.GetData(2, plane)
+
+    '// Project curves to plane if defined
+    If plane.IsValid Then
+      crvs_01 = Component_CurveBooleanUnion.ProjectClosedCurves(crvs_01, plane)
+      crvs_02 = Component_CurveBooleanUnion.ProjectClosedCurves(crvs_02, plane)
+    End If
+
+    '// Ignore regions that probably have no area from computation.
+    Dim ignored_b As Integer = Component_CurveBooleanUnion.RemoveEmptyRegions(crvs_02)
+    If ignored_b = 1 Then
+      AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "An empty B region was ignored.")
+    ElseIf ignored_b > 1 Then
+      AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, ignored_b & " empty B regions were ignored.")
+    End If
+
+    '// Quick fail if either list is empty
+    If crvs_01.Count = 0 Then
+      AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "No valid curves remained after projection in Group A")
+      Return
+    End If
+    If crvs_02.Count = 0 Then
+      AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "No valid curves remained after projection in Group B")
+      ' Unlike the difference, an emptied B gives no output, because intersecting with nothing
+      ' leaves nothing.
+      Return
+    End If
+
+    '// Aply boolean intersection to curves
+    Dim ans As New List(Of Curve)()
+    ' Each B curve is intersected with all current pieces of the A region in turn, so the output
+    ' is the part of each A region lying inside every B region.
+    For a As Integer = 0 To crvs_01.Count - 1
+      Dim curves As New CurveSets(crvs_01(a))
+      For Each crv_b As Curve In crvs_02
+        For Each crv_a As Curve In curves.Generation0
+          Dim bday As Curve() = Curve.CreateBooleanIntersection(crv_a, crv_b, DocumentTolerance())
+          Call curves.AppendNewCurves(bday)
+        Next
+        Call curves.NextGeneration()
+      Next
+      ' Results from different A regions are concatenated, not merged.
+      ans.AddRange(curves.Generation0)
+    Next
+
+    '// Set result
+    access.SetDataList(0, ans)
+  End Sub
+#End Region
+
+#Region "Component Properties"
+  Public Overrides ReadOnly Property Exposure As GH_Exposure
+    Get
+      Return GH_Exposure.secondary
+    End Get
+  End Property
+
+  Public Overrides ReadOnly Property ComponentGuid As System.Guid
+    Get
+      Return New Guid("{477C2E7B-C5E5-421e-B8B2-BA60CDF5398B}")
+    End Get
+  End Property
+
+  Protected Overrides ReadOnly Property Icon As System.Drawing.Bitmap
+    Get
+      Return My.Resources.SimpleRegionIntersection_24x24
+    End Get
+  End Property
+#End Region
+End Class
+End Namespace
