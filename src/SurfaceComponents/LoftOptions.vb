@@ -120,7 +120,7 @@ Namespace SurfaceComponents
     ''' Tight, closed and Rebuild with 10 points gives " Tight Closed Loft {Rebuild: 10}". The
     ''' default settings give " Loft", since Normal adds no word.
     ''' </summary>
-    Public Overrides Function ToString() As String
+    Public Overrides Function ToString() As String Implements IGH_Goo.ToString
       Dim txt As String = String.Empty
       Select Case (LoftFit)
         Case LoftSimplify.None
@@ -309,7 +309,7 @@ Namespace SurfaceComponents
 
     End Class
 
-    Public Function Write(writer As GH_IWriter) As Boolean Implements GH_IO.GH_ISerializable.Write
+    Public Function Write(writer As GH_IWriter) As Boolean Implements GH_IO.Serialization.GH_ISerializable.Write
       Call writer.SetBoolean("Adjust", AdjustSeams)
       Call writer.SetBoolean("Closed", ClosedLoft)
       Call writer.SetInt32("Rebuild", RebuildCount)
@@ -326,7 +326,7 @@ Namespace SurfaceComponents
     ''' Every key written by Write is read back. Values are assigned as stored, without the clamping
     ''' the proxy applies.
     ''' </summary>
-    Public Function Read(reader As GH_IReader) As Boolean Implements GH_IO.GH_ISerializable.Read
+    Public Function Read(reader As GH_IReader) As Boolean Implements GH_IO.Serialization.GH_ISerializable.Read
       AdjustSeams = reader.GetBoolean("Adjust")
       ClosedLoft = reader.GetBoolean("Closed")
 
