@@ -246,7 +246,7 @@ Namespace Grasshopper.Kernel
   End Class
 
   ''' <summary>What the input and output managers share: each Add makes a parameter and registers it.</summary>
-  Public MustInherit Class GH_ParamManager
+  Partial Public MustInherit Class GH_ParamManager
     Private ReadOnly _owner As GH_Component
     Private ReadOnly _side As GH_ParameterSide
 

@@ -30,7 +30,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Curve
+  Partial Public Class GH_Curve
     Inherits GH_GeometryGoo(Of Curve)
     Public Sub New()
     End Sub
@@ -64,7 +64,7 @@ Namespace Grasshopper.Kernel.Types
   End Class
 
   ''' <summary>A surface is held as a Brep of one face, as the host does.</summary>
-  Public Class GH_Surface
+  Partial Public Class GH_Surface
     Inherits GH_GeometryGoo(Of Brep)
     Public Sub New()
     End Sub
@@ -97,7 +97,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Brep
+  Partial Public Class GH_Brep
     Inherits GH_GeometryGoo(Of Brep)
     Public Sub New()
     End Sub
@@ -130,7 +130,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Mesh
+  Partial Public Class GH_Mesh
     Inherits GH_GeometryGoo(Of Mesh)
     Public Sub New()
     End Sub

@@ -174,7 +174,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Module
 
-  Public Class GH_Number
+  Partial Public Class GH_Number
     Inherits GH_Goo(Of Double)
     Public Sub New()
     End Sub
@@ -222,7 +222,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Integer
+  Partial Public Class GH_Integer
     Inherits GH_Goo(Of Integer)
     Public Sub New()
     End Sub
@@ -269,7 +269,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Boolean
+  Partial Public Class GH_Boolean
     Inherits GH_Goo(Of Boolean)
     Public Sub New()
     End Sub
@@ -309,7 +309,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_String
+  Partial Public Class GH_String
     Inherits GH_Goo(Of String)
     Public Sub New()
     End Sub
@@ -340,7 +340,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Colour
+  Partial Public Class GH_Colour
     Inherits GH_Goo(Of Color)
     Public Sub New()
     End Sub
@@ -384,7 +384,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Interval
+  Partial Public Class GH_Interval
     Inherits GH_Goo(Of Interval)
     Public Sub New()
     End Sub
@@ -422,7 +422,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Point
+  Partial Public Class GH_Point
     Inherits GH_GeometricGoo(Of Point3d)
     Public Sub New()
       m_value = Point3d.Origin
@@ -484,7 +484,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Vector
+  Partial Public Class GH_Vector
     Inherits GH_GeometricGoo(Of Vector3d)
     Public Sub New()
       m_value = Vector3d.Zero
@@ -546,7 +546,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Plane
+  Partial Public Class GH_Plane
     Inherits GH_GeometricGoo(Of Plane)
     Public Sub New()
       m_value = Plane.WorldXY
@@ -609,7 +609,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Line
+  Partial Public Class GH_Line
     Inherits GH_GeometricGoo(Of Line)
     Public Sub New()
     End Sub
@@ -649,7 +649,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Circle
+  Partial Public Class GH_Circle
     Inherits GH_GeometricGoo(Of Circle)
     Public Sub New()
     End Sub
@@ -689,7 +689,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Rectangle
+  Partial Public Class GH_Rectangle
     Inherits GH_GeometricGoo(Of Rectangle3d)
     Public Sub New()
     End Sub
@@ -729,7 +729,7 @@ Namespace Grasshopper.Kernel.Types
     End Function
   End Class
 
-  Public Class GH_Box
+  Partial Public Class GH_Box
     Inherits GH_GeometricGoo(Of Box)
     Public Sub New()
     End Sub

@@ -1,0 +1,18 @@
+' Stand-in for RhinoCommon (host of Surface Components): the curve base class. Every curve evaluates itself through Domain and PointAt.
+Namespace Rhino.Geometry
+  Partial Public MustInherit Class Curve
+    Inherits GeometryBase
+
+    Public MustOverride Property Domain As Interval
+    Public MustOverride Function PointAt(t As Double) As Point3d
+
+    Public Function DuplicateCurve() As Curve
+      Return DirectCast(Duplicate(), Curve)
+    End Function
+  End Class
+End Namespace
+
+Namespace Rhino.Collections
+  Public Class CurveList
+  End Class
+End Namespace
