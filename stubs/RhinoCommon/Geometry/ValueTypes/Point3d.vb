@@ -69,10 +69,6 @@ Namespace Rhino.Geometry
       Return New Point3d(t * p.X, t * p.Y, t * p.Z)
     End Operator
 
-    Public Shared Operator *(p As Point3d, t As Double) As Point3d
-      Return New Point3d(t * p.X, t * p.Y, t * p.Z)
-    End Operator
-
     Public Shared Operator =(a As Point3d, b As Point3d) As Boolean
       Return a.X = b.X AndAlso a.Y = b.Y AndAlso a.Z = b.Z
     End Operator

@@ -10,10 +10,6 @@ Namespace Rhino.Geometry
       MyBase.New(initialCapacity)
     End Sub
 
-    Public Sub New(collection As IEnumerable(Of Point3d))
-      MyBase.New(collection)
-    End Sub
-
     ''' <summary>At least three segments and the last point on the first (within ZeroTolerance).</summary>
     Public ReadOnly Property IsClosed As Boolean
       Get
