@@ -29,7 +29,7 @@ Namespace Rhino.Geometry
       Me.Origin = origin : XAxis = x : YAxis = y : ZAxis = Vector3d.CrossProduct(x, y)
     End Sub
 
-    ''' <summary>Plane through three points: origin at a, X towards b, c on the positive Y side.</summary>
+    ''' <summary>Plane through three points: origin first, X towards xPoint, yPoint on the positive Y side.</summary>
     Public Sub New(origin As Point3d, xPoint As Point3d, yPoint As Point3d)
       Dim x As Vector3d = xPoint - origin
       Dim z As Vector3d = Vector3d.CrossProduct(x, yPoint - origin)

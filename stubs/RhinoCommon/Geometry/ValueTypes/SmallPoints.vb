@@ -45,5 +45,13 @@ Namespace Rhino.Geometry
     Public Sub New(x As Single, y As Single, z As Single)
       Me.X = x : Me.Y = y : Me.Z = z
     End Sub
+
+    Public Shared Operator *(v As Vector3f, t As Single) As Vector3f
+      Return New Vector3f(v.X * t, v.Y * t, v.Z * t)
+    End Operator
+
+    Public Shared Widening Operator CType(v As Vector3f) As Vector3d
+      Return New Vector3d(v.X, v.Y, v.Z)
+    End Operator
   End Structure
 End Namespace
