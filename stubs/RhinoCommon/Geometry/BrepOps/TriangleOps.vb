@@ -135,8 +135,9 @@ Namespace Rhino.Geometry
         Dim a As Point3d = t(i), b As Point3d = t((i + 1) Mod 3)
         Dim inward As Vector3d = Vector3d.CrossProduct(n, b - a)
         inward.Unitize()
-        Dim dp As Double = inward * (p - a) + eps, dq As Double = inward * (q - a) + eps
-        If dp < 0 AndAlso dq < 0 Then Return False
+        Dim dp As Double = inward * (p - a), dq As Double = inward * (q - a)
+        If dp < -eps AndAlso dq < -eps Then Return False
+        If dp < 0 AndAlso dq < 0 Then Continue For
         If dp < 0 Then s0 = Math.Max(s0, dp / (dp - dq))
         If dq < 0 Then s1 = Math.Min(s1, dp / (dp - dq))
       Next
