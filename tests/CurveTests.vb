@@ -1,0 +1,96 @@
+Imports Grasshopper.Kernel
+Imports Rhino.Geometry
+Imports Xunit
+
+''' <summary>Curve components: region booleans, contours, surface | curve and surface | line intersections, surface split.</summary>
+Public Class CurveTests
+  Private Shared Function Square(x0 As Double, y0 As Double, size As Double, Optional z As Double = 0) As Curve
+    Return New PolylineCurve(New Rectangle3d(New Plane(New Point3d(x0, y0, z), Vector3d.ZAxis), size, size).ToPolyline())
+  End Function
+
+  Private Shared Function Rect(x0 As Double, y0 As Double, x1 As Double, y1 As Double) As Curve
+    Return New PolylineCurve({New Point3d(x0, y0, 0), New Point3d(x1, y0, 0), New Point3d(x1, y1, 0), New Point3d(x0, y1, 0), New Point3d(x0, y0, 0)})
+  End Function
+
+  Private Shared Function Area(c As Curve) As Double
+    Return AreaMassProperties.Compute({c}, True, False, False, False).Area
+  End Function
+
+  Private Shared ReadOnly OpenCurve As Curve = New LineCurve(New Point3d(0, 0, 0), New Point3d(1, 1, 0))
+
+  ''' <summary>Two 2x2 squares overlapping in a 1x1 corner, the second lifted to z = 1 and brought down by the plane: one outline of area 7.</summary>
+  <Fact>
+  Public Sub RegionUnionJoinsOverlappingSquares()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveBooleanUnion)()
+    host.Feed(component, 0, Square(0, 0, 2), Square(1, 1, 2, 1))
+    host.Feed(component, 1, Plane.WorldXY)
+    host.Solve()
+    Dim result = Host.Output(Of Curve)(component, 0)
+    Assert.Single(result)
+    Assert.Equal(7.0, Area(result(0)), 6)
+    Assert.Equal(0.0, result(0).PointAtStart.Z, 9)
+  End Sub
+
+  ''' <summary>An open curve has no region: it is dropped with a warning and the square passes through.</summary>
+  <Fact>
+  Public Sub RegionUnionIgnoresOpenCurve()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveBooleanUnion)()
+    host.Feed(component, 0, Square(0, 0, 2), OpenCurve)
+    host.Solve()
+    Assert.Equal({"An empty region was ignored."}, component.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+    Assert.Equal(4.0, Area(Host.Output(Of Curve)(component, 0).Single()), 6)
+  End Sub
+
+  ''' <summary>[0,4]x[0,2] cut by [1,5]x[-1,3] and then by [0,3]x[0,2] leaves [1,3]x[0,2].</summary>
+  <Fact>
+  Public Sub RegionIntersectionKeepsCommonPart()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveBooleanIntersection)()
+    host.Feed(component, 0, Rect(0, 0, 4, 2))
+    host.Feed(component, 1, Rect(1, -1, 5, 3), Rect(0, 0, 3, 2))
+    host.Solve()
+    Dim result = Host.Output(Of Curve)(component, 0).Single()
+    Assert.Equal(4.0, Area(result), 6)
+    Dim box As BoundingBox = result.GetBoundingBox(True)
+    Assert.True(box.Min.DistanceTo(New Point3d(1, 0, 0)) < 0.000001)
+    Assert.True(box.Max.DistanceTo(New Point3d(3, 2, 0)) < 0.000001)
+  End Sub
+
+  <Fact>
+  Public Sub RegionIntersectionNeedsClosedB()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveBooleanIntersection)()
+    host.Feed(component, 0, Rect(0, 0, 4, 2))
+    host.Feed(component, 1, OpenCurve)
+    host.Solve()
+    Assert.Equal({"An empty B region was ignored."}, component.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+    Assert.Equal({"No valid curves remained after projection in Group B"}, component.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  ''' <summary>A 4x4 square less a unit circle inside it and less a square over its corner: an outline of area 15 and a hole of area pi.</summary>
+  <Fact>
+  Public Sub RegionDifferenceCutsHoleAndCorner()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveBooleanDifference)()
+    host.Feed(component, 0, Square(0, 0, 4))
+    host.Feed(component, 1, New Circle(New Plane(New Point3d(2, 2, 0), Vector3d.ZAxis), 1), Square(3, 3, 2))
+    host.Solve()
+    Dim areas = Host.Output(Of Curve)(component, 0).Select(AddressOf Area).OrderBy(Function(a) a).ToList()
+    Assert.Equal(2, areas.Count)
+    Assert.Equal(Math.PI, areas(0), 0.001)
+    Assert.Equal(15.0, areas(1), 6)
+  End Sub
+
+  <Fact>
+  Public Sub RegionDifferenceNeedsClosedA()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveBooleanDifference)()
+    host.Feed(component, 0, OpenCurve)
+    host.Feed(component, 1, Square(0, 0, 1))
+    host.Solve()
+    Assert.Equal({"An empty A region was ignored."}, component.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+    Assert.Equal({"No valid curves remained after projection in Group A"}, component.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+End Class
