@@ -1,0 +1,103 @@
+' Stand-in for RhinoCommon (host of Surface Components): surface makers without an exact short method (ruled, extrusion to a
+' point, rail revolution, network), built as splines through samples of their curves. The network surface lofts the U curves
+' (the V curves are only counted); its continuity settings and tolerances are accepted and ignored.
+Namespace Rhino.Geometry
+  Partial Public MustInherit Class Surface
+    ''' <summary>The profile moved along the direction vector (an Extrusion, exact).</summary>
+    Public Shared Function CreateExtrusion(profileCurve As Curve, direction As Vector3d) As Surface
+      If profileCurve Is Nothing OrElse Not direction.IsValid OrElse direction.IsZero Then Return Nothing
+      Dim p0 As Point3d = profileCurve.PointAt(profileCurve.Domain.T0)
+      Dim e As New Extrusion()
+      If Not e.SetPathAndUp(p0, p0 + direction, New Plane(p0, direction).XAxis) Then Return Nothing
+      e.m_profiles.Add(profileCurve.DuplicateCurve())
+      Return e
+    End Function
+
+    ''' <summary>Straight lines from each profile point to the apex: u the profile parameter, v from 0 (profile) to 1 (apex).</summary>
+    Public Shared Function CreateExtrusionToPoint(profileCurve As Curve, apexPoint As Point3d) As Surface
+      If profileCurve Is Nothing OrElse Not apexPoint.IsValid Then Return Nothing
+      Dim br As List(Of Integer) = Nothing
+      Dim s As Double() = SurfaceMaking.RowParams({profileCurve}, br)
+      Dim apex As Point3d() = Enumerable.Repeat(apexPoint, s.Length).ToArray()
+      Return SurfaceMaking.ThroughRows({SurfaceMaking.Row(profileCurve, s), apex}, s, br, profileCurve.Domain, {0.0, 1.0}, 1)
+    End Function
+  End Class
+
+  Partial Public Class NurbsSurface
+    ''' <summary>Straight lines between points at equal normalized parameters: u over curveA's domain, v from 0 (A) to 1 (B).</summary>
+    Public Shared Function CreateRuledSurface(curveA As Curve, curveB As Curve) As NurbsSurface
+      If curveA Is Nothing OrElse curveB Is Nothing OrElse Not curveA.IsValid OrElse Not curveB.IsValid Then Return Nothing
+      Dim br As List(Of Integer) = Nothing
+      Dim s As Double() = SurfaceMaking.RowParams({curveA, curveB}, br)
+      Return SurfaceMaking.ThroughRows({SurfaceMaking.Row(curveA, s), SurfaceMaking.Row(curveB, s)}, s, br, curveA.Domain, {0.0, 1.0}, 1)
+    End Function
+
+    ''' <summary>
+    ''' The profile turned about the axis to follow the rail: at each rail point the profile is rotated to the rail
+    ''' point's angle about the axis, and scaled about the axis start so the rail start goes to the rail point (in height
+    ''' too when scaleHeight is set). u is the profile parameter, v the rail's.
+    ''' </summary>
+    Public Shared Function CreateRailRevolvedSurface(profile As Curve, rail As Curve, axis As Line, scaleHeight As Boolean) As NurbsSurface
+      If profile Is Nothing OrElse rail Is Nothing OrElse Not axis.IsValid OrElse axis.Length = 0 Then Return Nothing
+      Dim z As Vector3d = axis.Direction
+      z.Unitize()
+      Dim r0 As Point3d = rail.PointAt(rail.Domain.T0)
+      Dim pl As New Plane(axis.From, r0 - axis.From - ((r0 - axis.From) * z) * z, Vector3d.CrossProduct(z, r0 - axis.From))
+      If Not pl.IsValid OrElse Math.Abs(pl.ZAxis * z) < 0.99 Then Return Nothing
+      Dim rad0 As Double = (r0 - axis.From) * pl.XAxis, h0 As Double = (r0 - axis.From) * z
+      If rad0 <= 0 Then Return Nothing
+      Dim bu As List(Of Integer) = Nothing, bv As List(Of Integer) = Nothing
+      Dim s As Double() = SurfaceMaking.RowParams({profile}, bu), t As Double() = SurfaceMaking.RowParams({rail}, bv)
+      Dim prof As Point3d() = SurfaceMaking.Row(profile, s)
+      Dim rows As New List(Of Point3d())
+      For Each tv As Double In t
+        Dim q As Vector3d = SurfaceMaking.At(rail, tv) - axis.From
+        Dim h As Double = q * z, radial As Vector3d = q - h * z
+        Dim ang As Double = Math.Atan2(radial * pl.YAxis, radial * pl.XAxis)
+        Dim k As Double = radial.Length / rad0
+        Dim kh As Double = If(scaleHeight AndAlso h0 <> 0, h / h0, 1.0)
+        Dim dh As Double = If(scaleHeight AndAlso h0 <> 0, 0.0, h - h0)
+        Dim xf As Transform = Rhino.Geometry.Transform.Rotation(ang, z, axis.From)
+        rows.Add(prof.Select(Function(p)
+                               Dim d As Vector3d = p - axis.From
+                               Dim ph As Double = d * z
+                               Dim pp As Point3d = axis.From + k * (d - ph * z) + (kh * ph + dh) * z
+                               pp.Transform(xf)
+                               Return pp
+                             End Function).ToArray())
+      Next
+      Dim grid As Point3d(,) = SurfaceMaking.GridOf(rows)
+      Return NurbsSurface.Interpolate(grid, s.Select(Function(x) profile.Domain.ParameterAt(x)).ToArray(), t.Select(Function(x) rail.Domain.ParameterAt(x)).ToArray(), 3, 3)
+    End Function
+
+    ''' <summary>A loft through the U curves in their order (see the file header); error is 0 on success.</summary>
+    Public Shared Function CreateNetworkSurface(uCurves As IEnumerable(Of Curve), uContinuityStart As Integer, uContinuityEnd As Integer, vCurves As IEnumerable(Of Curve), vContinuityStart As Integer, vContinuityEnd As Integer, edgeTolerance As Double, interiorTolerance As Double, angleTolerance As Double, ByRef [error] As Integer) As NurbsSurface
+      Dim us As List(Of Curve) = uCurves.Where(Function(c) c IsNot Nothing).ToList()
+      If us.Count < 2 OrElse vCurves.Count(Function(c) c IsNot Nothing) < 2 Then
+        [error] = 1
+        Return Nothing
+      End If
+      [error] = 0
+      Return Loft.Through(us, Point3d.Unset, Point3d.Unset, LoftType.Normal, False)
+    End Function
+  End Class
+
+  ''' <summary>Lofts: the curves become rows of samples at common normalized parameters, and a spline runs through the rows.</summary>
+  Friend Module Loft
+    Function Through(curves As IList(Of Curve), startPoint As Point3d, endPoint As Point3d, type As LoftType, closed As Boolean) As NurbsSurface
+      If curves Is Nothing OrElse curves.Count = 0 Then Return Nothing
+      Dim br As List(Of Integer) = Nothing
+      Dim s As Double() = SurfaceMaking.RowParams(curves, br)
+      Dim rows As New List(Of Point3d())
+      If startPoint.IsValid Then rows.Add(Enumerable.Repeat(startPoint, s.Length).ToArray())
+      For Each c As Curve In curves
+        rows.Add(SurfaceMaking.Row(c, s))
+      Next
+      If endPoint.IsValid Then rows.Add(Enumerable.Repeat(endPoint, s.Length).ToArray())
+      If closed AndAlso rows.Count > 2 Then rows.Add(rows(0))
+      If rows.Count < 2 Then Return Nothing
+      Dim deg As Integer = If(type = LoftType.Straight OrElse type = LoftType.Developable, 1, 3)
+      Return SurfaceMaking.ThroughRows(rows, s, br, curves(0).Domain, SurfaceMaking.RowSpacing(rows, type = LoftType.Uniform), deg)
+    End Function
+  End Module
+End Namespace

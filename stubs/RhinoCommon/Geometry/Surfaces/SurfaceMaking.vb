@@ -1,0 +1,169 @@
+' Stand-in for RhinoCommon (host of Surface Components): the shared sampling behind the surface makers. Curves are sampled at
+' normalized parameters (about 48 spans, split at kinks found from the samples) and the makers' surfaces are cubic splines
+' through those samples, joined with C0 knots at the kinks; frames along rails are rotation-minimizing (double reflection).
+Namespace Rhino.Geometry
+  Friend Module SurfaceMaking
+    Const Spans As Integer = 48
+
+    Function At(c As Curve, s As Double) As Point3d
+      Return c.PointAt(c.Domain.ParameterAt(s))
+    End Function
+
+    ''' <summary>Unit tangent at normalized s by central differences.</summary>
+    Function TangentAt(c As Curve, s As Double) As Vector3d
+      Const h As Double = 0.0001
+      Dim a As Double = Math.Max(0.0, s - h), b As Double = Math.Min(1.0, s + h)
+      Dim t As Vector3d = At(c, b) - At(c, a)
+      t.Unitize()
+      Return t
+    End Function
+
+    Function IsClosedCurve(c As Curve) As Boolean
+      Dim a As Point3d = At(c, 0), b As Point3d = At(c, 1)
+      Return a.DistanceTo(b) <= 1.0E-8 * Math.Max(1.0, a.DistanceTo(At(c, 0.5)))
+    End Function
+
+    ''' <summary>Normalized parameters of corners: where the chords of 200 samples turn by more than 15 degrees, refined to the point farthest from the neighbours' chord.</summary>
+    Function Kinks(c As Curve) As List(Of Double)
+      Const m As Integer = 200
+      Dim res As New List(Of Double)
+      Dim p(m) As Point3d
+      For i As Integer = 0 To m : p(i) = At(c, i / m) : Next
+      For i As Integer = 1 To m - 1
+        Dim a As Vector3d = p(i) - p(i - 1), b As Vector3d = p(i + 1) - p(i)
+        If a.IsZero OrElse b.IsZero Then Continue For
+        If (a * b) / (a.Length * b.Length) > Math.Cos(15 * Math.PI / 180) Then Continue For
+        Dim chord As New Line(p(i - 1), p(i + 1))
+        Dim lo As Double = (i - 1.0) / m, hi As Double = (i + 1.0) / m
+        For k As Integer = 1 To 60
+          Dim t1 As Double = lo + (hi - lo) / 3, t2 As Double = hi - (hi - lo) / 3
+          If chord.DistanceTo(At(c, t1), False) < chord.DistanceTo(At(c, t2), False) Then lo = t1 Else hi = t2
+        Next
+        Dim s As Double = (lo + hi) / 2
+        If s > 1.0E-6 AndAlso s < 1 - 1.0E-6 AndAlso (res.Count = 0 OrElse s - res(res.Count - 1) > 1.0E-4) Then res.Add(s)
+      Next
+      Return res
+    End Function
+
+    ''' <summary>Normalized sample parameters common to the curves, with the indices of the kinks among them.</summary>
+    Function RowParams(curves As IEnumerable(Of Curve), ByRef breaks As List(Of Integer)) As Double()
+      Dim k As New List(Of Double)
+      For Each c As Curve In curves
+        k.AddRange(Kinks(c))
+      Next
+      k.Sort()
+      Dim bounds As New List(Of Double) From {0.0}
+      For Each s As Double In k
+        If s - bounds(bounds.Count - 1) > 1.0E-4 Then bounds.Add(s)
+      Next
+      If 1.0 - bounds(bounds.Count - 1) < 1.0E-4 Then bounds.RemoveAt(bounds.Count - 1)
+      bounds.Add(1.0)
+      Dim res As New List(Of Double) From {0.0}
+      breaks = New List(Of Integer)
+      For i As Integer = 1 To bounds.Count - 1
+        Dim n As Integer = Math.Max(3, CInt(Math.Round(Spans * (bounds(i) - bounds(i - 1)))))
+        For j As Integer = 1 To n
+          res.Add(bounds(i - 1) + (bounds(i) - bounds(i - 1)) * j / n)
+        Next
+        If i < bounds.Count - 1 Then breaks.Add(res.Count - 1)
+      Next
+      Return res.ToArray()
+    End Function
+
+    Function Row(c As Curve, s As Double()) As Point3d()
+      Return s.Select(Function(x) At(c, x)).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' The surface through rows of points: rows(j)(i) at u = uDomain at s(i) and v = vParams(j); cubic in u
+    ''' between the break indices (C0 there), degree degV in v.
+    ''' </summary>
+    Function ThroughRows(rows As IList(Of Point3d()), s As Double(), breaks As List(Of Integer), uDomain As Interval, vParams As Double(), degV As Integer) As NurbsSurface
+      Dim nu As Integer = s.Length, nv As Integer = rows.Count
+      Dim u As Double() = s.Select(Function(x) uDomain.ParameterAt(x)).ToArray()
+      Dim cuts As New List(Of Integer) From {0}
+      If breaks IsNot Nothing Then cuts.AddRange(breaks)
+      cuts.Add(nu - 1)
+      Dim knots As New List(Of Double), cvs As New List(Of Point3d()), ws As New List(Of Double())
+      Dim piece As NurbsSurface = Nothing
+      For k As Integer = 0 To cuts.Count - 2
+        Dim a As Integer = cuts(k), b As Integer = cuts(k + 1)
+        Dim g(b - a, nv - 1) As Point3d
+        For i As Integer = a To b
+          For j As Integer = 0 To nv - 1 : g(i - a, j) = rows(j)(i) : Next
+        Next
+        piece = NurbsSurface.Interpolate(g, u.Skip(a).Take(b - a + 1).ToArray(), vParams, 3, degV)
+        Dim p As Integer = piece.m_degree(0), ku As Double() = piece.m_knots(0)
+        If cuts.Count > 2 AndAlso p <> 3 Then Return NurbsSurface.Interpolate(GridOf(rows), u, vParams, 3, degV)
+        For i As Integer = If(k = 0, 0, p + 1) To ku.Length - 1 - If(k = cuts.Count - 2, 0, 1)
+          knots.Add(ku(i))
+        Next
+        For i As Integer = If(k = 0, 0, 1) To piece.m_cv.GetLength(0) - 1
+          Dim col(nv - 1) As Point3d
+          For j As Integer = 0 To nv - 1 : col(j) = piece.m_cv(i, j) : Next
+          cvs.Add(col)
+        Next
+      Next
+      Dim cv(cvs.Count - 1, nv - 1) As Point3d
+      For i As Integer = 0 To cvs.Count - 1
+        For j As Integer = 0 To nv - 1 : cv(i, j) = cvs(i)(j) : Next
+      Next
+      Return New NurbsSurface(piece.m_degree(0), piece.m_degree(1), knots.ToArray(), piece.m_knots(1), cv)
+    End Function
+
+    Function GridOf(rows As IList(Of Point3d())) As Point3d(,)
+      Dim g(rows(0).Length - 1, rows.Count - 1) As Point3d
+      For i As Integer = 0 To rows(0).Length - 1
+        For j As Integer = 0 To rows.Count - 1 : g(i, j) = rows(j)(i) : Next
+      Next
+      Return g
+    End Function
+
+    ''' <summary>Parameters 0..1 for rows, by chord length of their mean distances (uniform when asked or when rows coincide).</summary>
+    Function RowSpacing(rows As IList(Of Point3d()), uniform As Boolean) As Double()
+      Dim n As Integer = rows.Count
+      Dim t(n - 1) As Double
+      For j As Integer = 1 To n - 1
+        Dim d As Double = 0
+        For i As Integer = 0 To rows(j).Length - 1 : d += rows(j)(i).DistanceTo(rows(j - 1)(i)) : Next
+        t(j) = t(j - 1) + If(uniform, 1.0, d / rows(j).Length)
+      Next
+      For j As Integer = 1 To n - 1
+        t(j) = If(t(n - 1) > 0, t(j) / t(n - 1), j / (n - 1.0))
+      Next
+      Return t
+    End Function
+
+    ''' <summary>A cubic spline surface through a 33 x 33 grid of the function over the two domains.</summary>
+    Function FromFunction(f As Func(Of Double, Double, Point3d), du As Interval, dv As Interval, Optional nu As Integer = 33, Optional nv As Integer = 33) As NurbsSurface
+      Dim u As Double() = SplineFit.Uniform(du, nu), v As Double() = SplineFit.Uniform(dv, nv)
+      Dim g(nu - 1, nv - 1) As Point3d
+      For i As Integer = 0 To nu - 1
+        For j As Integer = 0 To nv - 1 : g(i, j) = f(u(i), v(j)) : Next
+      Next
+      Return NurbsSurface.Interpolate(g, u, v, 3, 3)
+    End Function
+
+    ''' <summary>Rotation-minimizing frames (X axis, Y axis) at the points with the given unit tangents.</summary>
+    Function Frames(pts As Point3d(), tangents As Vector3d()) As Plane()
+      Dim n As Integer = pts.Length
+      Dim res(n - 1) As Plane
+      Dim r As Vector3d = New Plane(pts(0), tangents(0)).XAxis
+      For i As Integer = 0 To n - 1
+        If i > 0 Then
+          Dim v1 As Vector3d = pts(i) - pts(i - 1), c1 As Double = v1 * v1
+          If c1 > 0 Then
+            Dim rl As Vector3d = r - (2 / c1) * (v1 * r) * v1
+            Dim tl As Vector3d = tangents(i - 1) - (2 / c1) * (v1 * tangents(i - 1)) * v1
+            Dim v2 As Vector3d = tangents(i) - tl, c2 As Double = v2 * v2
+            r = If(c2 > 0, rl - (2 / c2) * (v2 * rl) * v2, rl)
+          End If
+          r = r - (r * tangents(i)) * tangents(i)
+          r.Unitize()
+        End If
+        res(i) = New Plane(pts(i), r, Vector3d.CrossProduct(tangents(i), r))
+      Next
+      Return res
+    End Function
+  End Module
+End Namespace
