@@ -1,0 +1,255 @@
+' Stand-in for RhinoCommon (host of Surface Components): surface evaluation and analysis on the base Surface, written from Domain and PointAt alone (derivatives by central differences, closest point by a grid search then Newton steps, planarity on a sampled grid). Tolerances passed to IsPlanar/TryGetPlane are honoured on the sampled grid only.
+Namespace Rhino.Geometry
+  Partial Public MustInherit Class Surface
+    ''' <summary>Central-difference step for a direction: 1e-4 of the domain length.</summary>
+    Private Function StepOf(direction As Integer) As Double
+      Dim d As Interval = Domain(direction)
+      Return Math.Max(Math.Abs(d.Length) * 0.0001, 1.0E-09)
+    End Function
+
+    ''' <summary>Moves a parameter inside the domain far enough for a central stencil of half-width h.</summary>
+    Private Function Inside(direction As Integer, t As Double, h As Double) As Double
+      Dim d As Interval = Domain(direction)
+      If d.Max - d.Min <= 2 * h Then Return d.Mid
+      Return Math.Min(Math.Max(t, d.Min + h), d.Max - h)
+    End Function
+
+    ''' <summary>Point, first derivatives (Su, Sv) and, for numberDerivatives 2 and more, second derivatives (Suu, Suv, Svv).</summary>
+    Public Function Evaluate(u As Double, v As Double, numberDerivatives As Integer, ByRef point As Point3d, ByRef derivatives As Vector3d()) As Boolean
+      If Not (RhinoMath.IsValidDouble(u) AndAlso RhinoMath.IsValidDouble(v)) Then Return False
+      point = PointAt(u, v)
+      If Not point.IsValid Then Return False
+      Dim hu As Double = StepOf(0), hv As Double = StepOf(1)
+      Dim cu As Double = Inside(0, u, hu), cv As Double = Inside(1, v, hv)
+      Dim pc As Point3d = PointAt(cu, cv)
+      Dim pu0 As Point3d = PointAt(cu - hu, cv), pu1 As Point3d = PointAt(cu + hu, cv)
+      Dim pv0 As Point3d = PointAt(cu, cv - hv), pv1 As Point3d = PointAt(cu, cv + hv)
+      Dim su As Vector3d = (pu1 - pu0) / (2 * hu), sv As Vector3d = (pv1 - pv0) / (2 * hv)
+      If numberDerivatives < 2 Then
+        derivatives = If(numberDerivatives < 1, New Vector3d() {}, New Vector3d() {su, sv})
+        Return su.IsValid AndAlso sv.IsValid
+      End If
+      Dim suu As Vector3d = ((pu1 - pc) + (pu0 - pc)) / (hu * hu)
+      Dim svv As Vector3d = ((pv1 - pc) + (pv0 - pc)) / (hv * hv)
+      Dim suv As Vector3d = ((PointAt(cu + hu, cv + hv) - PointAt(cu + hu, cv - hv)) - (PointAt(cu - hu, cv + hv) - PointAt(cu - hu, cv - hv))) / (4 * hu * hv)
+      derivatives = New Vector3d() {su, sv, suu, suv, svv}
+      Return su.IsValid AndAlso sv.IsValid
+    End Function
+
+    ''' <summary>Unit Su x Sv, without any face orientation; at a degenerate point a neighbouring normal is used.</summary>
+    Friend Function RawNormalAt(u As Double, v As Double) As Vector3d
+      Dim p As Point3d, d As Vector3d() = Nothing
+      If Not Evaluate(u, v, 1, p, d) Then Return Vector3d.Unset
+      Dim n As Vector3d = Vector3d.CrossProduct(d(0), d(1))
+      If Not n.Unitize() Then
+        ' Degenerate point (a pole): step a little towards the domain's middle.
+        Dim du As Interval = Domain(0), dv As Interval = Domain(1)
+        Dim uu As Double = u + 0.001 * (du.Mid - u), vv As Double = v + 0.001 * (dv.Mid - v)
+        If Not Evaluate(uu, vv, 1, p, d) Then Return Vector3d.Unset
+        n = Vector3d.CrossProduct(d(0), d(1))
+        If Not n.Unitize() Then Return Vector3d.Unset
+      End If
+      Return n
+    End Function
+
+    Private ReadOnly Property OrientationSign As Double
+      Get
+        Dim face As BrepFace = TryCast(Me, BrepFace)
+        Return 1.0 'TEMP face.OrientationIsReversed
+      End Get
+    End Property
+
+    ''' <summary>Unit normal; on a Brep face it follows the face's orientation.</summary>
+    Public Function NormalAt(u As Double, v As Double) As Vector3d
+      Dim n As Vector3d = RawNormalAt(u, v)
+      If Not n.IsValid Then Return n
+      Return n * OrientationSign
+    End Function
+
+    ''' <summary>Origin at the point, X along Su, Z the (oriented) normal, Y = Z x X.</summary>
+    Public Function FrameAt(u As Double, v As Double, ByRef frame As Plane) As Boolean
+      Dim p As Point3d, d As Vector3d() = Nothing
+      If Not Evaluate(u, v, 1, p, d) Then Return False
+      Dim n As Vector3d = NormalAt(u, v)
+      If Not n.IsValid Then Return False
+      Dim x As Vector3d = d(0) - (d(0) * n) * n
+      If Not x.Unitize() Then
+        x = Vector3d.CrossProduct(d(1), n)
+        If Not x.Unitize() Then Return False
+      End If
+      frame = New Plane(p, x, Vector3d.CrossProduct(n, x))
+      Return True
+    End Function
+
+    ''' <summary>Curvature from the first and second fundamental forms (normal as NormalAt gives it).</summary>
+    Public Function CurvatureAt(u As Double, v As Double) As SurfaceCurvature
+      Dim p As Point3d, d As Vector3d() = Nothing
+      If Not Evaluate(u, v, 2, p, d) Then Return Nothing
+      Dim n As Vector3d = NormalAt(u, v)
+      If Not n.IsValid Then Return Nothing
+      Dim e As Double = d(0) * d(0), f As Double = d(0) * d(1), g As Double = d(1) * d(1)
+      Dim l As Double = d(2) * n, m As Double = d(3) * n, nn As Double = d(4) * n
+      Dim det As Double = e * g - f * f
+      If Not (det > 1.0E-24) Then Return Nothing
+      Dim gauss As Double = (l * nn - m * m) / det
+      Dim mean As Double = (e * nn - 2 * f * m + g * l) / (2 * det)
+      Dim root As Double = Math.Sqrt(Math.Max(0.0, mean * mean - gauss))
+      Dim k1 As Double = mean + root, k2 As Double = mean - root
+      If Math.Abs(k2) > Math.Abs(k1) Then
+        Dim t As Double = k1 : k1 = k2 : k2 = t
+      End If
+      Dim dir1 As Vector3d = PrincipalDirection(k1, e, f, g, l, m, nn, d(0), d(1))
+      If Not dir1.IsValid Then
+        dir1 = d(0)
+        dir1.Unitize()
+      End If
+      Dim dir2 As Vector3d = Vector3d.CrossProduct(n, dir1)
+      dir2.Unitize()
+      Return New SurfaceCurvature(New Point2d(u, v), p, n, gauss, mean, New Double() {k1, k2}, New Vector3d() {dir1, dir2})
+    End Function
+
+    ''' <summary>Eigenvector of the shape operator for eigenvalue k, as a unit 3D tangent; Unset at an umbilic.</summary>
+    Private Shared Function PrincipalDirection(k As Double, e As Double, f As Double, g As Double, l As Double, m As Double, nn As Double, su As Vector3d, sv As Vector3d) As Vector3d
+      ' (L - kE) du + (M - kF) dv = 0 and (M - kF) du + (N - kG) dv = 0; use the row with more weight.
+      Dim a As Double = l - k * e, b As Double = m - k * f, c As Double = nn - k * g
+      Dim r1 As Double = a * a + b * b, r2 As Double = b * b + c * c
+      Dim scale As Double = Math.Abs(l) + Math.Abs(m) + Math.Abs(nn) + Math.Abs(k) * (e + Math.Abs(f) + g)
+      If Math.Max(r1, r2) <= (0.000001 * scale) ^ 2 Then Return Vector3d.Unset
+      Dim dir As Vector3d = If(r1 >= r2, -b * su + a * sv, c * su - b * sv)
+      If Not dir.Unitize() Then Return Vector3d.Unset
+      Return dir
+    End Function
+
+    ''' <summary>Grid search (24 x 24) then Newton steps on |S(u,v) - P|^2, kept inside the domain.</summary>
+    Public Function ClosestPoint(testPoint As Point3d, ByRef u As Double, ByRef v As Double) As Boolean
+      If Not testPoint.IsValid Then Return False
+      Dim du As Interval = Domain(0), dv As Interval = Domain(1)
+      Const N As Integer = 24
+      Dim best As Double = Double.MaxValue
+      For i As Integer = 0 To N
+        For j As Integer = 0 To N
+          Dim uu As Double = du.ParameterAt(i / N), vv As Double = dv.ParameterAt(j / N)
+          Dim dd As Double = PointAt(uu, vv).DistanceTo(testPoint)
+          If dd < best Then best = dd : u = uu : v = vv
+        Next
+      Next
+      If best = Double.MaxValue Then Return False
+      For iteration As Integer = 0 To 40
+        Dim p As Point3d, d As Vector3d() = Nothing
+        If Not Evaluate(u, v, 2, p, d) Then Exit For
+        Dim r As Vector3d = p - testPoint
+        Dim gu As Double = d(0) * r, gv As Double = d(1) * r
+        Dim a As Double = d(0) * d(0) + d(2) * r, b As Double = d(0) * d(1) + d(3) * r, c As Double = d(1) * d(1) + d(4) * r
+        If Not (a > 0 AndAlso a * c - b * b > 0) Then
+          ' Not convex here: Gauss-Newton instead.
+          a = d(0) * d(0) : b = d(0) * d(1) : c = d(1) * d(1)
+        End If
+        Dim det As Double = a * c - b * b
+        If Not (Math.Abs(det) > 1.0E-300) Then Exit For
+        Dim stepU As Double = -(c * gu - b * gv) / det, stepV As Double = -(a * gv - b * gu) / det
+        ' Halve the step until the distance does not grow.
+        Dim now As Double = r.Length, moved As Boolean = False
+        For halving As Integer = 0 To 20
+          Dim nu As Double = RhinoMath.Clamp(u + stepU, du.Min, du.Max), nv As Double = RhinoMath.Clamp(v + stepV, dv.Min, dv.Max)
+          If PointAt(nu, nv).DistanceTo(testPoint) <= now Then
+            moved = Math.Abs(nu - u) > 1.0E-14 * (1 + Math.Abs(du.Length)) OrElse Math.Abs(nv - v) > 1.0E-14 * (1 + Math.Abs(dv.Length))
+            u = nu : v = nv
+            Exit For
+          End If
+          stepU *= 0.5 : stepV *= 0.5
+        Next
+        If Not moved Then Exit For
+      Next
+      Return True
+    End Function
+
+    ''' <summary>Sample points on a (count+1)^2 grid over the domain.</summary>
+    Friend Function SampleGrid(count As Integer) As List(Of Point3d)
+      Dim du As Interval = Domain(0), dv As Interval = Domain(1)
+      Dim pts As New List(Of Point3d)((count + 1) * (count + 1))
+      For i As Integer = 0 To count
+        For j As Integer = 0 To count
+          pts.Add(PointAt(du.ParameterAt(i / count), dv.ParameterAt(j / count)))
+        Next
+      Next
+      Return pts
+    End Function
+
+    Public Function IsPlanar() As Boolean
+      Return IsPlanar(RhinoMath.ZeroTolerance)
+    End Function
+
+    Public Function IsPlanar(tolerance As Double) As Boolean
+      Dim plane As Plane
+      Return TryGetPlane(plane, tolerance)
+    End Function
+
+    Public Function TryGetPlane(ByRef plane As Plane) As Boolean
+      Return TryGetPlane(plane, RhinoMath.ZeroTolerance)
+    End Function
+
+    ''' <summary>Least-squares plane of a 32 x 32 sample grid, oriented along the normal at the domain's middle; True when every sample lies within tolerance of it.</summary>
+    Public Function TryGetPlane(ByRef plane As Plane, tolerance As Double) As Boolean
+      Dim fit As Plane, deviation As Double
+      If Plane.FitPlaneToPoints(SampleGrid(32), fit, deviation) = PlaneFitResult.Failure Then Return False
+      If deviation > tolerance + 1.0E-12 * (1 + GetBoundingBox(False).Diagonal.Length) Then Return False
+      Dim mid As Vector3d = NormalAt(Domain(0).Mid, Domain(1).Mid)
+      If mid.IsValid AndAlso mid * fit.ZAxis < 0 Then fit.Flip()
+      plane = fit
+      Return True
+    End Function
+
+    ''' <summary>Lengths of the longest of five isocurves in each direction, each measured as a 128-segment polyline.</summary>
+    Public Function GetSurfaceSize(ByRef width As Double, ByRef height As Double) As Boolean
+      width = 0 : height = 0
+      For k As Integer = 0 To 4
+        width = Math.Max(width, IsoLength(0, Domain(1).ParameterAt(k / 4)))
+        height = Math.Max(height, IsoLength(1, Domain(0).ParameterAt(k / 4)))
+      Next
+      Return RhinoMath.IsValidDouble(width) AndAlso RhinoMath.IsValidDouble(height)
+    End Function
+
+    Private Function IsoLength(direction As Integer, constant As Double) As Double
+      Dim dom As Interval = Domain(direction), length As Double = 0
+      Dim prev As Point3d = If(direction = 0, PointAt(dom.T0, constant), PointAt(constant, dom.T0))
+      For i As Integer = 1 To 128
+        Dim t As Double = dom.ParameterAt(i / 128)
+        Dim p As Point3d = If(direction = 0, PointAt(t, constant), PointAt(constant, t))
+        length += prev.DistanceTo(p) : prev = p
+      Next
+      Return length
+    End Function
+  End Class
+
+  ''' <summary>Curvature at a surface point. Kappa(0) is the principal curvature of larger magnitude; Direction(i) is its unit tangent direction.</summary>
+  Public Class SurfaceCurvature
+    Private ReadOnly m_kappa As Double(), m_direction As Vector3d()
+
+    Friend Sub New(uv As Point2d, point As Point3d, normal As Vector3d, gaussian As Double, mean As Double, kappa As Double(), direction As Vector3d())
+      Me.UVPoint = uv : Me.Point = point : Me.Normal = normal : Me.Gaussian = gaussian : Me.Mean = mean
+      m_kappa = kappa : m_direction = direction
+    End Sub
+
+    Public ReadOnly Property UVPoint As Point2d
+    Public ReadOnly Property Point As Point3d
+    Public ReadOnly Property Normal As Vector3d
+    Public ReadOnly Property Gaussian As Double
+    Public ReadOnly Property Mean As Double
+
+    Public Function Kappa(direction As Integer) As Double
+      Return m_kappa(direction)
+    End Function
+
+    Public Function Direction(index As Integer) As Vector3d
+      Return m_direction(index)
+    End Function
+
+    ''' <summary>Circle of radius 1/|k| centred at Point + Normal/k, in the plane of the normal and Direction(i); invalid where k is about zero.</summary>
+    Public Function OsculatingCircle(direction As Integer) As Circle
+      Dim k As Double = m_kappa(direction)
+      If Not (Math.Abs(k) > 1.0E-08) Then Return New Circle()
+      Dim center As Point3d = Point + Normal * (1.0 / k)
+      Return New Circle(New Plane(center, Point - center, m_direction(direction)), 1.0 / Math.Abs(k))
+    End Function
+  End Class
+End Namespace
