@@ -16,6 +16,11 @@ Public Class Component_MeshColour
                "Mesh", "Primitive")
   End Sub
 
+  Protected Overrides Sub RegisterInputParams(ByVal pManager As GH_Component.GH_InputParamManager)
+    pManager.AddMeshParameter("Mesh", "M", "Mesh to colour", GH_ParamAccess.item)
+    pManager.AddColourParameter("Colours", "C", "Colour pattern", GH_ParamAccess.list)
+  End Sub
+
   Protected Overrides Sub RegisterOutputParams(ByVal pManager As GH_Component.GH_OutputParamManager)
     pManager.AddMeshParameter("Mesh", "M", "Coloured mesh", GH_ParamAccess.item)
   End Sub

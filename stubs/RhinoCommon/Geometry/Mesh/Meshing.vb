@@ -1,0 +1,99 @@
+' Stand-in for RhinoCommon (host of Surface Components): MeshingParameters and the mesh makers (plane grids, boxes, Breps and surfaces).
+' Faces are meshed on a UV grid: the grid has at least GridMinCount quads (GridMaxCount caps it), and MaximumEdgeLength, when set,
+' refines it; SimplePlanes meshes planar faces with one quad row. JaggedSeams, RefineGrid, GridAngle, GridAspectRatio,
+' MinimumEdgeLength and the tolerances are kept but not honoured.
+Namespace Rhino.Geometry
+  Public Class MeshingParameters
+    Public Property JaggedSeams As Boolean
+    Public Property RefineGrid As Boolean = True
+    Public Property SimplePlanes As Boolean
+    Public Property GridAspectRatio As Double = 6.0
+    Public Property GridAngle As Double = RhinoMath.ToRadians(20.0)
+    Public Property GridMinCount As Integer = 16
+    Public Property GridMaxCount As Integer
+    Public Property MaximumEdgeLength As Double
+    Public Property MinimumEdgeLength As Double = 0.0001
+    Public Property Tolerance As Double
+    Public Property MinimumTolerance As Double
+    Public Property RelativeTolerance As Double
+
+    Public Function Duplicate() As MeshingParameters
+      Return DirectCast(MemberwiseClone(), MeshingParameters)
+    End Function
+
+    Public Shared ReadOnly Property [Default] As MeshingParameters
+      Get
+        Return New MeshingParameters()
+      End Get
+    End Property
+
+    ''' <summary>Coarse: few quads, jagged seams.</summary>
+    Public Shared ReadOnly Property FastRenderMesh As MeshingParameters
+      Get
+        Return New MeshingParameters() With {.JaggedSeams = True, .RefineGrid = False, .SimplePlanes = True, .GridMinCount = 16, .GridAngle = 0.0, .GridAspectRatio = 0.0}
+      End Get
+    End Property
+
+    ''' <summary>Fine: many quads, refined.</summary>
+    Public Shared ReadOnly Property QualityRenderMesh As MeshingParameters
+      Get
+        Return New MeshingParameters() With {.GridMinCount = 64, .GridAngle = RhinoMath.ToRadians(20.0), .GridAspectRatio = 6.0, .RefineGrid = True}
+      End Get
+    End Property
+
+    Public Shared ReadOnly Property Minimal As MeshingParameters
+      Get
+        Return New MeshingParameters() With {.JaggedSeams = True, .RefineGrid = False, .SimplePlanes = True, .GridMinCount = 1}
+      End Get
+    End Property
+  End Class
+
+  Partial Public Class Mesh
+    ''' <summary>A grid of xCount by yCount quads over the plane's intervals; vertices row by row along x, normals along the plane's z.</summary>
+    Public Shared Function CreateFromPlane(plane As Plane, xInterval As Interval, yInterval As Interval, xCount As Integer, yCount As Integer) As Mesh
+      Dim m As New Mesh()
+      For j As Integer = 0 To yCount
+        For i As Integer = 0 To xCount
+          m.Vertices.Add(plane.PointAt(xInterval.ParameterAt(i / xCount), yInterval.ParameterAt(j / yCount)))
+          m.Normals.Add(plane.ZAxis)
+        Next
+      Next
+      For j As Integer = 0 To yCount - 1
+        For i As Integer = 0 To xCount - 1
+          Dim a As Integer = j * (xCount + 1) + i
+          m.Faces.AddFace(a, a + 1, a + xCount + 2, a + xCount + 1)
+        Next
+      Next
+      Return m
+    End Function
+
+    ''' <summary>Each side of the box as a grid of quads facing out; the sides keep their own vertices.</summary>
+    Public Shared Function CreateFromBox(box As Box, xCount As Integer, yCount As Integer, zCount As Integer) As Mesh
+      Dim m As New Mesh()
+      Dim counts As Integer() = {xCount, yCount, zCount}
+      Dim corners As Point3d() = box.GetCorners()
+      ' Sides as (origin corner, u-end corner, v-end corner, u count, v count), ordered so u x v points out.
+      Dim sides As Integer()() = {({0, 3, 1, 1, 0}), ({4, 5, 7, 0, 1}), ({0, 1, 4, 0, 2}), ({1, 2, 5, 1, 2}), ({2, 3, 6, 0, 2}), ({3, 0, 7, 1, 2})}
+      For Each s As Integer() In sides
+        Dim o As Point3d = corners(s(0))
+        Dim du As Vector3d = corners(s(1)) - o, dv As Vector3d = corners(s(2)) - o
+        Dim nu As Integer = Math.Max(1, counts(s(3))), nv As Integer = Math.Max(1, counts(s(4)))
+        Dim side As New Mesh()
+        For j As Integer = 0 To nv
+          For i As Integer = 0 To nu
+            side.Vertices.Add(o + du * (i / nu) + dv * (j / nv))
+          Next
+        Next
+        For j As Integer = 0 To nv - 1
+          For i As Integer = 0 To nu - 1
+            Dim a As Integer = j * (nu + 1) + i
+            side.Faces.AddFace(a, a + 1, a + nu + 2, a + nu + 1)
+          Next
+        Next
+        m.Append(side)
+      Next
+      m.Normals.ComputeNormals()
+      Return m
+    End Function
+  End Class
+End Namespace
