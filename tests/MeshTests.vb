@@ -1,0 +1,334 @@
+Imports System.Drawing
+Imports Grasshopper.Kernel
+Imports Grasshopper.Kernel.Types
+Imports Rhino.Geometry
+Imports SurfaceComponents.MeshComponents
+Imports Xunit
+
+Public Class MeshTests
+  ''' <summary>A grid of nx by ny unit quads on the world XY plane, from the origin.</summary>
+  Private Shared Function Grid(nx As Integer, ny As Integer, Optional z As Double = 0) As Mesh
+    Dim p As Plane = Plane.WorldXY : p.OriginZ = z
+    Return Mesh.CreateFromPlane(p, New Interval(0, nx), New Interval(0, ny), nx, ny)
+  End Function
+
+  ''' <summary>The cube from the origin to (s, s, s), one quad per side.</summary>
+  Private Shared Function Cube(s As Double) As Mesh
+    Return Mesh.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, s), New Interval(0, s), New Interval(0, s)), 1, 1, 1)
+  End Function
+
+  Private Shared Function Area(m As Mesh) As Double
+    Dim sum As Double = 0
+    For i As Integer = 0 To m.Faces.Count - 1
+      Dim f = m.Faces(i)
+      Dim a = m.Vertices.Point3dAt(f.A), b = m.Vertices.Point3dAt(f.B), c = m.Vertices.Point3dAt(f.C), d = m.Vertices.Point3dAt(f.D)
+      sum += Vector3d.CrossProduct(b - a, c - a).Length / 2 + Vector3d.CrossProduct(c - a, d - a).Length / 2
+    Next
+    Return sum
+  End Function
+
+  Private Shared Sub Near(expected As Point3d, actual As Point3d)
+    Assert.True(expected.DistanceTo(actual) < 0.000001, String.Format("expected {0},{1},{2} got {3},{4},{5}", expected.X, expected.Y, expected.Z, actual.X, actual.Y, actual.Z))
+  End Sub
+
+  <Fact>
+  Public Sub DeconstructFaceGivesCorners()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_DeconstructFace)()
+    host.Feed(c, 0, New MeshFace(0, 1, 2, 3), New MeshFace(4, 5, 6))
+    host.Solve()
+    Assert.Equal({0, 4}, Host.Output(Of Integer)(c, 0))
+    Assert.Equal({3, 6}, Host.Output(Of Integer)(c, 3))
+  End Sub
+
+  <Fact>
+  Public Sub DeconstructMeshGivesVerticesFacesAndNormals()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_DeconstructMesh)()
+    host.Feed(c, 0, Grid(2, 1))
+    host.Solve()
+    Dim v = Host.Output(Of Point3d)(c, 0)
+    Assert.Equal(6, v.Count)
+    Near(New Point3d(2, 1, 0), v(5))
+    Dim f = Host.Output(Of MeshFace)(c, 1)
+    Assert.Equal(New MeshFace(1, 2, 5, 4), f(1))
+    Assert.Empty(Host.Output(c, 2))
+    Assert.All(Host.Output(Of Vector3d)(c, 3), Sub(n) Assert.Equal(Vector3d.ZAxis, n))
+  End Sub
+
+  <Fact>
+  Public Sub AlignVerticesMergesNearbyPair()
+    Dim m As New Mesh()
+    For Each p In {New Point3d(0, 0, 0), New Point3d(1, 0, 0), New Point3d(0, 1, 0), New Point3d(1.005, 0, 0), New Point3d(2, 0, 0), New Point3d(2, 1, 0)}
+      m.Vertices.Add(p)
+    Next
+    m.Faces.AddFace(0, 1, 2) : m.Faces.AddFace(3, 4, 5)
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshAlignVertices)()
+    host.Feed(c, 0, m)
+    host.Solve()
+    Dim r = Host.Output(Of Mesh)(c, 0)(0)
+    Near(New Point3d(1.0025, 0, 0), r.Vertices.Point3dAt(1))
+    Near(New Point3d(1.0025, 0, 0), r.Vertices.Point3dAt(3))
+    Assert.Equal(2, Host.Output(Of Integer)(c, 1)(0))
+  End Sub
+
+  <Fact>
+  Public Sub BlurAveragesNeighbourColours()
+    Dim m As New Mesh()
+    m.Vertices.Add(0, 0, 0) : m.Vertices.Add(1, 0, 0) : m.Vertices.Add(0, 1, 0)
+    m.Faces.AddFace(0, 1, 2)
+    m.VertexColors.Add(Color.FromArgb(255, 0, 0)) : m.VertexColors.Add(Color.Black) : m.VertexColors.Add(Color.FromArgb(0, 0, 30))
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshBlur)()
+    host.Feed(c, 0, m)
+    host.Solve()
+    Dim r = Host.Output(Of Mesh)(c, 0)(0)
+    ' Each vertex averages itself with its two neighbours: red 255/3, blue 30/3.
+    Assert.Equal(Color.FromArgb(255, 85, 0, 10).ToArgb(), r.VertexColors(1).ToArgb())
+
+    Dim host2 As New Host()
+    Dim c2 = host2.Place(Of Component_MeshBlur)()
+    host2.Feed(c2, 0, Grid(1, 1))
+    host2.Solve()
+    Assert.Equal({"Mesh does not have vertex colours"}, c2.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+  End Sub
+
+  <Fact>
+  Public Sub ColoursRepeatOverVertices()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshColour)()
+    host.Feed(c, 0, Grid(2, 1))
+    host.Feed(c, 1, Color.Red, Color.Lime)
+    host.Solve()
+    Dim r = Host.Output(Of Mesh)(c, 0)(0)
+    Assert.Equal(6, r.VertexColors.Count)
+    Assert.Equal(Color.Red.ToArgb(), r.VertexColors(4).ToArgb())
+    Assert.Equal(Color.Lime.ToArgb(), r.VertexColors(5).ToArgb())
+  End Sub
+
+  <Fact>
+  Public Sub CullAndDeleteFaces()
+    Dim host As New Host()
+    Dim cull = host.Place(Of Component_MeshCullFaces)()
+    host.Feed(cull, 0, Grid(3, 1))
+    host.Feed(cull, 1, True, False)
+    Dim del = host.Place(Of Component_MeshDeleteFaces)()
+    host.Feed(del, 0, Grid(3, 1))
+    host.Feed(del, 1, 0)
+    host.Solve()
+    Dim r = Host.Output(Of Mesh)(cull, 0)(0)
+    Assert.Equal(1, r.Faces.Count)
+    Assert.Equal(4, r.Vertices.Count)
+    Near(New Point3d(1, 0, 0), r.Vertices.Point3dAt(r.Faces(0).A))
+    Dim d = Host.Output(Of Mesh)(del, 0)(0)
+    Assert.Equal(2, d.Faces.Count)
+    Assert.Equal(6, d.Vertices.Count)
+  End Sub
+
+  <Fact>
+  Public Sub CullAndDeleteVertices()
+    Dim host As New Host()
+    Dim cull = host.Place(Of Component_MeshCullVertices)()
+    host.Feed(cull, 0, Grid(1, 1))
+    host.Feed(cull, 1, False, False, True)
+    Dim del = host.Place(Of Component_MeshDeleteVertices)()
+    host.Feed(del, 0, Grid(2, 1))
+    host.Feed(del, 1, 0)
+    host.Feed(del, 2, False)
+    host.Solve()
+    ' The quad 0, 1, 3, 2 loses vertex 2 at (0, 1) and shrinks to the triangle 0, 1, 3.
+    Dim r = Host.Output(Of Mesh)(cull, 0)(0)
+    Assert.Equal(3, r.Vertices.Count)
+    Assert.True(r.Faces(0).IsTriangle)
+    Near(New Point3d(1, 1, 0), r.Vertices.Point3dAt(r.Faces(0).C))
+    ' Without shrinking, the quad that used vertex 0 goes.
+    Dim d = Host.Output(Of Mesh)(del, 0)(0)
+    Assert.Equal(1, d.Faces.Count)
+    Assert.Equal(5, d.Vertices.Count)
+  End Sub
+
+  <Fact>
+  Public Sub DepthColoursByDistanceThroughCube()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshDepth)()
+    host.Feed(c, 0, Cube(3))
+    host.Solve()
+    ' Depth 3 lies between the grips 2.8 (LawnGreen) and 4.6 (YellowGreen), a ninth of the way.
+    Dim r = Host.Output(Of Mesh)(c, 0)(0)
+    Assert.Equal(24, r.VertexColors.Count)
+    Assert.All(Enumerable.Range(0, 24), Sub(i) Assert.Equal(Color.FromArgb(127, 247, 6).ToArgb(), r.VertexColors(i).ToArgb()))
+
+    Dim host2 As New Host()
+    Dim c2 = host2.Place(Of Component_MeshDepth)()
+    host2.Feed(c2, 0, Cube(3))
+    host2.Feed(c2, 1, 5.0)
+    host2.Feed(c2, 2, 4.0)
+    host2.Solve()
+    Assert.Equal({"Maximum valid depth must be greater than the minimum valid depth."}, c2.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  <Fact>
+  Public Sub EdgesSortedByValence()
+    Dim host As New Host()
+    Dim c = host.Place(Of MeshComponents.Component_MeshEdges)()
+    host.Feed(c, 0, Grid(2, 1))
+    host.Solve()
+    Assert.Equal(6, Host.Output(c, 0).Count)
+    Dim inner = Host.Output(Of Line)(c, 1)
+    Assert.Single(inner)
+    Assert.Equal(1.0, inner(0).Length, 9)
+    Assert.Equal({1.0, 1.0}, {inner(0).From.X, inner(0).To.X})
+    Assert.Empty(Host.Output(c, 2))
+  End Sub
+
+  ''' <summary>A right triangle with legs 2 and a unit square quad beside it.</summary>
+  Private Shared Function TriangleAndQuad() As Mesh
+    Dim m As New Mesh()
+    For Each p In {New Point3d(0, 0, 0), New Point3d(2, 0, 0), New Point3d(0, 2, 0), New Point3d(3, 0, 0), New Point3d(4, 0, 0), New Point3d(4, 2, 0), New Point3d(3, 2, 0)}
+      m.Vertices.Add(p)
+    Next
+    m.Faces.AddFace(0, 1, 2) : m.Faces.AddFace(3, 4, 5, 6)
+    Return m
+  End Function
+
+  <Fact>
+  Public Sub FaceCirclesOfTrianglesOnly()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshFaceCircles)()
+    host.Feed(c, 0, TriangleAndQuad())
+    host.Solve()
+    Dim circles = Host.Output(c, 0)
+    Dim circ = DirectCast(circles(0), Circle)
+    Near(New Point3d(1, 1, 0), circ.Center)
+    Assert.Equal(Math.Sqrt(2), circ.Radius, 9)
+    Assert.Null(circles(1))
+    ' Altitude sqrt(2) over the hypotenuse 2 sqrt(2).
+    Assert.Equal(0.5, CDbl(Host.Output(c, 1)(0)), 9)
+    Assert.Null(Host.Output(c, 1)(1))
+  End Sub
+
+  <Fact>
+  Public Sub FaceNormalsAndCentres()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshFaceNormals)()
+    host.Feed(c, 0, TriangleAndQuad())
+    host.Solve()
+    Dim centres = Host.Output(Of Point3d)(c, 0)
+    Near(New Point3d(2 / 3, 2 / 3, 0), centres(0))
+    Near(New Point3d(3.5, 1, 0), centres(1))
+    Assert.All(Host.Output(Of Vector3d)(c, 1), Sub(n) Assert.Equal(Vector3d.ZAxis, n))
+  End Sub
+
+  <Fact>
+  Public Sub InclusionInClosedMesh()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshInclusion)()
+    host.Feed(c, 0, Cube(2))
+    host.Feed(c, 1, New Point3d(1, 1, 1), New Point3d(3, 1, 1), New Point3d(1, 1, 2))
+    host.Solve()
+    Assert.Equal({True, False, True}, Host.Output(Of Boolean)(c, 0))
+
+    Dim host2 As New Host()
+    Dim c2 = host2.Place(Of Component_MeshInclusion)()
+    host2.Feed(c2, 0, Grid(1, 1))
+    host2.Feed(c2, 1, New Point3d(1, 1, 1))
+    host2.Solve()
+    Assert.Equal({"A mesh is open."}, c2.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  <Fact>
+  Public Sub JoinAppendsMeshes()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshJoin)()
+    host.Feed(c, 0, Grid(2, 1), Grid(1, 1, 5))
+    host.Solve()
+    Dim r = Host.Output(Of Mesh)(c, 0)(0)
+    Assert.Equal(10, r.Vertices.Count)
+    Assert.Equal(New MeshFace(6, 7, 9, 8), r.Faces(2))
+  End Sub
+
+  <Fact>
+  Public Sub QuadrangulateAndTriangulate()
+    Dim tri = Grid(2, 1)
+    tri.Faces.ConvertQuadsToTriangles()
+    Dim host As New Host()
+    Dim q = host.Place(Of Component_MeshQuadrangulate)()
+    host.Feed(q, 0, tri)
+    Dim t = host.Place(Of Component_MeshTriangulate)()
+    host.Feed(t, 0, TriangleAndQuad())
+    host.Solve()
+    ' Four right triangles pair up across their diagonals into two quads.
+    Dim rq = Host.Output(Of Mesh)(q, 0)(0)
+    Assert.Equal(2, rq.Faces.Count)
+    Assert.True(rq.Faces(0).IsQuad)
+    Assert.Equal(2, Host.Output(Of Integer)(q, 1)(0))
+    ' One quad becomes two triangles: 2 faces become 3.
+    Dim rt = Host.Output(Of Mesh)(t, 0)(0)
+    Assert.Equal(3, rt.Faces.Count)
+    Assert.Equal(1, Host.Output(Of Integer)(t, 1)(0))
+    Assert.Equal(4.0, Area(rt), 9)
+  End Sub
+
+  <Fact>
+  Public Sub SettingsComponents()
+    Dim host As New Host()
+    Dim custom = host.Place(Of Component_MeshSettingsCustom)()
+    host.Feed(custom, 0, False)
+    host.Feed(custom, 7, 90.0)
+    Dim fast = host.Place(Of Component_MeshSettingsJaggedAndFaster)()
+    Dim smooth = host.Place(Of Component_MeshSettingsSmoothAndSlower)()
+    host.Solve()
+    Dim p = Host.Output(Of MeshingParameters)(custom, 0)(0)
+    Assert.True(p.JaggedSeams)
+    Assert.Equal(Math.PI / 2, p.GridAngle, 9)
+    Assert.Equal(400, p.GridMaxCount)
+    Assert.True(Host.Output(Of MeshingParameters)(fast, 0)(0).JaggedSeams)
+    Assert.False(Host.Output(Of MeshingParameters)(smooth, 0)(0).JaggedSeams)
+  End Sub
+
+  <Fact>
+  Public Sub DisjointPieces()
+    Dim m = Grid(2, 1)
+    m.Append(Grid(1, 1, 5))
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshSplitDisjoint)()
+    host.Feed(c, 0, m)
+    host.Solve()
+    Dim pieces = Host.Output(Of Mesh)(c, 0)
+    Assert.Equal({2, 1}, pieces.Select(Function(x) x.Faces.Count))
+    Assert.Equal(4, pieces(1).Vertices.Count)
+  End Sub
+
+  <Fact>
+  Public Sub SplitByPlane()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshSplitPlane)()
+    host.Feed(c, 0, Grid(2, 1))
+    host.Feed(c, 1, New Plane(New Point3d(0.5, 0, 0), Vector3d.XAxis))
+    host.Solve()
+    Dim above = Host.Output(Of Mesh)(c, 0)
+    Dim below = Host.Output(Of Mesh)(c, 1)
+    Assert.Equal(1.5, Area(above.Single()), 9)
+    Assert.Equal(0.5, Area(below.Single()), 9)
+    Assert.Equal(0.5, above(0).GetBoundingBox(True).Min.X, 9)
+  End Sub
+
+  <Fact>
+  Public Sub FlipAndUnify()
+    Dim m = Grid(2, 1)
+    m.Faces(1) = New MeshFace(1, 4, 5, 2)
+    Dim host As New Host()
+    Dim u = host.Place(Of MeshComponents.GH_MeshUnify)()
+    host.Feed(u, 0, m)
+    Dim f = host.Place(Of MeshComponents.GH_MeshFlip)()
+    host.Feed(f, 0, Grid(2, 1))
+    host.Solve()
+    Dim ru = Host.Output(Of Mesh)(u, 0)(0)
+    Assert.Equal(1, Host.Output(Of Integer)(u, 1)(0))
+    Assert.Equal(New MeshFace(1, 2, 5, 4), ru.Faces(1))
+    Dim rf = Host.Output(Of Mesh)(f, 0)(0)
+    Assert.Equal(New MeshFace(0, 3, 4, 1), rf.Faces(0))
+    Assert.Equal(-1.0F, rf.Normals(0).Z)
+  End Sub
+End Class
