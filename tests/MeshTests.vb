@@ -331,4 +331,63 @@ Public Class MeshTests
     Assert.Equal(New MeshFace(0, 3, 4, 1), rf.Faces(0))
     Assert.Equal(-1.0F, rf.Normals(0).Z)
   End Sub
+
+  ''' <summary>A unit square at height 1 over the origin, facing down.</summary>
+  Private Shared Function Roof() As Mesh
+    Dim p As New Plane(New Point3d(0, 0, 1), -Vector3d.ZAxis)
+    Return Mesh.CreateFromPlane(p, New Interval(-0.5, 0.5), New Interval(-0.5, 0.5), 1, 1)
+  End Function
+
+  <Fact>
+  Public Sub ExposureSumsUnblockedRays()
+    Dim host As New Host()
+    Dim c = host.Place(Of ShadingComponents.Component_Exposure)()
+    host.Feed(c, 0, Grid(1, 1))
+    host.Feed(c, 1, Roof())
+    host.Feed(c, 2, New Vector3d(0, 0, -1), New Vector3d(-1, 0, -1))
+    host.Feed(c, 3, 2.0, 1.0)
+    host.Feed(c, 4, True)
+    host.Solve()
+    ' The roof shades vertex 0 from the vertical ray only; the slanted ray counts cos 45 degrees.
+    Dim e = Host.Output(Of Double)(c, 0)
+    Dim h As Double = Math.Sqrt(0.5)
+    Assert.Equal(h, e(0), 6)
+    Assert.Equal(2 + h, e(3), 6)
+    Assert.Equal(New Interval(h, 2 + h).T1, Host.Output(Of Interval)(c, 1)(0).T1, 6)
+  End Sub
+
+  <Fact>
+  Public Sub OcclusionCountsBlockedRays()
+    Dim host As New Host()
+    Dim c = host.Place(Of ShadingComponents.Component_Occlusion)()
+    host.Feed(c, 0, New Point3d(0, 0, 0), New Point3d(5, 0, 0))
+    host.Feed(c, 1, Roof())
+    host.Feed(c, 2, New Vector3d(0, 0, -1), New Vector3d(0, 0, 1))
+    host.Solve()
+    Assert.Equal({1, 0}, Host.Output(Of Integer)(c, 0))
+    Assert.Equal({True, False, False, False}, Host.Output(Of Boolean)(c, 1))
+  End Sub
+
+  <Fact>
+  Public Sub RayHitsCubeTop()
+    Dim host As New Host()
+    Dim c = host.Place(Of SolidComponents.Component_MeshRayIntersect)()
+    host.Feed(c, 0, Cube(2))
+    host.Feed(c, 1, New Point3d(1, 0.5, 5), New Point3d(5, 5, 5))
+    host.Feed(c, 2, New Vector3d(0, 0, -3))
+    host.Solve()
+    ' The second ray misses: both outputs get a null item.
+    Dim x = Host.Output(c, 0)
+    Near(New Point3d(1, 0.5, 2), DirectCast(x(0), Point3d))
+    Assert.Null(x(1))
+    Assert.Equal(New Object() {True, Nothing}, Host.Output(c, 1).ToArray())
+
+    Dim host2 As New Host()
+    Dim c2 = host2.Place(Of SolidComponents.Component_MeshRayIntersect)()
+    host2.Feed(c2, 0, Cube(2))
+    host2.Feed(c2, 1, New Point3d(1, 1, 5))
+    host2.Feed(c2, 2, Vector3d.Zero)
+    host2.Solve()
+    Assert.Equal({"Direction cannot be a zero-length vector"}, c2.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
 End Class
