@@ -6,5 +6,6 @@ Namespace SurfaceComponents
 Public Enum LoftEnds
   Start
   Finish
+  NoEnds
 End Enum
 End Namespace

@@ -21,5 +21,10 @@ Namespace Rhino.Geometry
 
   Public Enum LoftType
     Normal = 0
+    Loose = 1
+    Tight = 2
+    Straight = 3
+    Developable = 4
+    Uniform = 5
   End Enum
 End Namespace
