@@ -36,7 +36,7 @@ Public Class LoftOptionsDialog
          }
 
         ' uiValue must be assigned before this line, because the layout reads it through UI.
-        Content = New Eto.Forms.StackLayout(New Eto.Forms.StackLayoutItem() {UI, buttonLayout}) With {
+        Content = New Eto.Forms.StackLayout(New Eto.Forms.StackLayoutItem() {New Eto.Forms.NativeControlHost(UI), buttonLayout}) With {
             .Padding = 5,
             .HorizontalContentAlignment = Eto.Forms.HorizontalAlignment.Stretch
          }

@@ -3,7 +3,7 @@ Imports System.Drawing
 Imports System.Windows.Forms
 
 Namespace Grasshopper.GUI
-  ''' <summary>A Windows Forms control hosted in a menu; its key presses go to the handler.</summary>
+  ''' <summary>A Windows Forms control hosted in a menu; key presses in it go to the handler.</summary>
   Public Class GH_MenuCustomControl
     Public Delegate Sub KeyDownEventHandler(sender As GH_MenuCustomControl, e As KeyEventArgs)
 
@@ -14,9 +14,29 @@ Namespace Grasshopper.GUI
       _control = control
       If fill Then control.Width = width
       control.Enabled = enabled
-      _host = New ToolStripControlHost(control) With {.AutoSize = Not fill}
-      If keydown IsNot Nothing Then AddHandler control.KeyDown, Sub(sender As Object, e As KeyEventArgs) keydown(Me, e)
+      _host = New ControlItem(control)
+      If keydown IsNot Nothing Then HookKeys(control, keydown)
       menu.Items.Add(_host)
+      AddHandler control.SizeChanged, Sub(sender As Object, e As EventArgs) menu.PerformLayout()
+    End Sub
+
+    ''' <summary>A menu item as big as its control.</summary>
+    Private Class ControlItem
+      Inherits ToolStripControlHost
+      Public Sub New(control As Control)
+        MyBase.New(control)
+      End Sub
+      Public Overrides Function GetPreferredSize(constrainingSize As Size) As Size
+        Return Control.Size + Padding.Size
+      End Function
+    End Class
+
+    ''' <summary>A key pressed in the control or any control inside it goes to the handler.</summary>
+    Private Sub HookKeys(target As Control, keydown As KeyDownEventHandler)
+      AddHandler target.KeyDown, Sub(sender As Object, e As KeyEventArgs) keydown(Me, e)
+      For Each child As Control In target.Controls
+        HookKeys(child, keydown)
+      Next
     End Sub
 
     Public ReadOnly Property Control As Control
