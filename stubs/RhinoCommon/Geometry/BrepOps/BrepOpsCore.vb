@@ -1,0 +1,283 @@
+' Stand-in for RhinoCommon (host of Surface Components): the Brep side of intersections and booleans: tessellated faces with their UV, and Breps of planar faces built from CSG polygons.
+Namespace Rhino.Geometry
+  Friend NotInheritable Class BrepOpsCore
+    Private Sub New()
+    End Sub
+
+    ''' <summary>UV divisions of curved faces for sections and curve hits, and for triangle-triangle work and booleans.</summary>
+    Friend Const FineDivisions As Integer = 48
+    Friend Const CoarseDivisions As Integer = 24
+
+    Friend NotInheritable Class TessTri
+      Public P As Point3d()
+      Public UV As Point2d()
+      Public Face As BrepFace
+    End Class
+
+    Friend Shared Function Tessellate(brep As Brep, divisions As Integer) As List(Of TessTri)
+      Dim r As New List(Of TessTri)
+      For Each f As BrepFace In brep.Faces
+        Dim t As FaceTessellation = BrepTessellation.FaceTriangles(f, divisions)
+        For Each ids As Integer() In t.Triangles
+          r.Add(New TessTri With {.P = {t.Points(ids(0)), t.Points(ids(1)), t.Points(ids(2))}, .UV = {t.UV(ids(0)), t.UV(ids(1)), t.UV(ids(2))}, .Face = f})
+        Next
+      Next
+      Return r
+    End Function
+
+    Friend Shared Function Polygons(brep As Brep, divisions As Integer) As List(Of Point3d())
+      Dim r As New List(Of Point3d())
+      For Each t As TessTri In Tessellate(brep, divisions)
+        r.Add(t.P)
+      Next
+      Return r
+    End Function
+
+    Friend Shared Function Polygons(breps As IEnumerable(Of Brep), divisions As Integer) As List(Of Point3d())
+      Dim r As New List(Of Point3d())
+      For Each b As Brep In breps
+        If b IsNot Nothing Then r.AddRange(Polygons(b, divisions))
+      Next
+      Return r
+    End Function
+
+    ''' <summary>One Brep per connected piece of the polygons.</summary>
+    Friend Shared Function Pieces(polys As List(Of Point3d()), tolerance As Double) As List(Of Brep)
+      Dim r As New List(Of Brep)
+      For Each g As List(Of Point3d()) In BspCsg.Components(polys, tolerance)
+        Dim b As Brep = FromPolygons(g)
+        If b IsNot Nothing AndAlso b.Faces.Count > 0 Then r.Add(b)
+      Next
+      Return r
+    End Function
+
+    ''' <summary>
+    ''' A Brep of planar faces from planar polygons wound outward: vertices are merged, T-junctions mended, coplanar
+    ''' neighbours merged into one face (outer loop and holes), and edges shared by the two faces they border.
+    ''' </summary>
+    Friend Shared Function FromPolygons(polys As List(Of Point3d())) As Brep
+      ' Merge vertices.
+      Dim scale As Double = 1.0
+      For Each p As Point3d() In polys
+        For Each q As Point3d In p
+          scale = Math.Max(scale, Math.Max(Math.Abs(q.X), Math.Max(Math.Abs(q.Y), Math.Abs(q.Z))))
+        Next
+      Next
+      Dim tol As Double = 0.000001 * scale
+      Dim verts As New List(Of Point3d)
+      Dim cells As New Dictionary(Of String, List(Of Integer))
+      Dim vid As Func(Of Point3d, Integer) =
+        Function(p As Point3d)
+          Dim cx As Long = CLng(Math.Floor(p.X / tol)), cy As Long = CLng(Math.Floor(p.Y / tol)), cz As Long = CLng(Math.Floor(p.Z / tol))
+          For dx As Integer = -1 To 1
+            For dy As Integer = -1 To 1
+              For dz As Integer = -1 To 1
+                Dim l As List(Of Integer) = Nothing
+                If cells.TryGetValue((cx + dx) & "," & (cy + dy) & "," & (cz + dz), l) Then
+                  For Each j As Integer In l
+                    If verts(j).DistanceTo(p) <= tol Then Return j
+                  Next
+                End If
+              Next
+            Next
+          Next
+          verts.Add(p)
+          Dim k As String = cx & "," & cy & "," & cz
+          If Not cells.ContainsKey(k) Then cells(k) = New List(Of Integer)
+          cells(k).Add(verts.Count - 1)
+          Return verts.Count - 1
+        End Function
+      Dim loops As New List(Of List(Of Integer))
+      Dim normals As New List(Of Vector3d)
+      For Each p As Point3d() In polys
+        Dim l As New List(Of Integer)
+        For Each q As Point3d In p
+          Dim i As Integer = vid(q)
+          If l.Count = 0 OrElse l(l.Count - 1) <> i Then l.Add(i)
+        Next
+        While l.Count > 1 AndAlso l(0) = l(l.Count - 1)
+          l.RemoveAt(l.Count - 1)
+        End While
+        If l.Count < 3 Then Continue For
+        Dim n As Vector3d = BrepCurveSampling.NewellNormal(p)
+        If n.Length <= tol * tol Then Continue For
+        n.Unitize()
+        loops.Add(l) : normals.Add(n)
+      Next
+      ' Mend T-junctions: put on each side every vertex lying inside it.
+      For li As Integer = 0 To loops.Count - 1
+        Dim l As List(Of Integer) = loops(li)
+        Dim mended As New List(Of Integer)
+        For k As Integer = 0 To l.Count - 1
+          Dim a As Point3d = verts(l(k)), b As Point3d = verts(l((k + 1) Mod l.Count))
+          mended.Add(l(k))
+          Dim d As Vector3d = b - a
+          Dim len2 As Double = d * d
+          Dim inner As New List(Of KeyValuePair(Of Double, Integer))
+          Dim lo As New Point3d(Math.Min(a.X, b.X) - tol, Math.Min(a.Y, b.Y) - tol, Math.Min(a.Z, b.Z) - tol)
+          Dim hi As New Point3d(Math.Max(a.X, b.X) + tol, Math.Max(a.Y, b.Y) + tol, Math.Max(a.Z, b.Z) + tol)
+          For vi As Integer = 0 To verts.Count - 1
+            Dim v As Point3d = verts(vi)
+            If v.X < lo.X OrElse v.X > hi.X OrElse v.Y < lo.Y OrElse v.Y > hi.Y OrElse v.Z < lo.Z OrElse v.Z > hi.Z Then Continue For
+            If vi = l(k) OrElse vi = l((k + 1) Mod l.Count) Then Continue For
+            Dim s As Double = ((v - a) * d) / len2
+            If s <= 0 OrElse s >= 1 Then Continue For
+            If (a + s * d).DistanceTo(v) <= tol Then inner.Add(New KeyValuePair(Of Double, Integer)(s, vi))
+          Next
+          inner.Sort(Function(x, y) x.Key.CompareTo(y.Key))
+          For Each kv In inner
+            mended.Add(kv.Value)
+          Next
+        Next
+        loops(li) = mended
+      Next
+      ' Group coplanar polygons joined by a shared side.
+      Dim parent(loops.Count - 1) As Integer
+      For i As Integer = 0 To loops.Count - 1 : parent(i) = i : Next
+      Dim find As Func(Of Integer, Integer) = Function(i)
+                                                 While parent(i) <> i
+                                                   parent(i) = parent(parent(i)) : i = parent(i)
+                                                 End While
+                                                 Return i
+                                               End Function
+      Dim sides As New Dictionary(Of Long, List(Of Integer))
+      For li As Integer = 0 To loops.Count - 1
+        Dim l As List(Of Integer) = loops(li)
+        For k As Integer = 0 To l.Count - 1
+          Dim key As Long = SideKey(l(k), l((k + 1) Mod l.Count))
+          If Not sides.ContainsKey(key) Then sides(key) = New List(Of Integer)
+          sides(key).Add(li)
+        Next
+      Next
+      For li As Integer = 0 To loops.Count - 1
+        Dim l As List(Of Integer) = loops(li)
+        Dim w As Double = normals(li) * New Vector3d(verts(l(0)))
+        For k As Integer = 0 To l.Count - 1
+          Dim others As List(Of Integer) = Nothing
+          If Not sides.TryGetValue(SideKey(l((k + 1) Mod l.Count), l(k)), others) Then Continue For
+          For Each o As Integer In others
+            If normals(o) * normals(li) > 1 - 0.000000001 AndAlso Math.Abs(normals(li) * New Vector3d(verts(loops(o)(0))) - w) <= tol Then
+              parent(find(o)) = find(li)
+            End If
+          Next
+        Next
+      Next
+      Dim groups As New Dictionary(Of Integer, List(Of Integer))
+      For li As Integer = 0 To loops.Count - 1
+        Dim r As Integer = find(li)
+        If Not groups.ContainsKey(r) Then groups(r) = New List(Of Integer)
+        groups(r).Add(li)
+      Next
+      ' One face per group: its boundary is the sides not cancelled by a reverse side in the group.
+      Dim brep As New Brep()
+      For Each g As List(Of Integer) In groups.Values
+        Dim count As New Dictionary(Of Long, Integer)
+        For Each li As Integer In g
+          Dim l As List(Of Integer) = loops(li)
+          For k As Integer = 0 To l.Count - 1
+            Dim key As Long = SideKey(l(k), l((k + 1) Mod l.Count))
+            count(key) = If(count.ContainsKey(key), count(key), 0) + 1
+          Next
+        Next
+        Dim nextOf As New Dictionary(Of Integer, List(Of Integer))
+        For Each li As Integer In g
+          Dim l As List(Of Integer) = loops(li)
+          For k As Integer = 0 To l.Count - 1
+            Dim a As Integer = l(k), b As Integer = l((k + 1) Mod l.Count)
+            Dim back As Integer = 0
+            If count.TryGetValue(SideKey(b, a), back) AndAlso back > 0 Then
+              count(SideKey(b, a)) = back - 1
+              count(SideKey(a, b)) -= 1
+              Continue For
+            End If
+            If count(SideKey(a, b)) <= 0 Then Continue For
+            If Not nextOf.ContainsKey(a) Then nextOf(a) = New List(Of Integer)
+            nextOf(a).Add(b)
+          Next
+        Next
+        Dim boundary As New List(Of List(Of Integer))
+        For Each start As Integer In nextOf.Keys.ToList()
+          While nextOf(start).Count > 0
+            Dim lp As New List(Of Integer) From {start}
+            Dim cur As Integer = start
+            Do
+              Dim lst As List(Of Integer) = Nothing
+              If Not nextOf.TryGetValue(cur, lst) OrElse lst.Count = 0 Then Exit Do
+              Dim nx As Integer = lst(0)
+              lst.RemoveAt(0)
+              If nx = start Then Exit Do
+              lp.Add(nx)
+              cur = nx
+            Loop
+            If lp.Count >= 3 Then boundary.Add(lp)
+          End While
+        Next
+        If boundary.Count = 0 Then Continue For
+        AddPlanarFace(brep, boundary, normals(g(0)), verts)
+      Next
+      ' Share edges between the two faces whose sides run between the same two vertices.
+      Dim firstEdge As New Dictionary(Of Long, BrepEdge)
+      Dim removed As New HashSet(Of BrepEdge)
+      For Each e As BrepEdge In brep.Edges
+        Dim key As Long = SideKey(Math.Min(vid(e.PointAtStart), vid(e.PointAtEnd)), Math.Max(vid(e.PointAtStart), vid(e.PointAtEnd)))
+        Dim a As BrepEdge = Nothing
+        If firstEdge.TryGetValue(key, a) AndAlso a.TrimList.Count = 1 Then
+          Dim sameDir As Boolean = a.PointAtStart.DistanceTo(e.PointAtStart) < a.PointAtStart.DistanceTo(e.PointAtEnd)
+          For Each t As BrepTrim In e.TrimList
+            t.m_edge = a
+            If Not sameDir Then t.IsReversed = Not t.IsReversed
+            a.TrimList.Add(t)
+          Next
+          removed.Add(e)
+        Else
+          firstEdge(key) = e
+        End If
+      Next
+      brep.Edges.Items.RemoveAll(Function(e) removed.Contains(e))
+      brep.RebuildVertices(Math.Max(tol, 0.0000001))
+      Return brep
+    End Function
+
+    Private Shared Function SideKey(a As Integer, b As Integer) As Long
+      Return CLng(a) * 1000000000L + b
+    End Function
+
+    Private Shared Sub AddPlanarFace(brep As Brep, boundary As List(Of List(Of Integer)), n As Vector3d, verts As List(Of Point3d))
+      Dim o As Point3d = verts(boundary(0)(0))
+      Dim x As Vector3d = If(Math.Abs(n.X) < 0.9, Vector3d.CrossProduct(n, Vector3d.XAxis), Vector3d.CrossProduct(n, Vector3d.YAxis))
+      x.Unitize()
+      Dim y As Vector3d = Vector3d.CrossProduct(n, x)
+      Dim umin As Double = Double.MaxValue, vmin As Double = Double.MaxValue, umax As Double = Double.MinValue, vmax As Double = Double.MinValue
+      For Each lp As List(Of Integer) In boundary
+        For Each i As Integer In lp
+          Dim d As Vector3d = verts(i) - o
+          umin = Math.Min(umin, d * x) : umax = Math.Max(umax, d * x)
+          vmin = Math.Min(vmin, d * y) : vmax = Math.Max(vmax, d * y)
+        Next
+      Next
+      If umax - umin <= 0 OrElse vmax - vmin <= 0 Then Return
+      Dim c As Point3d = o + umin * x + vmin * y
+      Dim srf As New BrepPlaneSurface(c, c + (umax - umin) * x, c + (vmax - vmin) * y)
+      ' The outer loop is the one of largest area; it runs counter-clockwise about n.
+      Dim uvLoops As New List(Of List(Of Point2d))
+      For Each lp As List(Of Integer) In boundary
+        Dim uv As New List(Of Point2d)
+        For Each i As Integer In lp
+          Dim d As Vector3d = verts(i) - c
+          uv.Add(New Point2d(d * x, d * y))
+        Next
+        uvLoops.Add(uv)
+      Next
+      uvLoops.Sort(Function(a, b) Math.Abs(BrepTessellation.SignedArea(b)).CompareTo(Math.Abs(BrepTessellation.SignedArea(a))))
+      Dim specs As New List(Of List(Of Brep.TrimSpec))
+      For Each uv As List(Of Point2d) In uvLoops
+        Dim lp As New List(Of Brep.TrimSpec)
+        For k As Integer = 0 To uv.Count - 1
+          lp.Add(New Brep.TrimSpec(New List(Of Point2d) From {uv(k), uv((k + 1) Mod uv.Count)}))
+        Next
+        specs.Add(lp)
+      Next
+      brep.AddFace(srf, specs)
+    End Sub
+  End Class
+End Namespace
