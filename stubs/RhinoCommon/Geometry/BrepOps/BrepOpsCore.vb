@@ -65,26 +65,13 @@ Namespace Rhino.Geometry
       Next
       Dim tol As Double = 0.000001 * scale
       Dim verts As New List(Of Point3d)
-      Dim cells As New Dictionary(Of String, List(Of Integer))
+      Dim grid As New PointGrid(tol)
       Dim vid As Func(Of Point3d, Integer) =
         Function(p As Point3d)
-          Dim cx As Long = CLng(Math.Floor(p.X / tol)), cy As Long = CLng(Math.Floor(p.Y / tol)), cz As Long = CLng(Math.Floor(p.Z / tol))
-          For dx As Integer = -1 To 1
-            For dy As Integer = -1 To 1
-              For dz As Integer = -1 To 1
-                Dim l As List(Of Integer) = Nothing
-                If cells.TryGetValue((cx + dx) & "," & (cy + dy) & "," & (cz + dz), l) Then
-                  For Each j As Integer In l
-                    If verts(j).DistanceTo(p) <= tol Then Return j
-                  Next
-                End If
-              Next
-            Next
-          Next
+          Dim j As Integer = grid.Find(p, verts)
+          If j >= 0 Then Return j
           verts.Add(p)
-          Dim k As String = cx & "," & cy & "," & cz
-          If Not cells.ContainsKey(k) Then cells(k) = New List(Of Integer)
-          cells(k).Add(verts.Count - 1)
+          grid.Add(p, verts.Count - 1)
           Return verts.Count - 1
         End Function
       Dim loops As New List(Of List(Of Integer))
@@ -104,7 +91,10 @@ Namespace Rhino.Geometry
         n.Unitize()
         loops.Add(l) : normals.Add(n)
       Next
-      ' Mend T-junctions: put on each side every vertex lying inside it.
+      ' Mend T-junctions: put on each side every vertex lying inside it (vertices found by x through a sorted index).
+      Dim order As Integer() = Enumerable.Range(0, verts.Count).ToArray()
+      Dim xs As Double() = verts.Select(Function(v) v.X).ToArray()
+      Array.Sort(xs, order)
       For li As Integer = 0 To loops.Count - 1
         Dim l As List(Of Integer) = loops(li)
         Dim mended As New List(Of Integer)
@@ -116,9 +106,16 @@ Namespace Rhino.Geometry
           Dim inner As New List(Of KeyValuePair(Of Double, Integer))
           Dim lo As New Point3d(Math.Min(a.X, b.X) - tol, Math.Min(a.Y, b.Y) - tol, Math.Min(a.Z, b.Z) - tol)
           Dim hi As New Point3d(Math.Max(a.X, b.X) + tol, Math.Max(a.Y, b.Y) + tol, Math.Max(a.Z, b.Z) + tol)
-          For vi As Integer = 0 To verts.Count - 1
+          Dim first As Integer = Array.BinarySearch(xs, lo.X)
+          If first < 0 Then first = Not first
+          While first > 0 AndAlso xs(first - 1) >= lo.X
+            first -= 1
+          End While
+          For oi As Integer = first To xs.Length - 1
+            If xs(oi) > hi.X Then Exit For
+            Dim vi As Integer = order(oi)
             Dim v As Point3d = verts(vi)
-            If v.X < lo.X OrElse v.X > hi.X OrElse v.Y < lo.Y OrElse v.Y > hi.Y OrElse v.Z < lo.Z OrElse v.Z > hi.Z Then Continue For
+            If v.Y < lo.Y OrElse v.Y > hi.Y OrElse v.Z < lo.Z OrElse v.Z > hi.Z Then Continue For
             If vi = l(k) OrElse vi = l((k + 1) Mod l.Count) Then Continue For
             Dim s As Double = ((v - a) * d) / len2
             If s <= 0 OrElse s >= 1 Then Continue For
@@ -234,9 +231,57 @@ Namespace Rhino.Geometry
         End If
       Next
       brep.Edges.Items.RemoveAll(Function(e) removed.Contains(e))
-      brep.RebuildVertices(Math.Max(tol, 0.0000001))
+      ' Vertices at the merged points the edges end on.
+      Dim vertexOf As New Dictionary(Of Integer, BrepVertex)
+      For Each e As BrepEdge In brep.Edges
+        For Each atStart As Boolean In {True, False}
+          Dim i As Integer = vid(If(atStart, e.PointAtStart, e.PointAtEnd))
+          Dim v As BrepVertex = Nothing
+          If Not vertexOf.TryGetValue(i, v) Then
+            v = New BrepVertex(brep, verts(i))
+            brep.Vertices.Items.Add(v)
+            vertexOf(i) = v
+          End If
+          If atStart Then e.StartVertex = v Else e.EndVertex = v
+          If Not v.EdgeList.Contains(e) Then v.EdgeList.Add(e)
+        Next
+      Next
       Return brep
     End Function
+
+    ''' <summary>Points hashed in cells of the tolerance, so a point within tolerance of one already added is found.</summary>
+    Friend NotInheritable Class PointGrid
+      Private ReadOnly m_tol As Double
+      Private ReadOnly m_cells As New Dictionary(Of Long, List(Of Integer))
+      Public Sub New(tolerance As Double)
+        m_tol = Math.Max(tolerance, 1.0E-12)
+      End Sub
+      Private Function Key(cx As Long, cy As Long, cz As Long) As Long
+        Return (cx * 73856093L) Xor (cy * 19349663L) Xor (cz * 83492791L)
+      End Function
+      Public Function Find(p As Point3d, pts As List(Of Point3d)) As Integer
+        Dim cx As Long = CLng(Math.Floor(p.X / m_tol)), cy As Long = CLng(Math.Floor(p.Y / m_tol)), cz As Long = CLng(Math.Floor(p.Z / m_tol))
+        For dx As Long = -1 To 1
+          For dy As Long = -1 To 1
+            For dz As Long = -1 To 1
+              Dim l As List(Of Integer) = Nothing
+              If m_cells.TryGetValue(Key(cx + dx, cy + dy, cz + dz), l) Then
+                For Each j As Integer In l
+                  If pts(j).DistanceTo(p) <= m_tol Then Return j
+                Next
+              End If
+            Next
+          Next
+        Next
+        Return -1
+      End Function
+      Public Sub Add(p As Point3d, index As Integer)
+        Dim k As Long = Key(CLng(Math.Floor(p.X / m_tol)), CLng(Math.Floor(p.Y / m_tol)), CLng(Math.Floor(p.Z / m_tol)))
+        Dim l As List(Of Integer) = Nothing
+        If Not m_cells.TryGetValue(k, l) Then l = New List(Of Integer) : m_cells(k) = l
+        l.Add(index)
+      End Sub
+    End Class
 
     Private Shared Function SideKey(a As Integer, b As Integer) As Long
       Return CLng(a) * 1000000000L + b

@@ -92,7 +92,7 @@ Namespace Rhino.Geometry
                                                  End While
                                                  Return i
                                                End Function
-      Dim cells As New Dictionary(Of String, List(Of Integer))
+      Dim cells As New Dictionary(Of Long, List(Of Integer))
       Dim tol As Double = Math.Max(tolerance, 1.0E-9)
       For i As Integer = 0 To polys.Count - 1
         For Each p As Point3d In polys(i)
@@ -101,7 +101,7 @@ Namespace Rhino.Geometry
             For dy As Integer = -1 To 1
               For dz As Integer = -1 To 1
                 Dim lst As List(Of Integer) = Nothing
-                If cells.TryGetValue((cx + dx) & "," & (cy + dy) & "," & (cz + dz), lst) Then
+                If cells.TryGetValue(CellKey(cx + dx, cy + dy, cz + dz), lst) Then
                   For Each j As Integer In lst
                     parent(find(i)) = find(j)
                   Next
@@ -109,7 +109,7 @@ Namespace Rhino.Geometry
               Next
             Next
           Next
-          Dim key As String = cx & "," & cy & "," & cz
+          Dim key As Long = CellKey(cx, cy, cz)
           Dim own As List(Of Integer) = Nothing
           If Not cells.TryGetValue(key, own) Then own = New List(Of Integer) : cells(key) = own
           If own.Count = 0 OrElse own(own.Count - 1) <> i Then own.Add(i)
@@ -124,6 +124,10 @@ Namespace Rhino.Geometry
         g.Add(polys(i))
       Next
       Return result
+    End Function
+
+    Private Shared Function CellKey(cx As Long, cy As Long, cz As Long) As Long
+      Return (cx * 73856093L) Xor (cy * 19349663L) Xor (cz * 83492791L)
     End Function
 
     ''' <summary>Signed volume enclosed by closed polygons (divergence theorem).</summary>

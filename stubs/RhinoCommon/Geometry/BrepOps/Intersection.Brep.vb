@@ -37,7 +37,7 @@ Namespace Rhino.Geometry.Intersect
       If brepA Is Nothing OrElse brepB Is Nothing Then Return False
       Dim tol As Double = Math.Max(tolerance, RhinoMath.ZeroTolerance)
       Dim segs As New List(Of Line), touches As New List(Of Point3d)
-      TriangleOps.TriTri(BrepOpsCore.Polygons(brepA, BrepOpsCore.CoarseDivisions), BrepOpsCore.Polygons(brepB, BrepOpsCore.CoarseDivisions), 0.000000001, segs, touches)
+      TriangleOps.TriTri(BrepOpsCore.Polygons(brepA, BrepOpsCore.FineDivisions), BrepOpsCore.Polygons(brepB, BrepOpsCore.FineDivisions), 0.000000001, segs, touches)
       Dim chains As List(Of List(Of Point3d)) = TriangleOps.Chain(segs, 0.5 * tol)
       intersectionCurves = ToCurves(chains)
       intersectionPoints = TriangleOps.Distinct(touches, tol, chains)

@@ -61,15 +61,50 @@ Namespace Rhino.Geometry
     ''' <summary>Segments where triangles of A cross triangles of B. Coplanar pairs are skipped.</summary>
     Friend Shared Sub TriTri(a As IList(Of Point3d()), b As IList(Of Point3d()), eps As Double, segments As List(Of Line), touches As List(Of Point3d))
       Dim boxesB As New List(Of BoundingBox)
+      Dim all As BoundingBox = BoundingBox.Empty
       For Each tb As Point3d() In b
-        Dim bb As New BoundingBox(tb) : bb.Inflate(eps) : boxesB.Add(bb)
+        Dim bb As New BoundingBox(tb) : bb.Inflate(eps) : boxesB.Add(bb) : all.Union(bb)
       Next
+      If b.Count = 0 Then Return
+      ' Triangles of B binned in a grid of about one triangle per cell.
+      Dim n As Integer = Math.Max(1, CInt(Math.Ceiling(Math.Pow(b.Count, 1 / 3.0))))
+      Dim size As Vector3d = all.Max - all.Min
+      Dim cell As Func(Of Double, Double, Double, Integer) = Function(v, lo, len) If(len <= 1.0E-12, 0, CInt(Math.Max(0.0, Math.Min(n - 1.0, Math.Floor((v - lo) / len * n)))))
+      Dim bins As New Dictionary(Of Integer, List(Of Integer))
+      For k As Integer = 0 To b.Count - 1
+        Dim bb As BoundingBox = boxesB(k)
+        For ix As Integer = cell(bb.Min.X, all.Min.X, size.X) To cell(bb.Max.X, all.Min.X, size.X)
+          For iy As Integer = cell(bb.Min.Y, all.Min.Y, size.Y) To cell(bb.Max.Y, all.Min.Y, size.Y)
+            For iz As Integer = cell(bb.Min.Z, all.Min.Z, size.Z) To cell(bb.Max.Z, all.Min.Z, size.Z)
+              Dim key As Integer = (ix * n + iy) * n + iz
+              If Not bins.ContainsKey(key) Then bins(key) = New List(Of Integer)
+              bins(key).Add(k)
+            Next
+          Next
+        Next
+      Next
+      Dim stamp(b.Count - 1) As Integer
+      Dim round As Integer = 0
       For Each ta As Point3d() In a
         Dim ba As New BoundingBox(ta)
         ba.Inflate(eps)
+        If ba.Min.X > all.Max.X OrElse ba.Max.X < all.Min.X OrElse ba.Min.Y > all.Max.Y OrElse ba.Max.Y < all.Min.Y OrElse ba.Min.Z > all.Max.Z OrElse ba.Max.Z < all.Min.Z Then Continue For
         Dim na As Vector3d = Normal(ta)
         Dim wa As Double = na * New Vector3d(ta(0))
-        For k As Integer = 0 To b.Count - 1
+        round += 1
+        Dim candidates As New List(Of Integer)
+        For ix As Integer = cell(ba.Min.X, all.Min.X, size.X) To cell(ba.Max.X, all.Min.X, size.X)
+          For iy As Integer = cell(ba.Min.Y, all.Min.Y, size.Y) To cell(ba.Max.Y, all.Min.Y, size.Y)
+            For iz As Integer = cell(ba.Min.Z, all.Min.Z, size.Z) To cell(ba.Max.Z, all.Min.Z, size.Z)
+              Dim l As List(Of Integer) = Nothing
+              If Not bins.TryGetValue((ix * n + iy) * n + iz, l) Then Continue For
+              For Each k As Integer In l
+                If stamp(k) <> round Then stamp(k) = round : candidates.Add(k)
+              Next
+            Next
+          Next
+        Next
+        For Each k As Integer In candidates
           Dim bb As BoundingBox = boxesB(k)
           If bb.Min.X > ba.Max.X OrElse bb.Max.X < ba.Min.X OrElse bb.Min.Y > ba.Max.Y OrElse bb.Max.Y < ba.Min.Y OrElse bb.Min.Z > ba.Max.Z OrElse bb.Max.Z < ba.Min.Z Then Continue For
           Dim tb As Point3d() = b(k)
@@ -147,27 +182,13 @@ Namespace Rhino.Geometry
     ''' <summary>Joins segments whose ends meet (within tolerance) into polylines; closed loops repeat their first point at the end.</summary>
     Friend Shared Function Chain(segments As IEnumerable(Of Line), tolerance As Double) As List(Of List(Of Point3d))
       Dim pts As New List(Of Point3d)
-      Dim cells As New Dictionary(Of String, List(Of Integer))
-      Dim tol As Double = Math.Max(tolerance, 1.0E-9)
+      Dim grid As New BrepOpsCore.PointGrid(Math.Max(tolerance, 1.0E-9))
       Dim index As Func(Of Point3d, Integer) =
         Function(p As Point3d)
-          Dim cx As Long = CLng(Math.Floor(p.X / tol)), cy As Long = CLng(Math.Floor(p.Y / tol)), cz As Long = CLng(Math.Floor(p.Z / tol))
-          For dx As Integer = -1 To 1
-            For dy As Integer = -1 To 1
-              For dz As Integer = -1 To 1
-                Dim lst As List(Of Integer) = Nothing
-                If cells.TryGetValue((cx + dx) & "," & (cy + dy) & "," & (cz + dz), lst) Then
-                  For Each j As Integer In lst
-                    If pts(j).DistanceTo(p) <= tol Then Return j
-                  Next
-                End If
-              Next
-            Next
-          Next
+          Dim j As Integer = grid.Find(p, pts)
+          If j >= 0 Then Return j
           pts.Add(p)
-          Dim key As String = cx & "," & cy & "," & cz
-          If Not cells.ContainsKey(key) Then cells(key) = New List(Of Integer)
-          cells(key).Add(pts.Count - 1)
+          grid.Add(p, pts.Count - 1)
           Return pts.Count - 1
         End Function
       Dim adj As New Dictionary(Of Integer, List(Of Integer))
