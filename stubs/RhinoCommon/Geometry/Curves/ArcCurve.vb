@@ -43,7 +43,7 @@ Namespace Rhino.Geometry
 
     Public ReadOnly Property IsCompleteCircle As Boolean
       Get
-        Return Math.Abs(m_angles.Length - 2 * Math.PI) < 1.0E-12
+        Return Math.Abs(Math.Abs(m_angles.Length) - 2 * Math.PI) < 1.0E-12
       End Get
     End Property
 

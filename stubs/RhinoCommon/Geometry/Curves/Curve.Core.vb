@@ -418,6 +418,14 @@ Namespace Rhino.Geometry
       Return False
     End Function
 
+    ''' <summary>The curve reversed in place, or its NURBS form reversed where it cannot reverse itself.</summary>
+    Private Shared Function Reversed(c As Curve) As Curve
+      If c.Reverse() Then Return c
+      Dim n As NurbsCurve = c.ToNurbsCurve()
+      n.Reverse()
+      Return n
+    End Function
+
     Public Shared Function ProjectToPlane(curve As Curve, plane As Plane) As Curve
       If curve Is Nothing Then Return Nothing
       Dim dup As Curve = curve.DuplicateCurve()
@@ -445,19 +453,19 @@ Namespace Rhino.Geometry
         Dim chain As New List(Of Curve) From {pool(0)}
         pool.RemoveAt(0)
         Dim grown As Boolean = True
-        While grown AndAlso Not (chain.Count > 1 AndAlso chain(chain.Count - 1).PointAtEnd.DistanceTo(chain(0).PointAtStart) <= tol)
+        While grown AndAlso Not (chain.Count = 1 AndAlso chain(0).IsClosed) AndAlso Not (chain.Count > 1 AndAlso chain(chain.Count - 1).PointAtEnd.DistanceTo(chain(0).PointAtStart) <= tol)
           grown = False
           For i As Integer = 0 To pool.Count - 1
             Dim c As Curve = pool(i)
             Dim e As Point3d = chain(chain.Count - 1).PointAtEnd, s As Point3d = chain(0).PointAtStart
             If c.PointAtStart.DistanceTo(e) <= tol Then
               chain.Add(c)
-            ElseIf Not preserveDirection AndAlso c.PointAtEnd.DistanceTo(e) <= tol AndAlso c.Reverse() Then
-              chain.Add(c)
+            ElseIf Not preserveDirection AndAlso c.PointAtEnd.DistanceTo(e) <= tol Then
+              chain.Add(Reversed(c))
             ElseIf c.PointAtEnd.DistanceTo(s) <= tol Then
               chain.Insert(0, c)
-            ElseIf Not preserveDirection AndAlso c.PointAtStart.DistanceTo(s) <= tol AndAlso c.Reverse() Then
-              chain.Insert(0, c)
+            ElseIf Not preserveDirection AndAlso c.PointAtStart.DistanceTo(s) <= tol Then
+              chain.Insert(0, Reversed(c))
             Else
               Continue For
             End If
@@ -473,6 +481,9 @@ Namespace Rhino.Geometry
           For Each c As Curve In chain
             pc.Append(c)
           Next
+          ' Ends that meet within the tolerance are closed with a short segment.
+          Dim gap As Double = pc.PointAtEnd.DistanceTo(pc.PointAtStart)
+          If gap > RhinoMath.ZeroTolerance AndAlso gap <= tol Then pc.Append(New Line(pc.PointAtEnd, pc.PointAtStart))
           result.Add(pc)
         End If
       End While

@@ -1,4 +1,4 @@
-' Stand-in for RhinoCommon (host of Surface Components): the curve base class. Every curve evaluates itself through Domain and PointAt.
+' Stand-in for RhinoCommon (host of Surface Components): the curve base class (every curve evaluates itself through Domain and PointAt) and Rhino.Collections.CurveList.
 Namespace Rhino.Geometry
   Partial Public MustInherit Class Curve
     Inherits GeometryBase
@@ -14,5 +14,6 @@ End Namespace
 
 Namespace Rhino.Collections
   Public Class CurveList
+    Inherits List(Of Rhino.Geometry.Curve)
   End Class
 End Namespace
