@@ -190,6 +190,54 @@ Namespace Rhino.Geometry
       Return True
     End Function
 
+    ''' <summary>Inserts t as a knot until it is a joint (multiplicity = degree), then starts the control points there; the old seam becomes a joint. The domain becomes [t, t + length].</summary>
+    Public Overrides Function ChangeClosedCurveSeam(t As Double) As Boolean
+      If Not IsClosed Then Return False
+      Dim d As Interval = Domain, p As Integer = m_degree
+      If t <= d.T0 OrElse t >= d.T1 Then Return True
+      Dim u As New List(Of Double) From {m_knots(0)}
+      u.AddRange(m_knots.Items) : u.Add(m_knots(m_knots.Count - 1))
+      Dim q As List(Of Double()) = m_points.Items.Select(Function(c) New Double() {c.Location.X * c.Weight, c.Location.Y * c.Weight, c.Location.Z * c.Weight, c.Weight}).ToList()
+      For Each x As Double In {d.T0, d.T1, t}
+        InsertKnot(u, q, x)
+      Next
+      Dim j0 As Integer = u.FindLastIndex(Function(x) x = d.T0) - p, j1 As Integer = u.IndexOf(d.T1) - 1, jt As Integer = u.IndexOf(t) - 1
+      Dim cps As List(Of Double()) = q.GetRange(jt, j1 - jt + 1).Concat(q.GetRange(j0 + 1, jt - j0)).ToList()
+      Dim len As Double = d.Length
+      Dim ks As New List(Of Double)
+      ks.AddRange(Enumerable.Repeat(t, p))
+      ks.AddRange(u.Where(Function(x) x > t AndAlso x < d.T1))
+      ks.AddRange(Enumerable.Repeat(d.T1, p))
+      ks.AddRange(u.Where(Function(x) x > d.T0 AndAlso x < t).Select(Function(x) x + len))
+      ks.AddRange(Enumerable.Repeat(t + len, p))
+      m_points.Items.Clear()
+      m_points.Items.AddRange(cps.Select(Function(h) New ControlPoint With {.Location = New Point3d(h(0) / h(3), h(1) / h(3), h(2) / h(3)), .Weight = h(3)}))
+      m_knots.Items.Clear()
+      m_knots.Items.AddRange(ks)
+      Return True
+    End Function
+
+    ''' <summary>Boehm insertion of t into the full knot vector u (homogeneous points q) until its multiplicity is at least the degree.</summary>
+    Private Sub InsertKnot(u As List(Of Double), q As List(Of Double()), t As Double)
+      Dim p As Integer = m_degree
+      While u.Where(Function(x) x = t).Count() < p
+        Dim k As Integer = Math.Min(u.FindLastIndex(Function(x) x <= t), q.Count - 1)
+        Dim nq As New List(Of Double())
+        For i As Integer = 0 To q.Count
+          If i <= k - p Then
+            nq.Add(q(i))
+          ElseIf i > k Then
+            nq.Add(q(i - 1))
+          Else
+            Dim a As Double = (t - u(i)) / (u(i + p) - u(i))
+            nq.Add(Enumerable.Range(0, 4).Select(Function(c) (1 - a) * q(i - 1)(c) + a * q(i)(c)).ToArray())
+          End If
+        Next
+        q.Clear() : q.AddRange(nq)
+        u.Insert(k + 1, t)
+      End While
+    End Sub
+
     Public Overrides Function Transform(xform As Transform) As Boolean
       For i As Integer = 0 To m_points.Count - 1
         Dim c As ControlPoint = m_points(i)
