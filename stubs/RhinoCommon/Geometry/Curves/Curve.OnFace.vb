@@ -1,0 +1,101 @@
+' Stand-in for RhinoCommon (host of Surface Components): curves on Brep faces: Curve.PullToBrepFace and BrepFace.Split by curves.
+' Curves go to the face's UV space by closest points at their samples (at least 128). Split cuts the face's trim region with Clipper2 along each curve widened to a sliver of 1e-7 of the UV box's size, so piece edges sit within that of the curve. The tolerances are accepted and ignored.
+Imports Clipper2Lib
+
+Namespace Rhino.Geometry
+  Partial Public MustInherit Class Curve
+    ''' <summary>Closest UV points on the face of at least 128 samples along the curve.</summary>
+    Friend Function PullToUV(face As Surface) As List(Of Point2d)
+      Dim ts As List(Of Double) = SampleParameters()
+      Dim k As Integer = Math.Max(1, CInt(Math.Ceiling(128 / Math.Max(1, ts.Count - 1))))
+      Dim uv As New List(Of Point2d)
+      For i As Integer = 0 To ts.Count - 1
+        For j As Integer = If(i = 0, k, 1) To k
+          Dim t As Double = If(i = 0, ts(0), ts(i - 1) + (ts(i) - ts(i - 1)) * j / k)
+          Dim u As Double, v As Double
+          face.ClosestPoint(PointAt(t), u, v)
+          uv.Add(New Point2d(u, v))
+        Next
+      Next
+      Return uv
+    End Function
+
+    ''' <summary>The curve pulled onto the face: the parts whose closest points fall inside the face's trims, traced on its surface.</summary>
+    Public Function PullToBrepFace(face As BrepFace, tolerance As Double) As Curve()
+      Dim uv As List(Of Point2d) = PullToUV(face)
+      Dim result As New List(Of Curve)
+      Dim run As New List(Of Point2d)
+      For i As Integer = 0 To uv.Count
+        If i < uv.Count AndAlso face.IsInsideTrims(uv(i)) Then
+          run.Add(uv(i))
+        Else
+          If run.Count > 1 Then result.Add(New BrepTraceCurve(face.UnderlyingSurface().DuplicateSurface(), run))
+          run = New List(Of Point2d)
+        End If
+      Next
+      Return result.ToArray()
+    End Function
+  End Class
+
+  Partial Public Class BrepFace
+    ''' <summary>Inside the outer loop's polygon and outside every inner one.</summary>
+    Friend Function IsInsideTrims(p As Point2d) As Boolean
+      For Each lp As BrepLoop In Loops
+        If BrepTessellation.Inside(lp.Polygon(), p) <> (lp.LoopType = BrepLoopType.Outer) Then Return False
+      Next
+      Return True
+    End Function
+
+    ''' <summary>A Brep of the pieces the curves cut the face into, each on the face's surface with its own trims; Nothing when no curve reaches the face.</summary>
+    Public Function Split(curves As IEnumerable(Of Curve), tolerance As Double) As Brep
+      Dim u As Interval = Domain(0), v As Interval = Domain(1)
+      Dim size As Double = Math.Max(Math.Abs(u.Length), Math.Abs(v.Length))
+      ' Clipper works on the UV box scaled to unit size.
+      Dim toUnit As Func(Of Point2d, PointD) = Function(p) New PointD((p.X - u.Min) / size, (p.Y - v.Min) / size)
+      Dim region As New PathsD()
+      For Each lp As BrepLoop In Loops
+        region.Add(New PathD(lp.Polygon().Select(toUnit)))
+      Next
+      Dim cuts As New PathsD()
+      For Each c As Curve In curves
+        If c Is Nothing Then Continue For
+        Dim path As New PathD(c.PullToUV(Me).Select(toUnit))
+        If c.IsClosed Then
+          path.RemoveAt(path.Count - 1)
+        ElseIf path.Count > 1 Then
+          ' Open ends are carried 1e-4 further, so a curve ending on the trim still cuts through it.
+          path.Insert(0, Extend(path(1), path(0)))
+          path.Add(Extend(path(path.Count - 2), path(path.Count - 1)))
+        End If
+        cuts.AddRange(Clipper.InflatePaths(New PathsD From {path}, 5.0E-08, JoinType.Miter, If(c.IsClosed, EndType.Joined, EndType.Butt), 2.0, 8))
+      Next
+      If cuts.Count = 0 Then Return Nothing
+      Dim pieces As PathsD = Clipper.Difference(region, cuts, FillRule.EvenOdd, 8)
+      Dim outers As List(Of PathD) = pieces.Where(Function(p) Clipper.Area(p) > 1.0E-09).ToList()
+      If outers.Count = 0 Then Return Nothing
+      Dim groups As List(Of List(Of PathD)) = outers.Select(Function(o) New List(Of PathD) From {o}).ToList()
+      For Each hole As PathD In pieces.Where(Function(p) Clipper.Area(p) < -1.0E-09)
+        Dim h As PathD = hole
+        Dim owner As List(Of PathD) = groups.Where(Function(l) Clipper.PointInPolygon(h(0), l(0)) <> PointInPolygonResult.IsOutside).OrderBy(Function(l) Clipper.Area(l(0))).FirstOrDefault()
+        If owner IsNot Nothing Then owner.Add(h)
+      Next
+      Dim result As New Brep()
+      For Each piece As List(Of PathD) In groups
+        Dim specs As New List(Of List(Of Brep.TrimSpec))
+        For Each path As PathD In piece
+          Dim pts As List(Of Point2d) = path.Select(Function(p) New Point2d(u.Min + p.x * size, v.Min + p.y * size)).ToList()
+          pts.Add(pts(0))
+          specs.Add(New List(Of Brep.TrimSpec) From {New Brep.TrimSpec(pts)})
+        Next
+        result.AddFace(UnderlyingSurface().DuplicateSurface(), specs, OrientationIsReversed)
+      Next
+      Return result
+    End Function
+
+    Private Shared Function Extend(a As PointD, b As PointD) As PointD
+      Dim dx As Double = b.x - a.x, dy As Double = b.y - a.y, l As Double = Math.Sqrt(dx * dx + dy * dy)
+      If l = 0 Then Return b
+      Return New PointD(b.x + 0.0001 * dx / l, b.y + 0.0001 * dy / l)
+    End Function
+  End Class
+End Namespace
