@@ -76,39 +76,69 @@ Namespace Rhino.Geometry
 
     ''' <summary>
     ''' The surface through rows of points: rows(j)(i) at u = uDomain at s(i) and v = vParams(j); cubic in u
-    ''' between the break indices (C0 there), degree degV in v.
+    ''' (C0 at the u break indices), degree degV in v (C0 at the v break indices).
     ''' </summary>
-    Function ThroughRows(rows As IList(Of Point3d()), s As Double(), breaks As List(Of Integer), uDomain As Interval, vParams As Double(), degV As Integer) As NurbsSurface
-      Dim nu As Integer = s.Length, nv As Integer = rows.Count
+    Function ThroughRows(rows As IList(Of Point3d()), s As Double(), breaks As List(Of Integer), uDomain As Interval, vParams As Double(), degV As Integer, Optional vBreaks As List(Of Integer) = Nothing) As NurbsSurface
       Dim u As Double() = s.Select(Function(x) uDomain.ParameterAt(x)).ToArray()
-      Dim cuts As New List(Of Integer) From {0}
-      If breaks IsNot Nothing Then cuts.AddRange(breaks)
-      cuts.Add(nu - 1)
-      Dim knots As New List(Of Double), cvs As New List(Of Point3d()), ws As New List(Of Double())
-      Dim piece As NurbsSurface = Nothing
-      For k As Integer = 0 To cuts.Count - 2
-        Dim a As Integer = cuts(k), b As Integer = cuts(k + 1)
-        Dim g(b - a, nv - 1) As Point3d
-        For i As Integer = a To b
-          For j As Integer = 0 To nv - 1 : g(i - a, j) = rows(j)(i) : Next
+      Dim g As Point3d(,) = GridOf(rows)
+      Dim uCuts As List(Of Integer) = Cuts(breaks, u.Length), vCuts As List(Of Integer) = Cuts(vBreaks, vParams.Length)
+      Dim uPieces As New List(Of NurbsSurface)
+      For a As Integer = 0 To uCuts.Count - 2
+        Dim vPieces As New List(Of NurbsSurface)
+        For b As Integer = 0 To vCuts.Count - 2
+          Dim i0 As Integer = uCuts(a), i1 As Integer = uCuts(a + 1), j0 As Integer = vCuts(b), j1 As Integer = vCuts(b + 1)
+          Dim part(i1 - i0, j1 - j0) As Point3d
+          For i As Integer = i0 To i1
+            For j As Integer = j0 To j1 : part(i - i0, j - j0) = g(i, j) : Next
+          Next
+          vPieces.Add(NurbsSurface.Interpolate(part, u.Skip(i0).Take(i1 - i0 + 1).ToArray(), vParams.Skip(j0).Take(j1 - j0 + 1).ToArray(), 3, degV))
         Next
-        piece = NurbsSurface.Interpolate(g, u.Skip(a).Take(b - a + 1).ToArray(), vParams, 3, degV)
-        Dim p As Integer = piece.m_degree(0), ku As Double() = piece.m_knots(0)
-        If cuts.Count > 2 AndAlso p <> 3 Then Return NurbsSurface.Interpolate(GridOf(rows), u, vParams, 3, degV)
-        For i As Integer = If(k = 0, 0, p + 1) To ku.Length - 1 - If(k = cuts.Count - 2, 0, 1)
-          knots.Add(ku(i))
-        Next
-        For i As Integer = If(k = 0, 0, 1) To piece.m_cv.GetLength(0) - 1
-          Dim col(nv - 1) As Point3d
-          For j As Integer = 0 To nv - 1 : col(j) = piece.m_cv(i, j) : Next
-          cvs.Add(col)
+        uPieces.Add(Join(vPieces, 1))
+      Next
+      Dim res As NurbsSurface = Join(uPieces, 0)
+      Return If(res, NurbsSurface.Interpolate(g, u, vParams, 3, degV))
+    End Function
+
+    Private Function Cuts(breaks As List(Of Integer), n As Integer) As List(Of Integer)
+      Dim c As New List(Of Integer) From {0}
+      If breaks IsNot Nothing Then c.AddRange(breaks)
+      c.Add(n - 1)
+      Return c
+    End Function
+
+    ''' <summary>Clamped pieces end to end in one direction (C0 joins of multiplicity degree); Nothing when their degrees differ.</summary>
+    Function Join(pieces As List(Of NurbsSurface), d As Integer) As NurbsSurface
+      If pieces.Any(Function(x) x Is Nothing) Then Return Nothing
+      If pieces.Count = 1 Then Return pieces(0)
+      Dim p As Integer = pieces(0).m_degree(d)
+      If pieces.Any(Function(x) x.m_degree(d) <> p) Then Return Nothing
+      Dim knots As New List(Of Double), lines As New List(Of Point3d()), wl As New List(Of Double())
+      For k As Integer = 0 To pieces.Count - 1
+        Dim pc As NurbsSurface = pieces(k), kn As Double() = pc.m_knots(d)
+        For i As Integer = If(k = 0, 0, p + 1) To kn.Length - 1 - If(k = pieces.Count - 1, 0, 1) : knots.Add(kn(i)) : Next
+        Dim m As Integer = pc.m_cv.GetLength(1 - d)
+        For i As Integer = If(k = 0, 0, 1) To pc.m_cv.GetLength(d) - 1
+          Dim line(m - 1) As Point3d, wline(m - 1) As Double
+          For j As Integer = 0 To m - 1
+            line(j) = If(d = 0, pc.m_cv(i, j), pc.m_cv(j, i)) : wline(j) = If(d = 0, pc.m_w(i, j), pc.m_w(j, i))
+          Next
+          lines.Add(line) : wl.Add(wline)
         Next
       Next
-      Dim cv(cvs.Count - 1, nv - 1) As Point3d
-      For i As Integer = 0 To cvs.Count - 1
-        For j As Integer = 0 To nv - 1 : cv(i, j) = cvs(i)(j) : Next
+      Dim mm As Integer = lines(0).Length
+      Dim cv(If(d = 0, lines.Count, mm) - 1, If(d = 0, mm, lines.Count) - 1) As Point3d
+      Dim wt(cv.GetLength(0) - 1, cv.GetLength(1) - 1) As Double
+      For i As Integer = 0 To lines.Count - 1
+        For j As Integer = 0 To mm - 1
+          If d = 0 Then
+            cv(i, j) = lines(i)(j) : wt(i, j) = wl(i)(j)
+          Else
+            cv(j, i) = lines(i)(j) : wt(j, i) = wl(i)(j)
+          End If
+        Next
       Next
-      Return New NurbsSurface(piece.m_degree(0), piece.m_degree(1), knots.ToArray(), piece.m_knots(1), cv)
+      Dim first As NurbsSurface = pieces(0)
+      Return New NurbsSurface(first.m_degree(0), first.m_degree(1), If(d = 0, knots.ToArray(), first.m_knots(0)), If(d = 1, knots.ToArray(), first.m_knots(1)), cv, wt)
     End Function
 
     Function GridOf(rows As IList(Of Point3d())) As Point3d(,)
