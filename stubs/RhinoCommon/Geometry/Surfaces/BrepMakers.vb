@@ -87,10 +87,10 @@ Namespace Rhino.Geometry
     End Function
 
     Public Shared Function CreatePipe(rail As Curve, radius As Double, localBlending As Boolean, cap As PipeCapMode, fitRail As Boolean, absoluteTolerance As Double, angleToleranceRadians As Double) As Brep()
-      Return CreatePipe(rail, {rail.Domain.T0}, {radius}, localBlending, cap, fitRail, absoluteTolerance, angleToleranceRadians)
+      Return CreatePipe(rail, {0.0}, {radius}, localBlending, cap, fitRail, absoluteTolerance, angleToleranceRadians)
     End Function
 
-    ''' <summary>A tube of the radii (linear between the rail parameters given, constant beyond), capped flat or round.</summary>
+    ''' <summary>A tube of the radii (linear between the normalized rail parameters given, constant beyond), capped flat or round.</summary>
     Public Shared Function CreatePipe(rail As Curve, railRadiiParameters As IEnumerable(Of Double), radii As IEnumerable(Of Double), localBlending As Boolean, cap As PipeCapMode, fitRail As Boolean, absoluteTolerance As Double, angleToleranceRadians As Double) As Brep()
       If rail Is Nothing OrElse Not rail.IsValid Then Return Nothing
       Dim ts As Double() = railRadiiParameters.ToArray(), rs As Double() = radii.ToArray()
@@ -111,7 +111,7 @@ Namespace Rhino.Geometry
       Dim ang As Double() = SplineFit.Uniform(New Interval(0, 2 * Math.PI), 33)
       Dim rows As New List(Of Point3d())
       For i As Integer = 0 To s.Length - 1
-        Dim f As Plane = fr(i), r As Double = radiusAt(rail.Domain.ParameterAt(s(i)))
+        Dim f As Plane = fr(i), r As Double = radiusAt(s(i))
         rows.Add(ang.Select(Function(a) f.PointAt(r * Math.Cos(a), r * Math.Sin(a))).ToArray())
       Next
       ' u is the angle, v the rail parameter (C0 at the rail's kinks).
@@ -119,7 +119,7 @@ Namespace Rhino.Geometry
       Dim parts As New List(Of Brep) From {CreateFromSurface(tube)}
       If cap <> PipeCapMode.None AndAlso Not SurfaceMaking.IsClosedCurve(rail) Then
         For Each k As Integer In {0, s.Length - 1}
-          Dim f As Plane = fr(k), r As Double = radiusAt(rail.Domain.ParameterAt(s(k)))
+          Dim f As Plane = fr(k), r As Double = radiusAt(s(k))
           Dim outward As Double = If(k = 0, -1.0, 1.0)
           Dim capSrf As NurbsSurface
           If cap = PipeCapMode.Flat Then
