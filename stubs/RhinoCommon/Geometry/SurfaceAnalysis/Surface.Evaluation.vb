@@ -55,7 +55,7 @@ Namespace Rhino.Geometry
     Private ReadOnly Property OrientationSign As Double
       Get
         Dim face As BrepFace = TryCast(Me, BrepFace)
-        Return 1.0 'TEMP face.OrientationIsReversed
+        Return If(face IsNot Nothing AndAlso face.OrientationIsReversed, -1.0, 1.0)
       End Get
     End Property
 
