@@ -1,33 +1,189 @@
 Imports Grasshopper.Kernel
 Imports Rhino.Geometry
 Imports Xunit
+Imports AC = SurfaceComponents.AnalysisComponents
+Imports SC = SurfaceComponents.SurfaceComponents
 
+''' <summary>Boxes, Brep anatomy, mass properties and queries, each checked against values worked out by hand.</summary>
 Public Class BrepTests
-  Private Shared Function UnitBox(Optional x0 As Double = 0) As Box
-    Return New Box(Plane.WorldXY, New Interval(x0, x0 + 1), New Interval(0, 1), New Interval(0, 1))
+  Private Shared Function Block(x As Interval, y As Interval, z As Interval) As Box
+    Return New Box(Plane.WorldXY, x, y, z)
+  End Function
+
+  Private Shared Function Cube(Optional x0 As Double = 0) As Brep
+    Return Brep.CreateFromBox(Block(New Interval(x0, x0 + 1), New Interval(0, 1), New Interval(0, 1)))
+  End Function
+
+  Private Shared Sub Near(expected As Point3d, actual As Point3d, Optional tol As Double = 0.000001)
+    Assert.True(expected.DistanceTo(actual) <= tol, $"expected {expected.X},{expected.Y},{expected.Z} got {actual.X},{actual.Y},{actual.Z}")
+  End Sub
+
+  Private Shared Sub Near(expected As Vector3d, actual As Vector3d, Optional tol As Double = 0.000001)
+    Near(New Point3d(expected), New Point3d(actual), tol)
+  End Sub
+
+  Private Shared Function Faces(b As Brep, ParamArray skip As Integer()) As List(Of Brep)
+    Dim list As New List(Of Brep)
+    For i As Integer = 0 To b.Faces.Count - 1
+      If Not skip.Contains(i) Then list.Add(b.Faces(i).DuplicateFace(False))
+    Next
+    Return list
+  End Function
+
+  Private Shared Function Errors(c As IGH_ActiveObject, level As GH_RuntimeMessageLevel) As IList(Of String)
+    Return c.RuntimeMessages(level)
   End Function
 
   <Fact>
-  Public Sub ScratchCore()
-    Dim b As Brep = Brep.CreateFromBox(UnitBox())
-    Assert.Equal(6, b.Faces.Count)
-    Assert.Equal(12, b.Edges.Count)
-    Assert.Equal(8, b.Vertices.Count)
-    Assert.True(b.IsSolid)
-    Assert.Equal(BrepSolidOrientation.Outward, b.SolidOrientation)
-    Dim faces As New List(Of Brep)
-    For Each f As BrepFace In b.Faces
-      faces.Add(f.DuplicateFace(False))
+  Public Sub BoxCornersAndProperties()
+    Dim host As New Host()
+    Dim corners = host.Place(Of AC.Component_BoxCorners)()
+    Dim props = host.Place(Of AC.Component_BoxProperties)()
+    Dim a As Box = Block(New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))
+    Dim flat As Box = Block(New Interval(1, 2), New Interval(1, 2), New Interval(5, 5))
+    host.Feed(corners, 0, a, flat)
+    host.Feed(props, 0, a, flat, Box.Unset)
+    host.Solve()
+    Assert.Equal(New Point3d(2, 3, 4), Host.Output(Of Point3d)(corners, 6)(0))
+    Assert.Equal(New Point3d(1, 2, 5), Host.Output(Of Point3d)(corners, 3)(1))
+    Assert.Equal(New Point3d(1, 1.5, 2), Host.Output(Of Point3d)(props, 0)(0))
+    Assert.Equal(New Vector3d(2, 3, 4), Host.Output(Of Vector3d)(props, 1)(0))
+    Assert.Equal({52.0, 2.0, Double.NaN}, Host.Output(Of Double)(props, 2))
+    Assert.Equal({24.0, 0.0, Double.NaN}, Host.Output(Of Double)(props, 3))
+    ' an invalid box fills the outputs with unset values and degeneracy -1
+    Assert.Equal({0, 1, -1}, Host.Output(Of Integer)(props, 4))
+  End Sub
+
+  <Fact>
+  Public Sub EvaluateBoxMapsNormalisedParameters()
+    Dim host As New Host()
+    Dim c = host.Place(Of AC.Component_EvaluateBox)()
+    host.Feed(c, 0, Block(New Interval(2, 6), New Interval(0, 2), New Interval(0, 1)))
+    host.Feed(c, 1, 0.25, 1.5)
+    host.Solve()
+    Assert.Equal({New Point3d(3, 1, 0.5), New Point3d(8, 1, 0.5)}, Host.Output(Of Point3d)(c, 1))
+    Assert.Equal(New Point3d(8, 1, 0.5), Host.Output(Of Plane)(c, 0)(1).Origin)
+    Assert.Equal({True, False}, Host.Output(Of Boolean)(c, 2))
+  End Sub
+
+  <Fact>
+  Public Sub DeconstructBrepAndEdges()
+    Dim host As New Host()
+    Dim parts = host.Place(Of AC.Component_DeconstructBrep)()
+    Dim edges = host.Place(Of AC.Component_BRepEdges)()
+    Dim wire = host.Place(Of AC.Component_BRepWireframe)()
+    Dim box As Brep = Brep.CreateFromBox(Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3)))
+    Dim square As Brep = box.Faces(0).DuplicateFace(False)
+    host.Feed(parts, 0, box, square)
+    host.Feed(edges, 0, box, square)
+    host.Feed(wire, 0, box)
+    host.Feed(wire, 1, 1)
+    host.Solve()
+    Assert.Equal(7, Host.Output(parts, 0).Count)
+    Assert.Equal(16, Host.Output(parts, 1).Count)
+    Dim corners = Host.Output(Of Point3d)(parts, 2)
+    Assert.Equal(12, corners.Count)
+    Assert.Contains(New Point3d(1, 2, 3), corners)
+    Assert.Equal(4, Host.Output(edges, 0).Count)
+    Assert.Equal(12, Host.Output(edges, 1).Count)
+    Assert.Empty(Host.Output(edges, 2))
+    ' twelve edges, and on each of six faces one iso curve each way
+    Dim wires = Host.Output(Of Curve)(wire, 0)
+    Assert.Equal(24, wires.Count)
+    Dim iso As Curve = wires(12)
+    Assert.Equal(1.0, iso.PointAt(iso.Domain.T0).DistanceTo(iso.PointAt(iso.Domain.T1)), 9)
+  End Sub
+
+  <Fact>
+  Public Sub JoinAndMergeFaces()
+    Dim host As New Host()
+    Dim join = host.Place(Of SC.Component_BrepJoin)()
+    Dim pieces As New List(Of Object)(Faces(Cube()))
+    pieces.Add(Cube(5).Faces(0).DuplicateFace(False))
+    host.Feed(join, 0, pieces.ToArray())
+    ' two unit cubes side by side, without the faces between them: ten faces of a 2 x 1 x 1 block
+    Dim twin As Brep = Brep.JoinBreps(Faces(Cube(), 3).Concat(Faces(Cube(1), 5)), 0.01)(0)
+    Dim merge = host.Place(Of SC.Component_MergeCoPlanarFaces)()
+    host.Feed(merge, 0, twin)
+    host.Solve()
+    Dim joined = Host.Output(Of Brep)(join, 0)
+    Assert.Equal(2, joined.Count)
+    Assert.Equal({True, False}, Host.Output(Of Boolean)(join, 1))
+    Assert.Equal(1.0, VolumeMassProperties.Compute(joined(0)).Volume, 9)
+    Assert.Equal(10, Host.Output(Of Integer)(merge, 1)(0))
+    Assert.Equal(6, Host.Output(Of Integer)(merge, 2)(0))
+    Dim merged As Brep = Host.Output(Of Brep)(merge, 0)(0)
+    Assert.True(merged.IsSolid)
+    Assert.Equal(2.0, VolumeMassProperties.Compute(merged).Volume, 9)
+  End Sub
+
+  <Fact>
+  Public Sub ObsoleteBrepAreaAndVolume()
+    Dim host As New Host()
+    Dim area = host.Place(Of AC.Component_BRepAreaProperties_OBSOLETE)()
+    Dim areaMoments = host.Place(Of AC.Component_BRepAreaMoments_OBSOLETE)()
+    Dim volume = host.Place(Of AC.Component_BRepVolumeProperties_OBSOLETE)()
+    Dim volumeMoments = host.Place(Of AC.Component_BRepVolumeMoments_OBSOLETE)()
+    Dim block123 As Brep = Brep.CreateFromBox(Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3)))
+    host.Feed(area, 0, block123, Cube())
+    host.Feed(areaMoments, 0, Cube())
+    host.Feed(volume, 0, block123, Cube().Faces(0).DuplicateFace(False))
+    host.Feed(volumeMoments, 0, Cube())
+    host.Solve()
+    Assert.Equal({22.0, 6.0}, Host.Output(Of Double)(area, 0).Select(Function(v) Math.Round(v, 9)))
+    Near(New Point3d(0.5, 1, 1.5), Host.Output(Of Point3d)(area, 1)(0))
+    ' the cube's shell about its centroid: Ixx = 2·(1/6) + 4·(1/4 + 1/12) = 5/3, Sxx = 2·1/4 + 4·1/12 = 5/6
+    Near(New Vector3d(5 / 3.0, 5 / 3.0, 5 / 3.0), Host.Output(Of Vector3d)(areaMoments, 2)(0))
+    Near(New Vector3d(5 / 6.0, 5 / 6.0, 5 / 6.0), Host.Output(Of Vector3d)(areaMoments, 4)(0))
+    Near(Vector3d.Zero, Host.Output(Of Vector3d)(areaMoments, 3)(0))
+    Assert.Equal(6.0, Host.Output(Of Double)(volume, 0)(0), 9)
+    Near(New Point3d(0.5, 1, 1.5), Host.Output(Of Point3d)(volume, 1)(0))
+    Assert.Single(Host.Output(volume, 0))
+    Assert.Contains("Brep geometry is not solid. It has no volumetric properties.", Errors(volume, GH_RuntimeMessageLevel.Warning))
+    ' the solid unit cube: Ixx = (1 + 1)/12, Sxx = 1/12, gyration √(1/6)
+    Assert.Equal(1.0, Host.Output(Of Double)(volumeMoments, 0)(0), 9)
+    Near(New Point3d(0.5, 0.5, 0.5), Host.Output(Of Point3d)(volumeMoments, 1)(0))
+    Near(New Vector3d(1 / 6.0, 1 / 6.0, 1 / 6.0), Host.Output(Of Vector3d)(volumeMoments, 2)(0))
+    Near(New Vector3d(1 / 12.0, 1 / 12.0, 1 / 12.0), Host.Output(Of Vector3d)(volumeMoments, 4)(0))
+    Dim g As Double = Math.Sqrt(1 / 6.0)
+    Near(New Vector3d(g, g, g), Host.Output(Of Vector3d)(volumeMoments, 6)(0))
+  End Sub
+
+  <Fact>
+  Public Sub PointInBrepsWithAndWithoutTasks()
+    Dim results As New List(Of List(Of Boolean))
+    For Each useTasks As Boolean In {True, False}
+      Dim host As New Host()
+      Dim one = host.Place(Of AC.Component_BrepVolumeInclusion)()
+      one.UseTasks = useTasks
+      host.Feed(one, 0, Cube())
+      host.Feed(one, 1, New Point3d(0.5, 0.5, 0.5), New Point3d(2, 0.5, 0.5), New Point3d(1, 0.5, 0.5))
+      host.Solve()
+      results.Add(Host.Output(Of Boolean)(one, 0))
     Next
-    faces(2).Flip()
-    Dim j = Brep.JoinBreps(faces, 0.01)
-    Assert.Single(j)
-    Assert.True(j(0).IsSolid)
-    Assert.Equal(BrepSolidOrientation.Outward, j(0).SolidOrientation)
-    Dim p = Brep.CreatePlanarBreps(b.Faces(0).OuterLoop.To3dCurve())
-    Assert.Single(p)
-    Assert.Single(p(0).Edges)
-    Dim bb = j(0).GetBoundingBox(True)
-    Assert.Equal(1.0, bb.Max.Z, 9)
+    ' inside, outside, and on the surface (inside, as Strict is off)
+    Assert.Equal({True, False, True}, results(0))
+    Assert.Equal(results(0), results(1))
+    Dim h As New Host()
+    Dim many = h.Place(Of AC.Component_BrepVolumeInclusionMultiple)()
+    h.Feed(many, 0, Cube(), Cube(3))
+    h.Feed(many, 1, New Point3d(3.5, 0.2, 0.9), New Point3d(2, 0.5, 0.5))
+    h.Solve()
+    Assert.Equal({True, False}, Host.Output(Of Boolean)(many, 0))
+    Assert.Equal(1, Host.Output(Of Integer)(many, 1)(0))
+  End Sub
+
+  <Fact>
+  Public Sub ObsoleteClosestPoint()
+    Dim host As New Host()
+    Dim c = host.Place(Of AC.Component_BRepClosestPoint_OBSOLETE)()
+    host.Feed(c, 0, New Point3d(0.25, 0.5, 3), New Point3d(2, 2, 2))
+    host.Feed(c, 1, Cube())
+    host.Solve()
+    Dim pts = Host.Output(Of Point3d)(c, 0)
+    Near(New Point3d(0.25, 0.5, 1), pts(0))
+    Near(New Point3d(1, 1, 1), pts(1))
+    Assert.Equal(2.0, Host.Output(Of Double)(c, 1)(0), 9)
+    Assert.Equal(Math.Sqrt(3), Host.Output(Of Double)(c, 1)(1), 9)
   End Sub
 End Class

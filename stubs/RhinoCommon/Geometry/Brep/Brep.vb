@@ -213,6 +213,7 @@ Namespace Rhino.Geometry
     Friend Class TrimSpec
       Public UV As List(Of Point2d)
       Public Curve3d As Curve
+      Public CurveReversed As Boolean
       Public Sub New(uv As List(Of Point2d), Optional curve3d As Curve = Nothing)
         Me.UV = uv : Me.Curve3d = curve3d
       End Sub
@@ -252,7 +253,7 @@ Namespace Rhino.Geometry
           m_edges.Items.Add(e)
           e.TrimList.Add(tr)
           tr.m_edge = e
-          tr.IsReversed = flip
+          tr.IsReversed = flip Xor s.CurveReversed
         Next
       Next
       Return face
@@ -457,55 +458,78 @@ Namespace Rhino.Geometry
     ''' </summary>
     Public Shared Function CreatePlanarBreps(inputLoops As IEnumerable(Of Curve), tolerance As Double) As Brep()
       If inputLoops Is Nothing Then Return Nothing
-      If tolerance <= 0 Then tolerance = DefaultTolerance
-      Dim curves As New List(Of Curve), polys As New List(Of List(Of Point3d))
+      Dim loops As New List(Of List(Of LoopPart))
       For Each c As Curve In inputLoops
-        If c Is Nothing Then Continue For
-        Dim pts As List(Of Point3d) = BrepCurveSampling.Sample(c, 240)
-        If pts(0).DistanceTo(pts(pts.Count - 1)) > tolerance Then Continue For
+        If c IsNot Nothing Then loops.Add(New List(Of LoopPart) From {New LoopPart(c, False)})
+      Next
+      Dim result As List(Of Brep) = PlanarBrepsFromLoops(loops, tolerance)
+      Return If(result.Count = 0, Nothing, result.ToArray())
+    End Function
+
+    ''' <summary>A curve of a loop, and whether the loop runs against it.</summary>
+    Friend Structure LoopPart
+      Public Curve As Curve
+      Public Reversed As Boolean
+      Public Sub New(c As Curve, reversed As Boolean)
+        Curve = c : Me.Reversed = reversed
+      End Sub
+    End Structure
+
+    ''' <summary>The loop's polygon along the loop's direction, its first point repeated at the end.</summary>
+    Private Shared Function LoopPolygon(parts As List(Of LoopPart)) As List(Of Point3d)
+      Dim pts As New List(Of Point3d)
+      For Each part As LoopPart In parts
+        Dim p As List(Of Point3d) = BrepCurveSampling.Polygon(part.Curve)
+        If part.Reversed Then p.Reverse()
+        If pts.Count > 0 Then p.RemoveAt(0)
+        pts.AddRange(p)
+      Next
+      Return pts
+    End Function
+
+    ''' <summary>Planar faces from closed planar loops of curves; loops inside others become holes. A trim per curve.</summary>
+    Friend Shared Function PlanarBrepsFromLoops(loops As List(Of List(Of LoopPart)), tolerance As Double) As List(Of Brep)
+      If tolerance <= 0 Then tolerance = DefaultTolerance
+      Dim kept As New List(Of List(Of LoopPart)), polys As New List(Of List(Of Point3d)), planes As New List(Of Plane)
+      For Each parts As List(Of LoopPart) In loops
+        Dim pts As List(Of Point3d) = LoopPolygon(parts)
+        If pts.Count < 4 OrElse pts(0).DistanceTo(pts(pts.Count - 1)) > tolerance Then Continue For
         pts.RemoveAt(pts.Count - 1)
         Dim pl As Plane, dev As Double
         If Plane.FitPlaneToPoints(pts, pl, dev) <> PlaneFitResult.Success OrElse dev > tolerance Then Continue For
-        curves.Add(c) : polys.Add(pts)
-      Next
-      If curves.Count = 0 Then Return Nothing
-      ' which loops are inside which: a loop's depth is the number of coplanar loops around it
-      Dim planes As New List(Of Plane)
-      For Each pts As List(Of Point3d) In polys
-        Dim pl As Plane, dev As Double
-        Plane.FitPlaneToPoints(pts, pl, dev)
         If Vector3d.CrossProduct(pl.XAxis, pl.YAxis) * BrepCurveSampling.NewellNormal(pts) < 0 Then pl = New Plane(pl.Origin, pl.YAxis, pl.XAxis)
-        planes.Add(pl)
+        kept.Add(parts) : polys.Add(pts) : planes.Add(pl)
       Next
-      Dim parent(curves.Count - 1) As Integer, depth(curves.Count - 1) As Integer
-      For i As Integer = 0 To curves.Count - 1
+      ' a loop's depth is the number of coplanar loops around it; its parent the smallest of them
+      Dim n As Integer = kept.Count
+      Dim parent(Math.Max(n - 1, 0)) As Integer, depth(Math.Max(n - 1, 0)) As Integer
+      For i As Integer = 0 To n - 1
         parent(i) = -1
         Dim best As Double = Double.MaxValue
-        For j As Integer = 0 To curves.Count - 1
+        For j As Integer = 0 To n - 1
           If i = j OrElse Not Coplanar(planes(i), planes(j), polys(i), tolerance) Then Continue For
-          If Not BrepTessellation.Inside(ToUV(planes(j), polys(j)), ToUV(planes(j), polys(i))(0)) Then Continue For
+          Dim outer As List(Of Point2d) = ToUV(planes(j), polys(j))
+          If Not BrepTessellation.Inside(outer, ToUV(planes(j), polys(i))(0)) Then Continue For
           depth(i) += 1
-          Dim area As Double = Math.Abs(BrepTessellation.SignedArea(ToUV(planes(j), polys(j))))
+          Dim area As Double = Math.Abs(BrepTessellation.SignedArea(outer))
           If area < best Then best = area : parent(i) = j
         Next
       Next
       Dim result As New List(Of Brep)
-      For i As Integer = 0 To curves.Count - 1
+      For i As Integer = 0 To n - 1
         If depth(i) Mod 2 = 1 Then Continue For
         Dim pl As Plane = planes(i)
-        Dim loops As New List(Of List(Of TrimSpec)) From {New List(Of TrimSpec) From {LoopSpec(pl, polys(i), curves(i))}}
-        For j As Integer = 0 To curves.Count - 1
-          If parent(j) = i AndAlso depth(j) Mod 2 = 1 Then loops.Add(New List(Of TrimSpec) From {LoopSpec(pl, polys(j), curves(j))})
+        Dim specs As New List(Of List(Of TrimSpec)) From {LoopSpecs(pl, kept(i))}
+        For j As Integer = 0 To n - 1
+          If parent(j) = i AndAlso depth(j) Mod 2 = 1 Then specs.Add(LoopSpecs(pl, kept(j)))
         Next
-        Dim outer As List(Of Point2d) = ToUV(pl, polys(i))
-        Dim bb As New BoundingBox(outer.ConvertAll(Function(p) New Point3d(p.X, p.Y, 0)))
-        Dim srf As New BrepPlaneSurface(pl, New Interval(bb.Min.X, bb.Max.X), New Interval(bb.Min.Y, bb.Max.Y))
+        Dim bb As New BoundingBox(ToUV(pl, polys(i)).ConvertAll(Function(p) New Point3d(p.X, p.Y, 0)))
         Dim b As New Brep()
-        b.AddFace(srf, loops)
-        b.RebuildVertices(tolerance)
+        b.AddFace(New BrepPlaneSurface(pl, New Interval(bb.Min.X, bb.Max.X), New Interval(bb.Min.Y, bb.Max.Y)), specs)
+        b.MatchEdges(tolerance)
         result.Add(b)
       Next
-      Return result.ToArray()
+      Return result
     End Function
 
     Private Shared Function Coplanar(a As Plane, b As Plane, pts As List(Of Point3d), tolerance As Double) As Boolean
@@ -521,10 +545,14 @@ Namespace Rhino.Geometry
                             End Function)
     End Function
 
-    Private Shared Function LoopSpec(pl As Plane, pts As List(Of Point3d), c As Curve) As TrimSpec
-      Dim uv As List(Of Point2d) = ToUV(pl, pts)
-      uv.Add(uv(0))
-      Return New TrimSpec(uv, c.DuplicateCurve())
+    Private Shared Function LoopSpecs(pl As Plane, parts As List(Of LoopPart)) As List(Of TrimSpec)
+      Dim specs As New List(Of TrimSpec)
+      For Each part As LoopPart In parts
+        Dim pts As List(Of Point3d) = BrepCurveSampling.Polygon(part.Curve)
+        If part.Reversed Then pts.Reverse()
+        specs.Add(New TrimSpec(ToUV(pl, pts), part.Curve.DuplicateCurve()) With {.CurveReversed = part.Reversed})
+      Next
+      Return specs
     End Function
 
     ''' <summary>Joins the Breps at edges that run along each other within tolerance; one Brep per connected piece.</summary>

@@ -83,6 +83,13 @@ Namespace Rhino.Geometry
       End Set
     End Property
 
+    ''' <summary>The corners, when this is a plain polyline; else Nothing.</summary>
+    Friend ReadOnly Property Corners As List(Of Point3d)
+      Get
+        Return If(m_srf Is Nothing, New List(Of Point3d)(m_pts), Nothing)
+      End Get
+    End Property
+
     Public Overrides Function PointAt(t As Double) As Point3d
       Dim s As Double = m_domain.NormalizedParameterAt(t) * (m_pts.Count - 1)
       Dim i As Integer = CInt(Math.Max(0, Math.Min(m_pts.Count - 2, Math.Floor(s))))
@@ -119,6 +126,18 @@ Namespace Rhino.Geometry
       For i As Integer = 0 To count
         pts.Add(c.PointAt(d.ParameterAt(i / count)))
       Next
+      Return pts
+    End Function
+
+    ''' <summary>A polygon of the curve: a polyline's own corners, a straight curve's ends, else 240 even samples.</summary>
+    Friend Function Polygon(c As Curve) As List(Of Point3d)
+      If TypeOf c Is BrepEdge Then c = DirectCast(c, BrepEdge).EdgeCurve
+      Dim tc As BrepTraceCurve = TryCast(c, BrepTraceCurve)
+      If tc IsNot Nothing AndAlso tc.Corners IsNot Nothing Then Return tc.Corners
+      Dim pts As List(Of Point3d) = Sample(c, 240)
+      Dim a As Point3d = pts(0), b As Point3d = pts(pts.Count - 1)
+      Dim len As Double = a.DistanceTo(b)
+      If len > 0 AndAlso pts.TrueForAll(Function(p) p.DistanceTo(ClosestOnSegment(p, a, b)) <= 0.000000001 * len) Then Return New List(Of Point3d) From {a, b}
       Return pts
     End Function
 

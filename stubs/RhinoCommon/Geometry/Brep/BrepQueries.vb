@@ -1,0 +1,472 @@
+' Stand-in for RhinoCommon (host of Surface Components): Brep queries and edits: closest point (on the faces'
+' tessellation, then refined on the surface), point inclusion (rays against the tessellation), wireframe (edges and
+' iso curves clipped by the trims), capping planar holes, merging coplanar faces, splitting kinky faces. The angle
+' tolerance of JoinBreps is accepted and not used. A wireframe of density d has d iso curves each way inside a face.
+Imports System.Collections.Generic
+
+Namespace Rhino.Geometry
+  Partial Public Class Brep
+    Friend Const QueryDivisions As Integer = 32
+
+    Public Shared Function JoinBreps(brepsToJoin As IEnumerable(Of Brep), tolerance As Double, angleTolerance As Double) As Brep()
+      Return JoinBreps(brepsToJoin, tolerance)
+    End Function
+
+    Public Function ClosestPoint(testPoint As Point3d) As Point3d
+      Dim cp As Point3d, ci As ComponentIndex, s, t As Double, n As Vector3d
+      If Not ClosestPoint(testPoint, cp, ci, s, t, 0, n) Then Return Point3d.Unset
+      Return cp
+    End Function
+
+    ''' <summary>
+    ''' The closest point on the faces, with what it lies on (a vertex, an edge with its parameter s, or a face with
+    ''' its (s, t)) and the face normal there, following the face's orientation. maximumDistance 0 or less: no limit.
+    ''' </summary>
+    Public Function ClosestPoint(testPoint As Point3d, ByRef pointOnBrep As Point3d, ByRef ci As ComponentIndex, ByRef s As Double, ByRef t As Double, maximumDistance As Double, ByRef normal As Vector3d) As Boolean
+      Dim bestD As Double = Double.MaxValue, bestFace As BrepFace = Nothing, bestUV As Point2d
+      For Each f As BrepFace In m_faces
+        Dim tess As FaceTessellation = BrepTessellation.FaceTriangles(f, QueryDivisions)
+        For Each tri As Integer() In tess.Triangles
+          Dim w As Double() = Nothing
+          Dim q As Point3d = BrepGeometry.ClosestOnTriangle(testPoint, tess.Points(tri(0)), tess.Points(tri(1)), tess.Points(tri(2)), w)
+          Dim d As Double = q.DistanceTo(testPoint)
+          If d < bestD Then
+            bestD = d : bestFace = f
+            bestUV = New Point2d(w(0) * tess.UV(tri(0)).X + w(1) * tess.UV(tri(1)).X + w(2) * tess.UV(tri(2)).X,
+                                 w(0) * tess.UV(tri(0)).Y + w(1) * tess.UV(tri(1)).Y + w(2) * tess.UV(tri(2)).Y)
+          End If
+        Next
+      Next
+      If bestFace Is Nothing Then Return False
+      bestUV = BrepGeometry.Refine(bestFace, testPoint, bestUV)
+      pointOnBrep = bestFace.PointAt(bestUV.X, bestUV.Y)
+      If maximumDistance > 0 AndAlso pointOnBrep.DistanceTo(testPoint) > maximumDistance Then Return False
+      normal = BrepGeometry.Normal(bestFace, bestUV.X, bestUV.Y)
+      If bestFace.OrientationIsReversed Then normal = -normal
+      s = bestUV.X : t = bestUV.Y
+      ci = New ComponentIndex(ComponentIndexType.BrepFace, bestFace.FaceIndex)
+      ' on a vertex or an edge when it lies there (to a tiny fraction of the Brep's size)
+      Dim size As Double = GetBoundingBox(False).Diagonal.Length
+      Dim near As Double = 0.000001 * (size + 1)
+      For Each v As BrepVertex In m_vertices
+        If v.Location.DistanceTo(pointOnBrep) <= near Then
+          pointOnBrep = v.Location
+          ci = New ComponentIndex(ComponentIndexType.BrepVertex, v.VertexIndex)
+          Return True
+        End If
+      Next
+      For Each e As BrepEdge In m_edges
+        Dim pts As List(Of Point3d) = BrepCurveSampling.Sample(e, 256)
+        For i As Integer = 0 To pts.Count - 2
+          Dim q As Point3d = BrepCurveSampling.ClosestOnSegment(pointOnBrep, pts(i), pts(i + 1))
+          If q.DistanceTo(pointOnBrep) <= near Then
+            Dim f As Double = If(pts(i).DistanceTo(pts(i + 1)) = 0, 0, q.DistanceTo(pts(i)) / pts(i).DistanceTo(pts(i + 1)))
+            s = e.Domain.ParameterAt((i + f) / 256)
+            ci = New ComponentIndex(ComponentIndexType.BrepEdge, e.EdgeIndex)
+            Return True
+          End If
+        Next
+      Next
+      Return True
+    End Function
+
+    ''' <summary>
+    ''' Inside a solid: rays in three directions crossing the tessellation an odd number of times (the majority counts).
+    ''' A point within tolerance of the surface is inside unless strictlyIn. False for a Brep that is not solid.
+    ''' </summary>
+    Public Function IsPointInside(point As Point3d, tolerance As Double, strictlyIn As Boolean) As Boolean
+      If Not IsSolid Then Return False
+      Dim cp As Point3d = ClosestPoint(point)
+      If cp.IsValid AndAlso cp.DistanceTo(point) <= tolerance Then Return Not strictlyIn
+      Dim dirs As Vector3d() = {New Vector3d(0.5773, 0.5774, 0.5775), New Vector3d(-0.4312, 0.7071, -0.5603), New Vector3d(0.1234, -0.3217, 0.9388)}
+      Dim votes As Integer = 0
+      For Each d As Vector3d In dirs
+        Dim hits As Integer = 0
+        For Each f As BrepFace In m_faces
+          Dim tess As FaceTessellation = BrepTessellation.FaceTriangles(f, QueryDivisions)
+          For Each tri As Integer() In tess.Triangles
+            If BrepGeometry.RayHitsTriangle(point, d, tess.Points(tri(0)), tess.Points(tri(1)), tess.Points(tri(2))) Then hits += 1
+          Next
+        Next
+        If hits Mod 2 = 1 Then votes += 1
+      Next
+      Return votes >= 2
+    End Function
+
+    ''' <summary>The edges, then on each face density iso curves each way, cut to the face's trims.</summary>
+    Public Function GetWireframe(density As Integer) As Curve()
+      Dim wires As New List(Of Curve)(DuplicateEdgeCurves())
+      For Each f As BrepFace In m_faces
+        For dir As Integer = 0 To 1
+          Dim d As Interval = f.Domain(dir)
+          For k As Integer = 1 To density
+            Dim c As Double = d.ParameterAt(k / (density + 1.0))
+            For Each seg As Point2d() In BrepGeometry.IsoSegments(f, dir, c)
+              wires.Add(New BrepTraceCurve(f.UnderlyingSurface().DuplicateSurface(), New List(Of Point2d)(seg)))
+            Next
+          Next
+        Next
+      Next
+      Return wires.ToArray()
+    End Function
+
+    ''' <summary>The naked edges chained into closed loops; each planar one gets a planar face joined in. Nothing when none is capped.</summary>
+    Public Function CapPlanarHoles(tolerance As Double) As Brep
+      Dim naked As New List(Of Curve)
+      For Each e As BrepEdge In m_edges
+        If e.Valence = EdgeAdjacency.Naked Then naked.Add(e)
+      Next
+      Dim caps As List(Of Brep) = PlanarBrepsFromLoops(BrepGeometry.ChainLoops(naked, tolerance), tolerance)
+      If caps.Count = 0 Then Return Nothing
+      caps.Insert(0, Me)
+      Dim joined As Brep() = JoinBreps(caps, tolerance)
+      Return If(joined Is Nothing OrElse joined.Length <> 1, Nothing, joined(0))
+    End Function
+
+    ''' <summary>Adjacent planar faces in one plane (same side out) become one planar face; True when any were merged.</summary>
+    Public Function MergeCoplanarFaces(tolerance As Double) As Boolean
+      Dim n As Integer = m_faces.Count
+      Dim planes(n - 1) As Plane, planar(n - 1) As Boolean
+      For i As Integer = 0 To n - 1
+        planar(i) = BrepGeometry.TryGetOrientedPlane(m_faces(i), planes(i))
+      Next
+      Dim group(n - 1) As Integer
+      For i As Integer = 0 To n - 1
+        group(i) = i
+      Next
+      Dim merged As Boolean = False
+      For Each e As BrepEdge In m_edges
+        If e.TrimList.Count <> 2 Then Continue For
+        Dim a As Integer = e.TrimList(0).Face.FaceIndex, b As Integer = e.TrimList(1).Face.FaceIndex
+        If a = b OrElse Not planar(a) OrElse Not planar(b) Then Continue For
+        If planes(a).Normal * planes(b).Normal < Math.Cos(RhinoDoc.ActiveDoc.ModelAngleToleranceRadians) Then Continue For
+        If Math.Abs(planes(a).DistanceTo(planes(b).Origin)) > tolerance Then Continue For
+        Dim ga As Integer = Root(group, a), gb As Integer = Root(group, b)
+        If ga <> gb Then group(gb) = ga : merged = True
+      Next
+      If Not merged Then Return False
+      Dim keep As New List(Of Integer), pieces As New List(Of Brep)
+      For i As Integer = 0 To n - 1
+        Dim members As New List(Of Integer)
+        For j As Integer = 0 To n - 1
+          If Root(group, j) = i Then members.Add(j)
+        Next
+        If members.Count = 1 Then keep.Add(members(0))
+        If members.Count < 2 Then Continue For
+        ' the group's outline: edges that border only one of its faces
+        Dim outline As New List(Of Curve)
+        For Each e As BrepEdge In m_edges
+          Dim inside As Integer = e.TrimList.FindAll(Function(tr) members.Contains(tr.Face.FaceIndex)).Count
+          If inside = 1 Then outline.Add(e)
+        Next
+        Dim faces As List(Of Brep) = PlanarBrepsFromLoops(BrepGeometry.ChainLoops(outline, tolerance), tolerance)
+        If faces.Count = 0 Then
+          keep.AddRange(members)
+          Continue For
+        End If
+        For Each fb As Brep In faces
+          Dim pl As Plane
+          If BrepGeometry.TryGetOrientedPlane(fb.Faces(0), pl) AndAlso pl.Normal * planes(i).Normal < 0 Then fb.Flip()
+          pieces.Add(fb)
+        Next
+      Next
+      keep.Sort()
+      Dim rebuilt As Brep = ExtractFaces(keep)
+      For Each p As Brep In pieces
+        rebuilt.Append(p)
+      Next
+      rebuilt.MatchEdges(tolerance)
+      ReplaceWith(rebuilt)
+      Return True
+    End Function
+
+    Private Shared Function Root(group As Integer(), i As Integer) As Integer
+      While group(i) <> i
+        i = group(i)
+      End While
+      Return i
+    End Function
+
+    ''' <summary>Takes over the parts of another Brep.</summary>
+    Friend Sub ReplaceWith(other As Brep)
+      m_faces.Items.Clear() : m_edges.Items.Clear() : m_vertices.Items.Clear() : m_loops.Items.Clear() : m_trims.Items.Clear()
+      For Each f As BrepFace In other.m_faces
+        f.m_brep = Me
+      Next
+      For Each e As BrepEdge In other.m_edges
+        e.m_brep = Me
+      Next
+      m_faces.Items.AddRange(other.m_faces) : m_edges.Items.AddRange(other.m_edges)
+      m_loops.Items.AddRange(other.m_loops) : m_trims.Items.AddRange(other.m_trims)
+      RebuildVertices(DefaultTolerance)
+    End Sub
+  End Class
+
+  Partial Public Class BrepFaceList
+    ''' <summary>
+    ''' Splits untrimmed faces where the surface's normal turns by more than the angle between neighbouring samples of a
+    ''' 64-step iso grid (a crease); trimmed faces are kept whole. True when the faces are crease-free afterwards.
+    ''' </summary>
+    Public Function SplitKinkyFaces(kinkTolerance As Double) As Boolean
+      Return SplitKinkyFaces(kinkTolerance, True)
+    End Function
+
+    Public Function SplitKinkyFaces(kinkTolerance As Double, compact As Boolean) As Boolean
+      If Items.Count = 0 Then Return True
+      Dim brep As Brep = Items(0).Brep
+      Dim faces As New List(Of Brep), changed As Boolean = False
+      For Each f As BrepFace In Items
+        Dim cuts As List(Of Double)() = {BrepGeometry.Creases(f, 0, kinkTolerance), BrepGeometry.Creases(f, 1, kinkTolerance)}
+        If Not f.IsSurface OrElse (cuts(0).Count = 2 AndAlso cuts(1).Count = 2) Then
+          faces.Add(f.DuplicateFace(False))
+          Continue For
+        End If
+        changed = True
+        For iu As Integer = 0 To cuts(0).Count - 2
+          For iv As Integer = 0 To cuts(1).Count - 2
+            Dim part As New Brep()
+            Dim sub_ As New BrepSubSurface(f.UnderlyingSurface().DuplicateSurface(), New Interval(cuts(0)(iu), cuts(0)(iu + 1)), New Interval(cuts(1)(iv), cuts(1)(iv + 1)))
+            part.AddUntrimmedFace(sub_, f.OrientationIsReversed)
+            faces.Add(part)
+          Next
+        Next
+      Next
+      If Not changed Then Return True
+      Dim all As New Brep()
+      For Each b As Brep In faces
+        all.Append(b)
+      Next
+      all.MatchEdges(Brep.DefaultTolerance)
+      brep.ReplaceWith(all)
+      Return True
+    End Function
+  End Class
+
+  ''' <summary>A surface seen on a smaller rectangle of its domain.</summary>
+  Friend Class BrepSubSurface
+    Inherits Surface
+    Private ReadOnly m_srf As Surface
+    Private ReadOnly m_u, m_v As Interval
+
+    Public Sub New(srf As Surface, u As Interval, v As Interval)
+      m_srf = srf : m_u = u : m_v = v
+    End Sub
+
+    Public Overrides Function Domain(direction As Integer) As Interval
+      Return If(direction = 0, m_u, m_v)
+    End Function
+
+    Public Overrides Function PointAt(u As Double, v As Double) As Point3d
+      Return m_srf.PointAt(u, v)
+    End Function
+
+    Public Overrides Function Duplicate() As GeometryBase
+      Return New BrepSubSurface(m_srf.DuplicateSurface(), m_u, m_v)
+    End Function
+
+    Public Overrides Function GetBoundingBox(accurate As Boolean) As BoundingBox
+      Return Brep.CreateFromSurface(Me).GetBoundingBox(accurate)
+    End Function
+
+    Public Overrides Function Transform(xform As Transform) As Boolean
+      Return m_srf.Transform(xform)
+    End Function
+  End Class
+
+  Friend Module BrepGeometry
+    ''' <summary>The closest point on triangle abc (Ericson's regions), with its barycentric weights.</summary>
+    Friend Function ClosestOnTriangle(p As Point3d, a As Point3d, b As Point3d, c As Point3d, ByRef w As Double()) As Point3d
+      Dim ab As Vector3d = b - a, ac As Vector3d = c - a, ap As Vector3d = p - a
+      Dim d1 As Double = ab * ap, d2 As Double = ac * ap
+      If d1 <= 0 AndAlso d2 <= 0 Then w = {1, 0, 0} : Return a
+      Dim bp As Vector3d = p - b
+      Dim d3 As Double = ab * bp, d4 As Double = ac * bp
+      If d3 >= 0 AndAlso d4 <= d3 Then w = {0, 1, 0} : Return b
+      Dim vc As Double = d1 * d4 - d3 * d2
+      If vc <= 0 AndAlso d1 >= 0 AndAlso d3 <= 0 Then
+        Dim v0 As Double = d1 / (d1 - d3)
+        w = {1 - v0, v0, 0} : Return a + v0 * ab
+      End If
+      Dim cp As Vector3d = p - c
+      Dim d5 As Double = ab * cp, d6 As Double = ac * cp
+      If d6 >= 0 AndAlso d5 <= d6 Then w = {0, 0, 1} : Return c
+      Dim vb As Double = d5 * d2 - d1 * d6
+      If vb <= 0 AndAlso d2 >= 0 AndAlso d6 <= 0 Then
+        Dim w0 As Double = d2 / (d2 - d6)
+        w = {1 - w0, 0, w0} : Return a + w0 * ac
+      End If
+      Dim va As Double = d3 * d6 - d5 * d4
+      If va <= 0 AndAlso (d4 - d3) >= 0 AndAlso (d5 - d6) >= 0 Then
+        Dim w1 As Double = (d4 - d3) / ((d4 - d3) + (d5 - d6))
+        w = {0, 1 - w1, w1} : Return b + w1 * (c - b)
+      End If
+      Dim denom As Double = 1 / (va + vb + vc)
+      Dim v As Double = vb * denom, ww As Double = vc * denom
+      w = {1 - v - ww, v, ww}
+      Return a + v * ab + ww * ac
+    End Function
+
+    ''' <summary>Whether the ray from o along d passes through triangle abc (Möller–Trumbore).</summary>
+    Friend Function RayHitsTriangle(o As Point3d, d As Vector3d, a As Point3d, b As Point3d, c As Point3d) As Boolean
+      Dim e1 As Vector3d = b - a, e2 As Vector3d = c - a
+      Dim pv As Vector3d = Vector3d.CrossProduct(d, e2)
+      Dim det As Double = e1 * pv
+      If Math.Abs(det) < 1.0E-300 Then Return False
+      Dim tv As Vector3d = o - a
+      Dim u As Double = (tv * pv) / det
+      If u < 0 OrElse u > 1 Then Return False
+      Dim qv As Vector3d = Vector3d.CrossProduct(tv, e1)
+      Dim v As Double = (d * qv) / det
+      If v < 0 OrElse u + v > 1 Then Return False
+      Return (e2 * qv) / det > 0
+    End Function
+
+    Private Function Step_(d As Interval) As Double
+      Return Math.Max(Math.Abs(d.Length), 1.0E-300) * 0.000001
+    End Function
+
+    ''' <summary>The surface's partial derivatives at (u, v) by central differences.</summary>
+    Friend Sub Derivatives(srf As Surface, u As Double, v As Double, ByRef su As Vector3d, ByRef sv As Vector3d)
+      Dim hu As Double = Step_(srf.Domain(0)), hv As Double = Step_(srf.Domain(1))
+      su = (srf.PointAt(u + hu, v) - srf.PointAt(u - hu, v)) / (2 * hu)
+      sv = (srf.PointAt(u, v + hv) - srf.PointAt(u, v - hv)) / (2 * hv)
+    End Sub
+
+    ''' <summary>The unit normal Su × Sv of the face's surface (its orientation not applied).</summary>
+    Friend Function Normal(f As BrepFace, u As Double, v As Double) As Vector3d
+      Dim su, sv As Vector3d
+      Derivatives(f.UnderlyingSurface(), u, v, su, sv)
+      Dim n As Vector3d = Vector3d.CrossProduct(su, sv)
+      n.Unitize()
+      Return n
+    End Function
+
+    ''' <summary>Newton steps towards the foot of p on the surface, kept while they stay in the trimmed region and get closer.</summary>
+    Friend Function Refine(f As BrepFace, p As Point3d, uv As Point2d) As Point2d
+      If BrepTessellation.IsAffine(f.UnderlyingSurface()) Then Return uv
+      For i As Integer = 1 To 6
+        Dim su, sv As Vector3d
+        Derivatives(f.UnderlyingSurface(), uv.X, uv.Y, su, sv)
+        Dim r As Vector3d = p - f.PointAt(uv.X, uv.Y)
+        Dim a As Double = su * su, b As Double = su * sv, c As Double = sv * sv
+        Dim det As Double = a * c - b * b
+        If Math.Abs(det) < 1.0E-300 Then Exit For
+        Dim du As Double = (c * (r * su) - b * (r * sv)) / det, dv As Double = (a * (r * sv) - b * (r * su)) / det
+        Dim nuv As New Point2d(uv.X + du, uv.Y + dv)
+        If Not InRegion(f, nuv) OrElse f.PointAt(nuv.X, nuv.Y).DistanceTo(p) > r.Length Then Exit For
+        uv = nuv
+      Next
+      Return uv
+    End Function
+
+    ''' <summary>Inside the outer loop and outside the holes.</summary>
+    Friend Function InRegion(f As BrepFace, uv As Point2d) As Boolean
+      For Each lp As BrepLoop In f.Loops
+        Dim inside As Boolean = BrepTessellation.Inside(lp.Polygon(), uv)
+        If inside <> (lp.LoopType = BrepLoopType.Outer) Then Return False
+      Next
+      Return True
+    End Function
+
+    ''' <summary>The stretches of the iso line (u = c for dir 0, v = c for dir 1) inside the face's trims.</summary>
+    Friend Function IsoSegments(f As BrepFace, dir As Integer, c As Double) As List(Of Point2d())
+      Dim hits As New List(Of Double)
+      For Each lp As BrepLoop In f.Loops
+        Dim poly As List(Of Point2d) = lp.Polygon()
+        For i As Integer = 0 To poly.Count - 1
+          Dim a As Point2d = poly(i), b As Point2d = poly((i + 1) Mod poly.Count)
+          Dim ac As Double = If(dir = 0, a.X, a.Y), bc As Double = If(dir = 0, b.X, b.Y)
+          If (ac > c) = (bc > c) Then Continue For
+          Dim f_ As Double = (c - ac) / (bc - ac)
+          hits.Add(If(dir = 0, a.Y + f_ * (b.Y - a.Y), a.X + f_ * (b.X - a.X)))
+        Next
+      Next
+      hits.Sort()
+      Dim segs As New List(Of Point2d())
+      For i As Integer = 0 To hits.Count - 2 Step 2
+        If dir = 0 Then
+          segs.Add({New Point2d(c, hits(i)), New Point2d(c, hits(i + 1))})
+        Else
+          segs.Add({New Point2d(hits(i), c), New Point2d(hits(i + 1), c)})
+        End If
+      Next
+      Return segs
+    End Function
+
+    ''' <summary>Curves chained end to end into closed loops (within tolerance); curves left over are dropped.</summary>
+    Friend Function ChainLoops(curves As List(Of Curve), tolerance As Double) As List(Of List(Of Brep.LoopPart))
+      Dim loops As New List(Of List(Of Brep.LoopPart))
+      Dim left As New List(Of Curve)(curves)
+      While left.Count > 0
+        Dim first As Curve = left(0)
+        left.RemoveAt(0)
+        Dim parts As New List(Of Brep.LoopPart) From {New Brep.LoopPart(first, False)}
+        Dim start As Point3d = first.PointAt(first.Domain.T0), tip As Point3d = first.PointAt(first.Domain.T1)
+        While tip.DistanceTo(start) > tolerance
+          Dim found As Boolean = False
+          For i As Integer = 0 To left.Count - 1
+            Dim c As Curve = left(i)
+            Dim s As Point3d = c.PointAt(c.Domain.T0), e As Point3d = c.PointAt(c.Domain.T1)
+            If s.DistanceTo(tip) <= tolerance Then
+              parts.Add(New Brep.LoopPart(c, False)) : tip = e
+            ElseIf e.DistanceTo(tip) <= tolerance Then
+              parts.Add(New Brep.LoopPart(c, True)) : tip = s
+            Else
+              Continue For
+            End If
+            left.RemoveAt(i)
+            found = True
+            Exit For
+          Next
+          If Not found Then Exit While
+        End While
+        If tip.DistanceTo(start) <= tolerance Then loops.Add(parts)
+      End While
+      Return loops
+    End Function
+
+    ''' <summary>The plane of a face on an affine surface, its normal turned with the face's orientation.</summary>
+    Friend Function TryGetOrientedPlane(f As BrepFace, ByRef plane As Plane) As Boolean
+      Dim srf As Surface = f.UnderlyingSurface()
+      If Not BrepTessellation.IsAffine(srf) Then Return False
+      Dim u As Interval = srf.Domain(0), v As Interval = srf.Domain(1)
+      Dim o As Point3d = srf.PointAt(u.T0, v.T0)
+      Dim x As Vector3d = srf.PointAt(u.T1, v.T0) - o, y As Vector3d = srf.PointAt(u.T0, v.T1) - o
+      If f.OrientationIsReversed Then y = -y
+      plane = New Plane(o, x, y)
+      Return plane.IsValid
+    End Function
+
+    ''' <summary>Parameters of the domain's ends and of the creases of the surface along direction dir.</summary>
+    Friend Function Creases(f As BrepFace, dir As Integer, angle As Double) As List(Of Double)
+      Const N As Integer = 64
+      Dim srf As Surface = f.UnderlyingSurface()
+      Dim d As Interval = srf.Domain(dir), other As Interval = srf.Domain(1 - dir)
+      Dim cuts As New List(Of Double) From {d.T0}
+      If Not BrepTessellation.IsAffine(srf) Then
+        For i As Integer = 1 To N - 1
+          Dim t As Double = d.ParameterAt(i / N), h As Double = d.Length / N / 2
+          Dim worst As Double = 0
+          For j As Integer = 0 To 4
+            Dim o As Double = other.ParameterAt(j / 4.0)
+            Dim before As Vector3d = Chord(srf, dir, t - h, t, o), after As Vector3d = Chord(srf, dir, t, t + h, o)
+            If before.Unitize() AndAlso after.Unitize() Then worst = Math.Max(worst, Math.Acos(Math.Max(-1, Math.Min(1, before * after))))
+          Next
+          Dim smooth As Double = 0
+          For Each t2 As Double In {t - h, t + h}
+            Dim b2 As Vector3d = Chord(srf, dir, t2 - h, t2, other.Mid), a2 As Vector3d = Chord(srf, dir, t2, t2 + h, other.Mid)
+            If b2.Unitize() AndAlso a2.Unitize() Then smooth = Math.Max(smooth, Math.Acos(Math.Max(-1, Math.Min(1, b2 * a2))))
+          Next
+          If worst > angle AndAlso worst > 3 * smooth Then cuts.Add(t)
+        Next
+      End If
+      cuts.Add(d.T1)
+      Return cuts
+    End Function
+
+    Private Function Chord(srf As Surface, dir As Integer, t0 As Double, t1 As Double, o As Double) As Vector3d
+      If dir = 0 Then Return srf.PointAt(t1, o) - srf.PointAt(t0, o)
+      Return srf.PointAt(o, t1) - srf.PointAt(o, t0)
+    End Function
+  End Module
+End Namespace
