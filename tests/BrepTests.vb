@@ -186,4 +186,48 @@ Public Class BrepTests
     Assert.Equal(2.0, Host.Output(Of Double)(c, 1)(0), 9)
     Assert.Equal(Math.Sqrt(3), Host.Output(Of Double)(c, 1)(1), 9)
   End Sub
+
+  <Fact>
+  Public Sub ObsoleteAreaAndVolumeOfGeometry()
+    Dim host As New Host()
+    Dim area = host.Place(Of AC.Component_AreaProperties_OBSOLETE)()
+    Dim moments = host.Place(Of AC.Component_AreaMoments_OBSOLETE)()
+    Dim volume = host.Place(Of AC.Component_VolumeProperties_OBSOLETE)()
+    Dim vmoments = host.Place(Of AC.Component_VolumeMoments_OBSOLETE)()
+    Dim block123 As Box = Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3))
+    Dim square As New PolylineCurve({New Point3d(0, 0, 0), New Point3d(2, 0, 0), New Point3d(2, 2, 0), New Point3d(0, 2, 0), New Point3d(0, 0, 0)})
+    host.Feed(area, 0, block123, New Rectangle3d(Plane.WorldXY, 3, 2), New LineCurve(New Point3d(0, 0, 0), New Point3d(1, 0, 0)))
+    host.Feed(moments, 0, square)
+    host.Feed(volume, 0, block123, Cube().Faces(0).DuplicateFace(False))
+    host.Feed(vmoments, 0, Mesh.CreateFromBox(Block(New Interval(0, 1), New Interval(0, 1), New Interval(0, 1)), 1, 1, 1))
+    host.Solve()
+    Assert.Equal({22.0, 6.0}, Host.Output(Of Double)(area, 0).Select(Function(v) Math.Round(v, 9)))
+    Near(New Point3d(0.5, 1, 1.5), Host.Output(Of Point3d)(area, 1)(0))
+    Near(New Point3d(1.5, 1, 0), Host.Output(Of Point3d)(area, 1)(1))
+    Assert.Contains("Curve must be closed for Area calculation", Errors(area, GH_RuntimeMessageLevel.Error))
+    ' a 2 x 2 square about its centroid: Ixx = Iyy = 2⁴/12 = 4/3, Izz = 8/3
+    Assert.Equal(4.0, Host.Output(Of Double)(moments, 0)(0), 9)
+    Near(New Point3d(1, 1, 0), Host.Output(Of Point3d)(moments, 1)(0))
+    Near(New Vector3d(4 / 3.0, 4 / 3.0, 8 / 3.0), Host.Output(Of Vector3d)(moments, 2)(0))
+    Assert.Equal(6.0, Host.Output(Of Double)(volume, 0)(0), 9)
+    Near(New Point3d(0.5, 1, 1.5), Host.Output(Of Point3d)(volume, 1)(0))
+    Assert.Contains("Volume cannot be reliably computed for an open brep.", Errors(volume, GH_RuntimeMessageLevel.Warning))
+    Assert.Equal(1.0, Host.Output(Of Double)(vmoments, 0)(0), 9)
+    Near(New Vector3d(1 / 6.0, 1 / 6.0, 1 / 6.0), Host.Output(Of Vector3d)(vmoments, 2)(0))
+  End Sub
+
+  <Fact>
+  Public Sub ClosestPointOnFaceEdgeAndCorner()
+    Dim host As New Host()
+    Dim c = host.Place(Of AC.Component_BRepClosestPoint)()
+    host.Feed(c, 0, New Point3d(0.25, 0.5, 3), New Point3d(3, 0.5, 0.5), New Point3d(2, 2, 2))
+    host.Feed(c, 1, Cube())
+    host.Solve()
+    Dim pts = Host.Output(Of Point3d)(c, 0)
+    Near(New Point3d(0.25, 0.5, 1), pts(0))
+    Near(New Point3d(1, 0.5, 0.5), pts(1))
+    Near(New Point3d(1, 1, 1), pts(2))
+    Assert.Equal({New Vector3d(0, 0, 1), New Vector3d(1, 0, 0), Vector3d.Zero}, Host.Output(Of Vector3d)(c, 1))
+    Assert.Equal({2.0, 2.0, Math.Round(Math.Sqrt(3), 12)}, Host.Output(Of Double)(c, 2).Select(Function(d) Math.Round(d, 12)))
+  End Sub
 End Class

@@ -882,6 +882,14 @@ Namespace Rhino.Geometry
       Return m_curve.PointAt(t)
     End Function
 
+    Public Overrides Function TryGetPolyline(ByRef polyline As Polyline) As Boolean
+      Return m_curve.TryGetPolyline(polyline)
+    End Function
+
+    Friend Overrides Function SampleParameters() As List(Of Double)
+      Return m_curve.SampleParameters()
+    End Function
+
     ''' <summary>A copy of the edge's curve.</summary>
     Public Overrides Function Duplicate() As GeometryBase
       Return m_curve.Duplicate()

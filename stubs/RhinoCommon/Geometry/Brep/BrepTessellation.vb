@@ -83,12 +83,21 @@ Namespace Rhino.Geometry
       End Set
     End Property
 
-    ''' <summary>The corners, when this is a plain polyline; else Nothing.</summary>
-    Friend ReadOnly Property Corners As List(Of Point3d)
-      Get
-        Return If(m_srf Is Nothing, New List(Of Point3d)(m_pts), Nothing)
-      End Get
-    End Property
+    ''' <summary>A polyline when the points are in 3D or the surface is affine.</summary>
+    Public Overrides Function TryGetPolyline(ByRef polyline As Polyline) As Boolean
+      If m_srf IsNot Nothing AndAlso Not BrepTessellation.IsAffine(m_srf) Then Return False
+      polyline = New Polyline()
+      For Each p As Point3d In m_pts
+        polyline.Add(If(m_srf Is Nothing, p, m_srf.PointAt(p.X, p.Y)))
+      Next
+      Return True
+    End Function
+
+    ''' <summary>Each segment's ends, with 64 steps between on a curved surface.</summary>
+    Friend Overrides Function SampleParameters() As List(Of Double)
+      Dim steps As Integer = If(m_srf Is Nothing OrElse BrepTessellation.IsAffine(m_srf), 1, 64)
+      Return UniformParameters(m_domain, steps * Math.Max(1, m_pts.Count - 1))
+    End Function
 
     Public Overrides Function PointAt(t As Double) As Point3d
       Dim s As Double = m_domain.NormalizedParameterAt(t) * (m_pts.Count - 1)
@@ -129,16 +138,11 @@ Namespace Rhino.Geometry
       Return pts
     End Function
 
-    ''' <summary>A polygon of the curve: a polyline's own corners, a straight curve's ends, else 240 even samples.</summary>
+    ''' <summary>A polygon of the curve: a polyline's own corners, else the curve's sample polyline.</summary>
     Friend Function Polygon(c As Curve) As List(Of Point3d)
-      If TypeOf c Is BrepEdge Then c = DirectCast(c, BrepEdge).EdgeCurve
-      Dim tc As BrepTraceCurve = TryCast(c, BrepTraceCurve)
-      If tc IsNot Nothing AndAlso tc.Corners IsNot Nothing Then Return tc.Corners
-      Dim pts As List(Of Point3d) = Sample(c, 240)
-      Dim a As Point3d = pts(0), b As Point3d = pts(pts.Count - 1)
-      Dim len As Double = a.DistanceTo(b)
-      If len > 0 AndAlso pts.TrueForAll(Function(p) p.DistanceTo(ClosestOnSegment(p, a, b)) <= 0.000000001 * len) Then Return New List(Of Point3d) From {a, b}
-      Return pts
+      Dim pl As Polyline = Nothing
+      If c.TryGetPolyline(pl) Then Return New List(Of Point3d)(pl)
+      Return New List(Of Point3d)(c.Sampled())
     End Function
 
     ''' <summary>Newell's normal of a closed polygon: its direction follows the winding, its length twice the area.</summary>

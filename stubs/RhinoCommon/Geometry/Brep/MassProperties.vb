@@ -1,6 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): area and volume mass properties, integrated exactly over
 ' flat triangles: a Brep's faces tessellated (BrepTessellation.FaceTriangles), a planar closed curve's fine polygon.
-' The errors given are the change from a tessellation half as fine (zero on affine faces). The tolerance and the
+' The errors given are the change from a tessellation half as fine (zero on affine faces). The overload over a list
+' of curves is in Curves/AreaMassProperties.Curves.vb. The tolerance and the
 ' flags of the Compute overloads are accepted; every moment is always computed.
 Imports System.Collections.Generic
 
@@ -60,6 +61,18 @@ Namespace Rhino.Geometry
       Return sums
     End Function
 
+    ''' <summary>The mesh's faces, quads cut along A–C.</summary>
+    Public Shared Function OfMesh(mesh As Mesh, solid As Boolean) As MassSums
+      Dim sums As New MassSums()
+      For i As Integer = 0 To mesh.Faces.Count - 1
+        Dim f As MeshFace = mesh.Faces(i)
+        Dim a As Point3d = mesh.Vertices.Point3dAt(f.A), b As Point3d = mesh.Vertices.Point3dAt(f.B), c As Point3d = mesh.Vertices.Point3dAt(f.C)
+        sums.Add(a, b, c, solid)
+        If f.IsQuad Then sums.Add(a, c, mesh.Vertices.Point3dAt(f.D), solid)
+      Next
+      Return sums
+    End Function
+
     ''' <summary>The region inside a closed planar curve, as the fan of its polygon, signed along the polygon's normal.</summary>
     Public Shared Function OfCurve(curve As Curve, count As Integer) As MassSums
       Dim sums As New MassSums()
@@ -77,6 +90,10 @@ Namespace Rhino.Geometry
   ''' <summary>What area and volume properties share: the moments from the sums, and their errors from a coarser run.</summary>
   Public MustInherit Class MassPropertiesBase
     Friend m_fine, m_coarse As MassSums
+
+    Friend Sub New()
+      Me.New(New MassSums(), New MassSums())
+    End Sub
 
     Friend Sub New(fine As MassSums, coarse As MassSums)
       m_fine = fine : m_coarse = coarse
@@ -124,13 +141,13 @@ Namespace Rhino.Geometry
       Return New Vector3d(Math.Sqrt(Math.Abs(inertia.X / mass)), Math.Sqrt(Math.Abs(inertia.Y / mass)), Math.Sqrt(Math.Abs(inertia.Z / mass)))
     End Function
 
-    Public ReadOnly Property Centroid As Point3d
+    Friend ReadOnly Property SumsCentroid As Point3d
       Get
         Return CentroidOf(m_fine)
       End Get
     End Property
 
-    Public ReadOnly Property CentroidError As Vector3d
+    Friend ReadOnly Property SumsCentroidError As Vector3d
       Get
         Return Err(CentroidOf(m_fine) - Point3d.Origin, CentroidOf(m_coarse) - Point3d.Origin)
       End Get
@@ -209,26 +226,19 @@ Namespace Rhino.Geometry
     End Property
   End Class
 
-  Public Class AreaMassProperties
+  Partial Public Class AreaMassProperties
     Inherits MassPropertiesBase
 
     Friend Const Divisions As Integer = 64
 
-    Friend Sub New(fine As MassSums, coarse As MassSums)
-      MyBase.New(fine, coarse)
+    Friend Sub New()
     End Sub
 
-    Public ReadOnly Property Area As Double
-      Get
-        Return Mass
-      End Get
-    End Property
-
-    Public ReadOnly Property AreaError As Double
-      Get
-        Return MassError
-      End Get
-    End Property
+    ''' <summary>Area, centroid and their errors go to the plain properties (shared with the curve-region overload).</summary>
+    Friend Sub New(fine As MassSums, coarse As MassSums)
+      MyBase.New(fine, coarse)
+      Area = Mass : AreaError = MassError : Centroid = SumsCentroid : CentroidError = SumsCentroidError
+    End Sub
 
     Public Shared Function Compute(brep As Brep) As AreaMassProperties
       If brep Is Nothing Then Return Nothing
@@ -237,6 +247,16 @@ Namespace Rhino.Geometry
 
     Public Shared Function Compute(brep As Brep, area As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As AreaMassProperties
       Return Compute(brep)
+    End Function
+
+    ''' <summary>Exact over the mesh's flat faces, so the errors are zero.</summary>
+    Public Shared Function Compute(mesh As Mesh) As AreaMassProperties
+      If mesh Is Nothing Then Return Nothing
+      Return New AreaMassProperties(MassSums.OfMesh(mesh, False), MassSums.OfMesh(mesh, False))
+    End Function
+
+    Public Shared Function Compute(mesh As Mesh, area As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As AreaMassProperties
+      Return Compute(mesh)
     End Function
 
     Public Shared Function Compute(surface As Surface) As AreaMassProperties
@@ -259,19 +279,6 @@ Namespace Rhino.Geometry
       Return Compute(closedPlanarCurve, Brep.DefaultTolerance)
     End Function
 
-    ''' <summary>The sum over the closed planar curves (each region counted with its own winding).</summary>
-    Public Shared Function Compute(closedPlanarCurves As IEnumerable(Of Curve), area As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As AreaMassProperties
-      If closedPlanarCurves Is Nothing Then Return Nothing
-      Dim fine As New MassSums(), coarse As New MassSums()
-      Dim any As Boolean = False
-      For Each c As Curve In closedPlanarCurves
-        Dim one As AreaMassProperties = Compute(c, Brep.DefaultTolerance)
-        If one Is Nothing Then Return Nothing
-        fine.Merge(one.m_fine) : coarse.Merge(one.m_coarse)
-        any = True
-      Next
-      Return If(any, New AreaMassProperties(fine, coarse), Nothing)
-    End Function
   End Class
 
   Public Class VolumeMassProperties
@@ -295,10 +302,32 @@ Namespace Rhino.Geometry
       End Get
     End Property
 
-    ''' <summary>By the divergence theorem over the faces' tessellation; Nothing for a Brep that is not solid.</summary>
+    Public ReadOnly Property Centroid As Point3d
+      Get
+        Return SumsCentroid
+      End Get
+    End Property
+
+    Public ReadOnly Property CentroidError As Vector3d
+      Get
+        Return SumsCentroidError
+      End Get
+    End Property
+
+    ''' <summary>By the divergence theorem over the faces' tessellation (an open Brep counts as closed through the origin).</summary>
     Public Shared Function Compute(brep As Brep) As VolumeMassProperties
-      If brep Is Nothing OrElse Not brep.IsSolid Then Return Nothing
+      If brep Is Nothing Then Return Nothing
       Return New VolumeMassProperties(MassSums.OfBrep(brep, True, Divisions), MassSums.OfBrep(brep, True, Divisions \ 2))
+    End Function
+
+    ''' <summary>By the divergence theorem over the mesh's faces (an open mesh counts as closed through the origin).</summary>
+    Public Shared Function Compute(mesh As Mesh) As VolumeMassProperties
+      If mesh Is Nothing Then Return Nothing
+      Return New VolumeMassProperties(MassSums.OfMesh(mesh, True), MassSums.OfMesh(mesh, True))
+    End Function
+
+    Public Shared Function Compute(mesh As Mesh, volume As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As VolumeMassProperties
+      Return Compute(mesh)
     End Function
 
     Public Shared Function Compute(brep As Brep, volume As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As VolumeMassProperties
