@@ -1,4 +1,4 @@
-' Stand-in for Grasshopper (host of Surface Components): the goo and parameter types of mesh faces, meshing settings and 2D domains, and their Add...Parameter calls.
+' Stand-in for Grasshopper (host of Surface Components): the goo and parameter types of mesh faces and meshing settings, and their Add...Parameter calls.
 Imports Grasshopper.Kernel.Parameters
 Imports Grasshopper.Kernel.Types
 Imports Rhino.Geometry
@@ -59,36 +59,6 @@ Namespace Grasshopper.Kernel.Types
       Return "Mesh Settings"
     End Function
   End Class
-
-  Public Class GH_Interval2D
-    Inherits GH_Goo(Of UVInterval)
-    Public Sub New()
-    End Sub
-    Public Sub New(value As UVInterval)
-      MyBase.New(value)
-    End Sub
-    Public Overrides ReadOnly Property IsValid As Boolean
-      Get
-        Return m_value.IsValid
-      End Get
-    End Property
-    Public Overrides ReadOnly Property TypeName As String
-      Get
-        Return "Domain²"
-      End Get
-    End Property
-    Public Overrides ReadOnly Property TypeDescription As String
-      Get
-        Return "A two-dimensional domain"
-      End Get
-    End Property
-    Public Overrides Function Duplicate() As IGH_Goo
-      Return New GH_Interval2D(m_value)
-    End Function
-    Public Overrides Function ToString() As String
-      Return String.Format("{0} To {1} x {2} To {3}", m_value.U.T0, m_value.U.T1, m_value.V.T0, m_value.V.T1)
-    End Function
-  End Class
 End Namespace
 
 Namespace Grasshopper.Kernel.Parameters
@@ -120,18 +90,6 @@ Namespace Grasshopper.Kernel.Parameters
       SetPersistentValue(value)
     End Sub
   End Class
-
-  Public Class Param_Interval2D
-    Inherits GH_PersistentParam(Of GH_Interval2D)
-    Public Sub New()
-      MyBase.New(New GH_InstanceDescription("Domain²", "Dom²", "Contains a collection of two-dimensional domains", "Params", "Primitive"))
-    End Sub
-    Public Overrides ReadOnly Property ComponentGuid As Guid
-      Get
-        Return New Guid("{3C1E2A4B-7D55-4E0B-9C8F-0A61F2B7D303}")
-      End Get
-    End Property
-  End Class
 End Namespace
 
 Namespace Grasshopper.Kernel
@@ -141,9 +99,6 @@ Namespace Grasshopper.Kernel
     End Function
     Public Function Register_MeshFaceParam(name As String, nickname As String, description As String, access As GH_ParamAccess) As Integer
       Return AddMeshFaceParameter(name, nickname, description, access)
-    End Function
-    Public Function AddInterval2DParameter(name As String, nickname As String, description As String, access As GH_ParamAccess) As Integer
-      Return Add(New Param_Interval2D(), name, nickname, description, access)
     End Function
   End Class
 End Namespace
