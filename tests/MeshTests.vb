@@ -390,4 +390,152 @@ Public Class MeshTests
     host2.Solve()
     Assert.Equal({"Direction cannot be a zero-length vector"}, c2.RuntimeMessages(GH_RuntimeMessageLevel.Error))
   End Sub
+
+  Private Shared Function Volume(m As Mesh) As Double
+    Dim sum As Double = 0
+    For i As Integer = 0 To m.Faces.Count - 1
+      Dim f = m.Faces(i)
+      Dim a As New Vector3d(m.Vertices.Point3dAt(f.A)), b As New Vector3d(m.Vertices.Point3dAt(f.B)), c As New Vector3d(m.Vertices.Point3dAt(f.C)), d As New Vector3d(m.Vertices.Point3dAt(f.D))
+      sum += (a * Vector3d.CrossProduct(b, c) + a * Vector3d.CrossProduct(c, d)) / 6
+    Next
+    Return sum
+  End Function
+
+  Private Shared Function Box(x0 As Double, y0 As Double, z0 As Double, s As Double) As Box
+    Return New Box(Plane.WorldXY, New Interval(x0, x0 + s), New Interval(y0, y0 + s), New Interval(z0, z0 + s))
+  End Function
+
+  Private Shared Function Length(c As Curve) As Double
+    Return c.GetLength()
+  End Function
+
+  <Fact>
+  Public Sub MeshBrepAndSimpleMesh()
+    Dim host As New Host()
+    Dim m = host.Place(Of Component_MeshBRep)()
+    host.Feed(m, 0, Brep.CreateFromBox(Box(0, 0, 0, 2)))
+    Dim s = host.Place(Of Component_MeshBrepSimple)()
+    host.Feed(s, 0, Brep.CreateFromBox(Box(0, 0, 0, 2)))
+    host.Solve()
+    Dim rm = Host.Output(Of Mesh)(m, 0)(0)
+    Assert.Equal(24.0, Area(rm), 6)
+    Assert.Equal(8.0, Math.Abs(Volume(rm)), 6)
+    Assert.True(rm.IsClosed)
+    ' Each side is one quad of its own four corners.
+    Dim rs = Host.Output(Of Mesh)(s, 0)(0)
+    Assert.Equal(6, rs.Faces.Count)
+    Assert.Equal(24, rs.Vertices.Count)
+    Assert.True(Enumerable.Range(0, 6).All(Function(i) rs.Faces(i).IsQuad))
+    Assert.Equal(24.0, Area(rs), 6)
+  End Sub
+
+  <Fact>
+  Public Sub FaceBoundariesBothVersions()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshFaceBoundaries)()
+    host.Feed(c, 0, TriangleAndQuad())
+    Dim o = host.Place(Of Component_MeshFaceBoundaries_OBSOLETE)()
+    host.Feed(o, 0, TriangleAndQuad())
+    host.Solve()
+    For Each comp In {DirectCast(c, IGH_Component), o}
+      Dim b = Host.Output(Of Curve)(comp, 0)
+      Assert.Equal(4 + 2 * Math.Sqrt(2), Length(b(0)), 9)
+      Assert.Equal(6.0, Length(b(1)), 9)
+      Assert.True(b(1).IsClosed)
+    Next
+  End Sub
+
+  <Fact>
+  Public Sub MeshMeshCrossingLoop()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshMeshIntersect)()
+    host.Feed(c, 0, Cube(2))
+    host.Feed(c, 1, Mesh.CreateFromBox(Box(1, 1, 1, 2), 1, 1, 1))
+    host.Solve()
+    ' The boundaries of the cubes meet in six unit edges of their common cube [1,2]^3.
+    Dim x = Host.Output(Of Curve)(c, 0).Single()
+    Assert.True(x.IsClosed)
+    Assert.Equal(6.0, Length(x), 6)
+  End Sub
+
+  <Fact>
+  Public Sub MeshCurvePoints()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshCurveIntersect)()
+    host.Feed(c, 0, Cube(2))
+    host.Feed(c, 1, New LineCurve(New Point3d(0.5, 1.2, -1), New Point3d(0.5, 1.2, 3)))
+    host.Solve()
+    Dim pts = Host.Output(Of Point3d)(c, 0)
+    Near(New Point3d(0.5, 1.2, 0), pts(0))
+    Near(New Point3d(0.5, 1.2, 2), pts(1))
+    ' The cube's sides come bottom, top, front, right, back, left.
+    Assert.Equal({0, 1}, Host.Output(Of Integer)(c, 1))
+  End Sub
+
+  <Fact>
+  Public Sub MeshSplitByCube()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshMeshSplit)()
+    host.Feed(c, 0, Grid(4, 4))
+    host.Feed(c, 1, Mesh.CreateFromBox(New Box(Plane.WorldXY, New Interval(1, 3), New Interval(1, 3), New Interval(-1, 1)), 1, 1, 1))
+    host.Solve()
+    Dim parts = Host.Output(Of Mesh)(c, 0)
+    Assert.Equal({12.0, 4.0}, parts.Select(Function(m) Math.Round(Area(m), 6)))
+  End Sub
+
+  <Fact>
+  Public Sub ShadowOfCube()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshShadow)()
+    host.Feed(c, 0, Cube(2))
+    host.Feed(c, 1, New Vector3d(1, 0, -1))
+    host.Solve()
+    ' Along (1, 0, -1) the cube falls on the 4 by 2 rectangle x + z, y.
+    Dim o = Host.Output(Of Curve)(c, 0).Single()
+    Assert.Equal(12.0, Length(o), 6)
+    Assert.Equal(4.0, o.GetBoundingBox(True).Max.X, 6)
+    Assert.Equal(0.0, o.GetBoundingBox(True).Max.Z, 6)
+
+    Dim host2 As New Host()
+    Dim c2 = host2.Place(Of Component_MeshShadow)()
+    host2.Feed(c2, 0, Grid(1, 1))
+    host2.Feed(c2, 1, Vector3d.XAxis)
+    host2.Solve()
+    Assert.Equal({"Shadows were not cast onto the plane"}, c2.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  <Fact>
+  Public Sub SectionOfCube()
+    Dim host As New Host()
+    Dim c = host.Place(Of SolidComponents.Component_MeshSection)()
+    host.Feed(c, 0, Cube(2))
+    host.Feed(c, 1, New Plane(New Point3d(0, 0, 1), Vector3d.ZAxis), New Plane(New Point3d(0, 0, 5), Vector3d.ZAxis))
+    host.Solve()
+    Dim x = Host.Output(Of Curve)(c, 0).Single()
+    Assert.True(x.IsClosed)
+    Assert.Equal(8.0, Length(x), 9)
+    Assert.Equal(1.0, x.PointAtStart.Z, 9)
+  End Sub
+
+  <Fact>
+  Public Sub MeshBooleans()
+    Dim host As New Host()
+    Dim u = host.Place(Of Component_MeshBooleanUnion)()
+    host.Feed(u, 0, Cube(2), Mesh.CreateFromBox(Box(1, 1, 1, 2), 1, 1, 1))
+    Dim i = host.Place(Of Component_MeshBooleanIntersection)()
+    host.Feed(i, 0, Cube(2))
+    host.Feed(i, 1, Mesh.CreateFromBox(Box(1, 1, 1, 2), 1, 1, 1))
+    Dim d = host.Place(Of Component_MeshBooleanDifference)()
+    host.Feed(d, 0, Cube(2))
+    host.Feed(d, 1, Mesh.CreateFromBox(Box(1, 1, 1, 2), 1, 1, 1))
+    Dim gone = host.Place(Of Component_MeshBooleanDifference)()
+    host.Feed(gone, 0, Cube(2))
+    host.Feed(gone, 1, Mesh.CreateFromBox(Box(-1, -1, -1, 4), 1, 1, 1))
+    host.Solve()
+    Assert.Equal(15.0, Volume(Host.Output(Of Mesh)(u, 0).Single()), 6)
+    Assert.Equal(1.0, Volume(Host.Output(Of Mesh)(i, 0).Single()), 6)
+    Assert.Equal(7.0, Volume(Host.Output(Of Mesh)(d, 0).Single()), 6)
+    Assert.True(Host.Output(Of Mesh)(d, 0)(0).IsClosed)
+    Assert.Equal({"Mesh Difference failed"}, gone.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
 End Class

@@ -18,6 +18,24 @@ Namespace Rhino.Geometry.Intersect
       Return If(best = Double.MaxValue, -1.0, best)
     End Function
 
+    ''' <summary>Where the polyline crosses the mesh, in order along the polyline, with the face of each point; a point on an edge between faces counts once.</summary>
+    Public Shared Function MeshPolyline(mesh As Mesh, curve As PolylineCurve, ByRef faceIds As Integer()) As Point3d()
+      Dim pl As Polyline = curve.ToPolyline()
+      Dim hits As New List(Of Tuple(Of Double, Point3d, Integer))
+      For i As Integer = 0 To pl.Count - 2
+        Dim a As Point3d = pl(i), d As Vector3d = pl(i + 1) - pl(i)
+        For Each tri In mesh.AllTriangles()
+          Dim t As Double = Mesh.RayTriangle(a, d, tri.Item2(0), tri.Item2(1), tri.Item2(2))
+          If Double.IsNaN(t) OrElse t < 0 OrElse t > 1 Then Continue For
+          Dim p As Point3d = a + d * t
+          If Not hits.Any(Function(h) h.Item2.DistanceTo(p) <= 1.0E-9) Then hits.Add(Tuple.Create(i + t, p, tri.Item1))
+        Next
+      Next
+      hits.Sort(Function(x, y) x.Item1.CompareTo(y.Item1))
+      faceIds = hits.Select(Function(h) h.Item3).ToArray()
+      Return hits.Select(Function(h) h.Item2).ToArray()
+    End Function
+
     ''' <summary>The section polylines: each face is cut where its boundary changes side (points on the plane count as above), and the cuts are chained through shared topology edges.</summary>
     Public Shared Function MeshPlane(mesh As Mesh, plane As Plane) As Polyline()
       Dim count As Integer

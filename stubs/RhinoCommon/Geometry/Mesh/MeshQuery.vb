@@ -54,8 +54,9 @@ Namespace Rhino.Geometry
     ''' <summary>Every triangle of the mesh as three points, with its face index.</summary>
     Friend Iterator Function AllTriangles() As IEnumerable(Of Tuple(Of Integer, Point3d()))
       For i As Integer = 0 To F.Count - 1
+        Dim f0 As MeshFace = F(i)
         For Each slots As Integer() In Triangles(i)
-          Yield Tuple.Create(i, slots.Select(Function(s) V(Corner(F(i), s))).ToArray())
+          Yield Tuple.Create(i, slots.Select(Function(s) V(Corner(f0, s))).ToArray())
         Next
       Next
     End Function

@@ -1,7 +1,8 @@
 ' Stand-in for RhinoCommon (host of Surface Components): MeshingParameters and the mesh makers (plane grids, boxes, Breps and surfaces).
-' Faces are meshed on a UV grid: the grid has at least GridMinCount quads (GridMaxCount caps it), and MaximumEdgeLength, when set,
-' refines it; SimplePlanes meshes planar faces with one quad row. JaggedSeams, RefineGrid, GridAngle, GridAspectRatio,
-' MinimumEdgeLength and the tolerances are kept but not honoured.
+' Brep faces are cut into triangles by the Brep's face tessellation (trims exact), split into sqrt(GridMinCount) divisions
+' of the domain each way (GridMaxCount caps it); MaximumEdgeLength, when set, raises the divisions of curved faces until
+' no edge is longer. Planar faces keep their fewest triangles whatever the settings. JaggedSeams, RefineGrid, SimplePlanes,
+' GridAngle, GridAspectRatio, MinimumEdgeLength and the tolerances are kept but not honoured.
 Namespace Rhino.Geometry
   Public Class MeshingParameters
     Public Property JaggedSeams As Boolean
@@ -64,6 +65,51 @@ Namespace Rhino.Geometry
           m.Faces.AddFace(a, a + 1, a + xCount + 2, a + xCount + 1)
         Next
       Next
+      Return m
+    End Function
+
+    ''' <summary>One mesh per face of the Brep, its triangles wound as the face's normal points, vertex normals from the triangles.</summary>
+    Public Shared Function CreateFromBrep(brep As Brep, meshingParameters As MeshingParameters) As Mesh()
+      If brep Is Nothing Then Return Nothing
+      Dim mp As MeshingParameters = If(meshingParameters, New MeshingParameters())
+      Dim n As Integer = Math.Max(1, CInt(Math.Ceiling(Math.Sqrt(Math.Max(1, mp.GridMinCount)))))
+      If mp.GridMaxCount > 0 Then n = Math.Max(1, Math.Min(n, CInt(Math.Floor(Math.Sqrt(mp.GridMaxCount)))))
+      Dim result As New List(Of Mesh)
+      For Each face As BrepFace In brep.Faces
+        Dim divisions As Integer = n
+        Dim m As Mesh = FaceMesh(face, divisions)
+        While mp.MaximumEdgeLength > 0 AndAlso divisions < 256
+          Dim longest As Double = Enumerable.Range(0, m.TopologyEdges.Count).Select(Function(e) m.TopologyEdges.EdgeLine(e).Length).DefaultIfEmpty(0).Max()
+          If longest <= mp.MaximumEdgeLength Then Exit While
+          Dim more As Integer = Math.Min(256, CInt(Math.Ceiling(divisions * longest / mp.MaximumEdgeLength)))
+          Dim finer As Mesh = FaceMesh(face, more)
+          If finer.Faces.Count = m.Faces.Count Then Exit While
+          m = finer : divisions = more
+        End While
+        If m.Faces.Count > 0 Then result.Add(m)
+      Next
+      Return result.ToArray()
+    End Function
+
+    Private Shared Function FaceMesh(face As BrepFace, divisions As Integer) As Mesh
+      Dim t As FaceTessellation = BrepTessellation.FaceTriangles(face, divisions)
+      Dim m As New Mesh()
+      m.V.AddRange(t.Points)
+      For Each tri As Integer() In t.Triangles
+        m.F.Add(New MeshFace(tri(0), tri(1), tri(2)))
+      Next
+      m.Touch()
+      m.CullUnusedVertices()
+      m.Normals.ComputeNormals()
+      Return m
+    End Function
+
+    ''' <summary>The surface's Brep meshed, its face meshes joined.</summary>
+    Public Shared Function CreateFromSurface(surface As Surface, meshingParameters As MeshingParameters) As Mesh
+      Dim parts As Mesh() = CreateFromBrep(surface.ToBrep(), meshingParameters)
+      If parts Is Nothing OrElse parts.Length = 0 Then Return Nothing
+      Dim m As New Mesh()
+      m.Append(parts)
       Return m
     End Function
 
