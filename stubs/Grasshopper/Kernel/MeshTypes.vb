@@ -1,4 +1,4 @@
-' Stand-in for Grasshopper (host of Surface Components): the goo and parameter types of mesh faces, meshing settings and 2D domains, and their Add...Parameter calls.
+' Stand-in for Grasshopper (host of Surface Components): the goo and parameter types of mesh faces and meshing settings, and their Add...Parameter calls.
 Imports Grasshopper.Kernel.Parameters
 Imports Grasshopper.Kernel.Types
 Imports Rhino.Geometry
