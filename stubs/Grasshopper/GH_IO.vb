@@ -10,6 +10,7 @@ Namespace GH_IO.Serialization
     Sub SetBoolean(itemName As String, itemValue As Boolean)
     Sub SetInt32(itemName As String, itemValue As Integer)
     Sub SetDouble(itemName As String, itemValue As Double)
+    Sub SetDouble(itemName As String, itemIndex As Integer, itemValue As Double)
   End Interface
 
   Public Interface GH_IReader
@@ -17,6 +18,7 @@ Namespace GH_IO.Serialization
     Function GetBoolean(itemName As String) As Boolean
     Function GetInt32(itemName As String) As Integer
     Function GetDouble(itemName As String) As Double
+    Function GetDouble(itemName As String, itemIndex As Integer) As Double
     Function TryGetBoolean(itemName As String, ByRef value As Boolean) As Boolean
     Function TryGetInt32(itemName As String, ByRef value As Integer) As Boolean
   End Interface
@@ -58,6 +60,11 @@ Namespace GH_IO.Serialization
       SetItem(itemName, itemValue)
     End Sub
 
+    ''' <summary>One of a numbered set of items under one name, kept as "name(index)".</summary>
+    Public Sub SetDouble(itemName As String, itemIndex As Integer, itemValue As Double) Implements GH_IWriter.SetDouble
+      SetItem(itemName & "(" & itemIndex & ")", itemValue)
+    End Sub
+
     Public Function ItemExists(itemName As String) As Boolean Implements GH_IReader.ItemExists
       Return Find(itemName) IsNot Nothing
     End Function
@@ -69,6 +76,9 @@ Namespace GH_IO.Serialization
     End Function
     Public Function GetDouble(itemName As String) As Double Implements GH_IReader.GetDouble
       Return CDbl(GetItem(itemName))
+    End Function
+    Public Function GetDouble(itemName As String, itemIndex As Integer) As Double Implements GH_IReader.GetDouble
+      Return CDbl(GetItem(itemName & "(" & itemIndex & ")"))
     End Function
     Public Function TryGetBoolean(itemName As String, ByRef value As Boolean) As Boolean Implements GH_IReader.TryGetBoolean
       If Not ItemExists(itemName) Then Return False

@@ -167,5 +167,17 @@ Namespace Grasshopper.Kernel
     Public Shared ReadOnly id_gh_surface As Guid = GetType(Types.GH_Surface).GUID
     Public Shared ReadOnly id_gh_brep As Guid = GetType(Types.GH_Brep).GUID
     Public Shared ReadOnly id_gh_mesh As Guid = GetType(Types.GH_Mesh).GUID
+    Public Shared ReadOnly id_gh_arc As Guid = TypeId("GH_Arc")
+    Public Shared ReadOnly id_gh_extrusion As Guid = TypeId("GH_Extrusion")
+    Public Shared ReadOnly id_gh_subd As Guid = TypeId("GH_SubD")
+
+    ''' <summary>The GUID of the goo type of that name in this assembly; for a type the stand-in lacks, a GUID made from the name that no type has.</summary>
+    Private Shared Function TypeId(name As String) As Guid
+      Dim t As Type = GetType(GH_TypeLib).Assembly.GetType("Grasshopper.Kernel.Types." & name)
+      If t IsNot Nothing Then Return t.GUID
+      Using md5 As Security.Cryptography.MD5 = Security.Cryptography.MD5.Create()
+        Return New Guid(md5.ComputeHash(System.Text.Encoding.UTF8.GetBytes(name)))
+      End Using
+    End Function
   End Class
 End Namespace

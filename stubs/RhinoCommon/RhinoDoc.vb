@@ -13,5 +13,6 @@ Namespace Rhino
     Public Property ModelAngleToleranceRadians As Double = Math.PI / 180.0
     ''' <summary>The stand-in document's units are millimetres.</summary>
     Public Property ModelUnitSymbol As String = "mm"
+    Public ReadOnly Property Views As New Rhino.DocObjects.Tables.ViewTable()
   End Class
 End Namespace

@@ -11,6 +11,27 @@ Namespace Grasshopper.Kernel
     ReadOnly Property Viewport As Rhino.Display.RhinoViewport
   End Interface
 
+  ''' <summary>What the canvas hands a preview: the pipeline to draw into and the viewport drawn for.</summary>
+  Public Class GH_PreviewArgs
+    Implements IGH_PreviewArgs
+    Public Sub New(display As Rhino.Display.DisplayPipeline, viewport As Rhino.Display.RhinoViewport)
+      _display = display
+      _viewport = viewport
+    End Sub
+    Private ReadOnly _display As Rhino.Display.DisplayPipeline
+    Private ReadOnly _viewport As Rhino.Display.RhinoViewport
+    Public ReadOnly Property Display As Rhino.Display.DisplayPipeline Implements IGH_PreviewArgs.Display
+      Get
+        Return _display
+      End Get
+    End Property
+    Public ReadOnly Property Viewport As Rhino.Display.RhinoViewport Implements IGH_PreviewArgs.Viewport
+      Get
+        Return _viewport
+      End Get
+    End Property
+  End Class
+
   Public Interface IGH_PreviewObject
     Property Hidden As Boolean
     ReadOnly Property IsPreviewCapable As Boolean
@@ -143,6 +164,12 @@ Namespace Grasshopper.Kernel
         Return Rhino.RhinoDoc.ActiveDoc.ModelAngleToleranceRadians
       End Get
     End Property
+
+    ''' <summary>Makes the init code (the text typed after the component's name) the persistent value of an input, when it converts to the input's type.</summary>
+    Protected Function AssignInitCodeToInputParameter(index As Integer, code As String) As Boolean
+      Dim param As IGH_TextAssignable = TryCast(_params.Input(index), IGH_TextAssignable)
+      Return param IsNot Nothing AndAlso param.AssignFromText(code)
+    End Function
 
     Protected MustOverride Sub RegisterInputParams(pManager As GH_InputParamManager)
     Protected MustOverride Sub RegisterOutputParams(pManager As GH_OutputParamManager)

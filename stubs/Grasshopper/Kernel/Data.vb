@@ -30,6 +30,12 @@ Namespace Grasshopper.Kernel.Data
       Return New GH_Path(list.ToArray())
     End Function
 
+    ''' <summary>The path without its first index: {0;3;5} gives {3;5}. A path of one index stays as it is.</summary>
+    Public Function CullFirstElement() As GH_Path
+      If _indices.Length <= 1 Then Return Me
+      Return New GH_Path(_indices.Skip(1).ToArray())
+    End Function
+
     Public Overrides Function ToString() As String
       Return "{" & String.Join(";", _indices) & "}"
     End Function
@@ -92,6 +98,19 @@ Namespace Grasshopper.Kernel.Data
         Return _branches.AsReadOnly()
       End Get
     End Property
+
+    Public Function Path(index As Integer) As GH_Path
+      Return _paths(index)
+    End Function
+
+    ''' <summary>Takes a branch and its path out of the tree.</summary>
+    Public Function RemovePath(path As GH_Path) As Boolean
+      Dim index As Integer = _paths.IndexOf(path)
+      If index < 0 Then Return False
+      _paths.RemoveAt(index)
+      _branches.RemoveAt(index)
+      Return True
+    End Function
 
     Public ReadOnly Property PathCount As Integer Implements IGH_Structure.PathCount
       Get

@@ -64,16 +64,56 @@ Namespace Grasshopper.Kernel
       Return _objects.FirstOrDefault(Function(o) o.InstanceGuid = instanceId)
     End Function
 
+    Private _abortRequested As Boolean
+
+    ''' <summary>Asks the running solution to stop: no object after the one solving now is solved.</summary>
+    Public Sub RequestAbortSolution()
+      _abortRequested = True
+    End Sub
+
+    ''' <summary>Whether the last solution was stopped by RequestAbortSolution.</summary>
+    Public ReadOnly Property AbortRequested As Boolean
+      Get
+        Return _abortRequested
+      End Get
+    End Property
+
     ''' <summary>Solves every active object, each after the objects its inputs are wired to.</summary>
     Public Sub NewSolution(expireAllObjects As Boolean)
+      _abortRequested = False
       Dim done As New HashSet(Of IGH_DocumentObject)
       For Each obj As IGH_DocumentObject In _objects.ToArray()
         Solve(obj, done)
       Next
     End Sub
 
+    ''' <summary>One undo record: its name, the object it belongs to and that object's state before the change.</summary>
+    Public Class GH_UndoRecord
+      Public Sub New(name As String, target As IGH_DocumentObject, state As GH_IO.Serialization.GH_Chunk)
+        Me.Name = name
+        Me.Target = target
+        Me.State = state
+      End Sub
+      Public ReadOnly Property Name As String
+      Public ReadOnly Property Target As IGH_DocumentObject
+      Public ReadOnly Property State As GH_IO.Serialization.GH_Chunk
+    End Class
+
+    Private ReadOnly _undo As New List(Of GH_UndoRecord)
+
+    ''' <summary>The undo records, oldest first.</summary>
+    Public ReadOnly Property UndoRecords As IList(Of GH_UndoRecord)
+      Get
+        Return _undo.AsReadOnly()
+      End Get
+    End Property
+
+    Friend Sub AddUndoRecord(record As GH_UndoRecord)
+      _undo.Add(record)
+    End Sub
+
     Private Sub Solve(obj As IGH_DocumentObject, done As HashSet(Of IGH_DocumentObject))
-      If Not done.Add(obj) Then Return
+      If _abortRequested OrElse Not done.Add(obj) Then Return
       For Each p As IGH_Param In ParamsOf(obj)
         If p.Kind = GH_ParamKind.output Then Continue For
         For Each s As IGH_Param In p.Sources
@@ -83,6 +123,7 @@ Namespace Grasshopper.Kernel
       Next
       Dim active As IGH_ActiveObject = TryCast(obj, IGH_ActiveObject)
       If active Is Nothing Then Return
+      If _abortRequested Then Return
       active.ClearData()
       active.CollectData()
       active.ComputeData()
@@ -112,6 +153,11 @@ Namespace Grasshopper.Kernel
   Public NotInheritable Class GH_UpgradeUtil
     Private Sub New()
     End Sub
+
+    ''' <summary>Swaps the components and moves the wires by parameter index.</summary>
+    Public Shared Function SwapComponents(oldComponent As IGH_Component, newId As Guid) As IGH_Component
+      Return SwapComponents(oldComponent, newId, True)
+    End Function
 
     ''' <summary>
     ''' Puts a new component of the given id where the old one is in its document; with migrateWires the

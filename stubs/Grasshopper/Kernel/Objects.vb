@@ -161,6 +161,14 @@ Namespace Grasshopper.Kernel
       If recompute AndAlso _document IsNot Nothing Then _document.NewSolution(False)
     End Sub
 
+    ''' <summary>Records this object's present state in its document's undo records, under the given name.</summary>
+    Public Sub RecordUndoEvent(name As String)
+      If _document Is Nothing Then Return
+      Dim state As New GH_IO.Serialization.GH_Chunk()
+      Write(state)
+      _document.AddUndoRecord(New GH_Document.GH_UndoRecord(name, Me, state))
+    End Sub
+
     Public Overridable Function Write(writer As GH_IO.Serialization.GH_IWriter) As Boolean
       writer.SetBoolean("Enabled", True)
       Return True

@@ -189,8 +189,14 @@ Namespace Grasshopper.Kernel
   End Interface
 
   ''' <summary>A parameter that also keeps data of its own, used when nothing is wired in.</summary>
+  ''' <summary>A parameter whose persistent data can be set from typed text.</summary>
+  Friend Interface IGH_TextAssignable
+    Function AssignFromText(text As String) As Boolean
+  End Interface
+
   Public MustInherit Class GH_PersistentParam(Of T As {Class, IGH_Goo})
     Inherits GH_Param(Of T)
+    Implements IGH_TextAssignable
 
     Private ReadOnly _persistent As New GH_Structure(Of T)
 
@@ -209,6 +215,23 @@ Namespace Grasshopper.Kernel
         Return _persistent.DataCount
       End Get
     End Property
+
+    ''' <summary>Replaces the persistent data with the given values, each cast to T.</summary>
+    Public Sub SetPersistentData(ParamArray values As Object())
+      _persistent.Clear()
+      For Each value As Object In values
+        SetPersistentValue(value)
+      Next
+    End Sub
+
+    ''' <summary>Sets the persistent data to the value that the text converts to; False, and nothing changed, when it does not convert.</summary>
+    Friend Function AssignFromText(text As String) As Boolean Implements IGH_TextAssignable.AssignFromText
+      Dim value As T = InstantiateT()
+      If value Is Nothing OrElse Not value.CastFrom(text) Then Return False
+      _persistent.Clear()
+      _persistent.Append(value)
+      Return True
+    End Function
 
     ''' <summary>Adds one value, cast to T, to the persistent data.</summary>
     Public Sub SetPersistentValue(value As Object)
