@@ -171,6 +171,19 @@ Namespace Grasshopper.Kernel
       Return param IsNot Nothing AndAlso param.AssignFromText(code)
     End Function
 
+    ''' <summary>Saves the preview flag with the component.</summary>
+    Public Overrides Function Write(writer As GH_IO.Serialization.GH_IWriter) As Boolean
+      If Not MyBase.Write(writer) Then Return False
+      writer.SetBoolean("Hidden", Hidden)
+      Return True
+    End Function
+
+    Public Overrides Function Read(reader As GH_IO.Serialization.GH_IReader) As Boolean
+      Dim hide As Boolean
+      If reader.TryGetBoolean("Hidden", hide) Then Hidden = hide
+      Return MyBase.Read(reader)
+    End Function
+
     Protected MustOverride Sub RegisterInputParams(pManager As GH_InputParamManager)
     Protected MustOverride Sub RegisterOutputParams(pManager As GH_OutputParamManager)
     Protected MustOverride Sub SolveInstance(DA As IGH_DataAccess)

@@ -248,6 +248,7 @@ Namespace Grasshopper.Kernel
     Private ReadOnly _types As New Dictionary(Of Guid, Type)
     Private ReadOnly _upgraders As New Dictionary(Of Guid, IGH_UpgradeObject)
     Private ReadOnly _libraries As New List(Of GH_AssemblyInfo)
+    Private ReadOnly _loaded As New Dictionary(Of Assembly, GH_AssemblyInfo)
 
     Public ReadOnly Property Libraries As IList(Of GH_AssemblyInfo)
       Get
@@ -261,9 +262,10 @@ Namespace Grasshopper.Kernel
       End Get
     End Property
 
-    ''' <summary>Reads the assembly's GH_AssemblyInfo, its public document object types with a parameterless constructor, and its upgraders.</summary>
+    ''' <summary>Reads (once) the assembly's GH_AssemblyInfo, its public document object types with a parameterless constructor, and its upgraders.</summary>
     Public Function LoadAssembly(assembly As Assembly) As GH_AssemblyInfo
       Dim info As GH_AssemblyInfo = Nothing
+      If _loaded.ContainsKey(assembly) Then Return _loaded(assembly)
       For Each t As Type In assembly.GetExportedTypes()
         If t.IsAbstract OrElse t.IsGenericTypeDefinition OrElse t.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
         If GetType(GH_AssemblyInfo).IsAssignableFrom(t) Then
@@ -277,6 +279,7 @@ Namespace Grasshopper.Kernel
           _upgraders(upgrader.UpgradeFrom) = upgrader
         End If
       Next
+      _loaded(assembly) = info
       Return info
     End Function
 
