@@ -83,6 +83,22 @@ Namespace Rhino.Geometry
       End Set
     End Property
 
+    ''' <summary>A polyline when the points are in 3D or the surface is affine.</summary>
+    Public Overrides Function TryGetPolyline(ByRef polyline As Polyline) As Boolean
+      If m_srf IsNot Nothing AndAlso Not BrepTessellation.IsAffine(m_srf) Then Return False
+      polyline = New Polyline()
+      For Each p As Point3d In m_pts
+        polyline.Add(If(m_srf Is Nothing, p, m_srf.PointAt(p.X, p.Y)))
+      Next
+      Return True
+    End Function
+
+    ''' <summary>Each segment's ends, with 64 steps between on a curved surface.</summary>
+    Friend Overrides Function SampleParameters() As List(Of Double)
+      Dim steps As Integer = If(m_srf Is Nothing OrElse BrepTessellation.IsAffine(m_srf), 1, 64)
+      Return UniformParameters(m_domain, steps * Math.Max(1, m_pts.Count - 1))
+    End Function
+
     Public Overrides Function PointAt(t As Double) As Point3d
       Dim s As Double = m_domain.NormalizedParameterAt(t) * (m_pts.Count - 1)
       Dim i As Integer = CInt(Math.Max(0, Math.Min(m_pts.Count - 2, Math.Floor(s))))
@@ -120,6 +136,13 @@ Namespace Rhino.Geometry
         pts.Add(c.PointAt(d.ParameterAt(i / count)))
       Next
       Return pts
+    End Function
+
+    ''' <summary>A polygon of the curve: a polyline's own corners, else the curve's sample polyline.</summary>
+    Friend Function Polygon(c As Curve) As List(Of Point3d)
+      Dim pl As Polyline = Nothing
+      If c.TryGetPolyline(pl) Then Return New List(Of Point3d)(pl)
+      Return New List(Of Point3d)(c.Sampled())
     End Function
 
     ''' <summary>Newell's normal of a closed polygon: its direction follows the winding, its length twice the area.</summary>
