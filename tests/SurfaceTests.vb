@@ -190,4 +190,83 @@ Public Class SurfaceTests
     Assert.True(b.IsSolid)
     Assert.Contains("You must supply equal amounts of parameters and radii", Warnings(bad))
   End Sub
+
+  ''' <summary>Cones of radius 1 and |-2| and height 2 standing on World XY: lateral areas pi sqrt(5) and 2 pi sqrt(8), tip (0,0,2).</summary>
+  <Fact>
+  Public Sub ConeStandsOnBasePlane()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_Cone)()
+    host.Feed(c, 1, 1.0, -2.0) : host.Feed(c, 2, 2.0)
+    host.Solve()
+    Dim cones = Host.Output(Of Brep)(c, 0)
+    Near(Math.PI * Math.Sqrt(5), Area(cones(0)))
+    Near(2 * Math.PI * Math.Sqrt(8), Area(cones(1)))
+    Assert.Equal(0.0, cones(1).GetBoundingBox(True).Min.Z, 9)
+    Assert.All(Host.Output(Of Point3d)(c, 1), Sub(t) Assert.Equal(Pt(0, 0, 2), t))
+  End Sub
+
+  ''' <summary>Cylinders of radius 1, lengths 3 and -2: areas 6 pi and 4 pi, the second below the plane.</summary>
+  <Fact>
+  Public Sub CylinderKeepsSignOfLength()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_Cylinder)()
+    host.Feed(c, 1, 1.0) : host.Feed(c, 2, 3.0, -2.0)
+    host.Solve()
+    Dim cyl = Host.Output(Of Brep)(c, 0)
+    Near(6 * Math.PI, Area(cyl(0)))
+    Near(4 * Math.PI, Area(cyl(1)))
+    Assert.Equal(-2.0, cyl(1).GetBoundingBox(True).Min.Z, 6)
+  End Sub
+
+  ''' <summary>A 4 x 2 plane surface (area 8, corner (4,2,0)); a zero-width Y interval warns.</summary>
+  <Fact>
+  Public Sub PlaneSurfaceSpansIntervalsAndWarnsOnZeroSize()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_PlaneSurface)()
+    host.Feed(c, 1, New Interval(4, 0)) : host.Feed(c, 2, New Interval(0, 2), New Interval(5, 5))
+    host.Solve()
+    Dim b = Host.Output(Of Brep)(c, 0).Single()
+    Near(8.0, Area(b))
+    Assert.Equal(Pt(4, 2, 0), b.GetBoundingBox(True).Max)
+    Assert.Contains("Plane surface cannot be constructed with zero dimensions", Warnings(c))
+  End Sub
+
+  ''' <summary>Quad spheres of radius 2 and |-1|: six faces joined into a solid, areas 16 pi and 4 pi.</summary>
+  <Fact>
+  Public Sub QuadSphereIsSixFaceSolid()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_QuadSphere)()
+    host.Feed(c, 1, 2.0, -1.0)
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0)
+    Assert.Equal(6, s(0).Faces.Count)
+    Assert.True(s(0).IsSolid)
+    Near(16 * Math.PI, Area(s(0)))
+    Near(4 * Math.PI, Area(s(1)))
+  End Sub
+
+  ''' <summary>Four points at distance 2 from (1,1,1) give that centre and radius 2; four coplanar points are an error.</summary>
+  <Fact>
+  Public Sub Sphere4PtFitsCentreAndRejectsCoplanar()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_Sphere4Pt)()
+    host.Feed(c, 0, Pt(3, 1, 1), Pt(0, 0, 0)) : host.Feed(c, 1, Pt(1, 3, 1), Pt(1, 0, 0))
+    host.Feed(c, 2, Pt(1, 1, 3), Pt(0, 1, 0)) : host.Feed(c, 3, Pt(-1, 1, 1), Pt(1, 1, 0))
+    host.Solve()
+    Assert.True(Host.Output(Of Point3d)(c, 0).Single().DistanceTo(Pt(1, 1, 1)) < 0.000000001)
+    Assert.Equal(2.0, Host.Output(Of Double)(c, 1).Single(), 9)
+    Assert.Contains("Sphere could not be fitted to points", Errors(c))
+  End Sub
+
+  ''' <summary>The world box round a line from (0,0,0) to (2,3,4) and a point at (-1,0,0): volumes 24 and 0.</summary>
+  <Fact>
+  Public Sub BoundingBoxObsoleteBoxesEachItem()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_BoundingBox_OBSOLETE)()
+    host.Feed(c, 0, Ln(Pt(0, 0, 0), Pt(2, 3, 4)), Pt(-1, 0, 0))
+    host.Solve()
+    Dim boxes = Host.Output(Of Box)(c, 0)
+    Assert.Equal(24.0, boxes(0).Volume, 9)
+    Assert.Equal(Pt(-1, 0, 0), boxes(1).Center)
+  End Sub
 End Class
