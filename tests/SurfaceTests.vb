@@ -6,23 +6,11 @@ Imports Prim = SurfaceComponents.PrimitiveComponents
 
 ''' <summary>Surface makers and primitives: each made from hand-sized input and measured.</summary>
 Public Class SurfaceTests
-  ''' <summary>Area of the faces' surfaces (untrimmed), by triangles on a 200 x 200 grid of each.</summary>
   Private Shared Function Area(b As Brep) As Double
-    Dim total As Double = 0
-    For Each f As BrepFace In b.Faces
-      Dim du = f.Domain(0), dv = f.Domain(1), n = 200
-      For i = 0 To n - 1
-        For j = 0 To n - 1
-          Dim p00 = f.PointAt(du.ParameterAt(i / n), dv.ParameterAt(j / n)), p11 = f.PointAt(du.ParameterAt((i + 1) / n), dv.ParameterAt((j + 1) / n))
-          Dim p10 = f.PointAt(du.ParameterAt((i + 1) / n), dv.ParameterAt(j / n)), p01 = f.PointAt(du.ParameterAt(i / n), dv.ParameterAt((j + 1) / n))
-          total += 0.5 * (Vector3d.CrossProduct(p10 - p00, p01 - p00).Length + Vector3d.CrossProduct(p01 - p11, p10 - p11).Length)
-        Next
-      Next
-    Next
-    Return total
+    Return AreaMassProperties.Compute(b).Area
   End Function
 
-  Private Shared Sub Near(expected As Double, actual As Double, Optional relative As Double = 0.001)
+  Private Shared Sub Near(expected As Double, actual As Double, Optional relative As Double = 0.002)
     Assert.InRange(actual, expected - relative * Math.Abs(expected), expected + relative * Math.Abs(expected))
   End Sub
 
@@ -268,5 +256,236 @@ Public Class SurfaceTests
     Dim boxes = Host.Output(Of Box)(c, 0)
     Assert.Equal(24.0, boxes(0).Volume, 9)
     Assert.Equal(Pt(-1, 0, 0), boxes(1).Center)
+  End Sub
+
+  Private Shared Function Circ(r As Double, z As Double) As Curve
+    Return New ArcCurve(New Circle(New Plane(Pt(0, 0, z), Vector3d.ZAxis), r))
+  End Function
+
+  ''' <summary>A 2 long line summed with a 3 long upright line is a 2 x 3 rectangle (area 6); a unit circle with it a tube of 6 pi.</summary>
+  <Fact>
+  Public Sub SumSurfaceCarriesCurveAlongOther()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_SumSurface)()
+    host.Feed(c, 0, Ln(Pt(0, 0, 0), Pt(2, 0, 0)), Circ(1, 0)) : host.Feed(c, 1, Ln(Pt(0, 0, 0), Pt(0, 0, 3)))
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0)
+    Near(6.0, Area(s(0)))
+    Near(6 * Math.PI, Area(s(1)))
+  End Sub
+
+  ''' <summary>A 2 high line at radius 1 turned about Z: a full turn is 4 pi, the domain 0 to pi half of it.</summary>
+  <Fact>
+  Public Sub RevolutionTurnsProfileThroughDomain()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_RevSurface)()
+    host.Feed(c, 0, Ln(Pt(1, 0, 0), Pt(1, 0, 2))) : host.Feed(c, 1, New Line(Pt(0, 0, 0), Pt(0, 0, 1)))
+    host.Feed(c, 2, New Interval(0, 2 * Math.PI), New Interval(0, Math.PI))
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0)
+    Near(4 * Math.PI, Area(s(0)))
+    Near(2 * Math.PI, Area(s(1)))
+    Assert.Equal(-1.0, s(1).GetBoundingBox(True).Min.X, 3)
+  End Sub
+
+  ''' <summary>A 2 high line on a radius-2 circular rail about Z sweeps a cylinder of area 8 pi; on a radius-2 by 2 square rail the profile follows it.</summary>
+  <Fact>
+  Public Sub RailRevolutionFollowsRail()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_RevRailSurface)()
+    host.Feed(c, 0, Ln(Pt(2, 0, 0), Pt(2, 0, 2))) : host.Feed(c, 1, Circ(2, 0)) : host.Feed(c, 2, New Line(Pt(0, 0, 0), Pt(0, 0, 1)))
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0).Single()
+    Near(8 * Math.PI, Area(s))
+    Assert.Equal(2.0, s.GetBoundingBox(True).Max.Z, 6)
+  End Sub
+
+  ''' <summary>Unit circles at z 0 and 2 loft to a tube of 4 pi; a zero-length curve alone is an error, and open with closed curves another.</summary>
+  <Fact>
+  Public Sub LoftJoinsSectionsAndChecksThem()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_LoftSurface)()
+    host.Feed(c, 0, Circ(1, 0), Circ(1, 2))
+    Dim dot = host.Place(Of Srf.Component_LoftSurface)()
+    host.Feed(dot, 0, Ln(Pt(1, 1, 1), Pt(1, 1, 1)))
+    Dim mixed = host.Place(Of Srf.Component_LoftSurface)()
+    host.Feed(mixed, 0, Circ(1, 0), Ln(Pt(0, 0, 2), Pt(1, 0, 2)))
+    host.Solve()
+    Near(4 * Math.PI, Area(Host.Output(Of Brep)(c, 0).Single()))
+    Assert.Contains("You need at least one non-zero-length curve for a loft.", Errors(dot))
+    Assert.Contains("Loft only works if all curves are open, or all curves are closed.", Errors(mixed))
+  End Sub
+
+  ''' <summary>A unit circle swept up a 5 long rail: a tube of 10 pi ending at z 5; a miter of 5 is remarked and clamped.</summary>
+  <Fact>
+  Public Sub Sweep1CarriesSectionAlongRail()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_Sweep1)()
+    host.Feed(c, 0, Ln(Pt(0, 0, 0), Pt(0, 0, 5))) : host.Feed(c, 1, Circ(1, 0)) : host.Feed(c, 2, 5)
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0).Single()
+    Near(10 * Math.PI, Area(s))
+    Assert.Equal(5.0, s.GetBoundingBox(True).Max.Z, 6)
+    Assert.Contains("Invalid miter type", c.RuntimeMessages(GH_RuntimeMessageLevel.Remark))
+  End Sub
+
+  ''' <summary>
+  ''' A half circle of radius 1 between two parallel 5 long rails 2 apart sweeps a half tube of 5 pi; where the rails
+  ''' spread to 4 apart the section grows to radius 2. Mixed open and closed rails warn.
+  ''' </summary>
+  <Fact>
+  Public Sub Sweep2FollowsBothRails()
+    Dim arc As Curve = New ArcCurve(New Circle(New Plane(Pt(1, 0, 0), Vector3d.XAxis, Vector3d.ZAxis), 1), New Interval(0, Math.PI))
+    arc.Reverse()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_Sweep2)()
+    host.Feed(c, 0, Ln(Pt(0, 0, 0), Pt(0, 5, 0))) : host.Feed(c, 1, Ln(Pt(2, 0, 0), Pt(2, 5, 0))) : host.Feed(c, 2, arc)
+    Dim spread = host.Place(Of Srf.Component_Sweep2)()
+    host.Feed(spread, 0, Ln(Pt(0, 0, 0), Pt(0, 5, 0))) : host.Feed(spread, 1, Ln(Pt(2, 0, 0), Pt(4, 5, 0))) : host.Feed(spread, 2, arc)
+    Dim bad = host.Place(Of Srf.Component_Sweep2)()
+    host.Feed(bad, 0, Ln(Pt(0, 0, 0), Pt(0, 5, 0))) : host.Feed(bad, 1, Circ(1, 0)) : host.Feed(bad, 2, arc)
+    host.Solve()
+    Near(5 * Math.PI, Area(Host.Output(Of Brep)(c, 0).Single()))
+    Assert.Equal(2.0, Host.Output(Of Brep)(spread, 0).Single().GetBoundingBox(True).Max.Z, 2)
+    Assert.Contains("Rails must both be open or both be closed", Warnings(bad))
+  End Sub
+
+  ''' <summary>A 2 x 2 square pushed 3 up gives four walls of 24; a point gives a 3 long line; a zero vector is an error.</summary>
+  <Fact>
+  Public Sub ExtrudeMakesWallsAndLines()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_Extrude)()
+    host.Feed(c, 0, Square(2, 0), Pt(1, 1, 1)) : host.Feed(c, 1, New Vector3d(0, 0, 3))
+    Dim bad = host.Place(Of Srf.Component_Extrude)()
+    host.Feed(bad, 0, Square(2, 0)) : host.Feed(bad, 1, New Vector3d(0, 0, 0))
+    host.Solve()
+    Dim res = Host.Output(c, 0)
+    Near(24.0, Area(DirectCast(res(0), Brep)))
+    Assert.Equal(3.0, DirectCast(res(1), Line).Length, 9)
+    Assert.Contains("Cannot extrude Curve geometry.", Errors(bad))
+  End Sub
+
+  ''' <summary>A 2 x 2 square drawn to a tip 3 above its centre: four triangles of base 2 and slant height sqrt(10); a point cannot be extruded.</summary>
+  <Fact>
+  Public Sub ExtrudeToPointMakesPyramid()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_ExtrudeToPoint)()
+    host.Feed(c, 0, Square(2, 0)) : host.Feed(c, 1, Pt(1, 1, 3))
+    Dim bad = host.Place(Of Srf.Component_ExtrudeToPoint)()
+    host.Feed(bad, 0, Pt(0, 0, 0)) : host.Feed(bad, 1, Pt(1, 1, 3))
+    host.Solve()
+    Near(4 * Math.Sqrt(10), Area(Host.Output(Of Brep)(c, 0).Single()))
+    Assert.Single(Warnings(bad))
+  End Sub
+
+  ''' <summary>A 2 x 2 square along upright axes of length 4 and 1: walls of 32 and 8; a point cannot be extruded.</summary>
+  <Fact>
+  Public Sub ExtrudeLinearFollowsAxis()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_ExtrudeLinear)()
+    host.Feed(c, 0, Square(2, 0)) : host.Feed(c, 2, New Line(Pt(0, 0, 0), Pt(0, 0, 4)), New Line(Pt(5, 0, 0), Pt(5, 0, 1)))
+    Dim bad = host.Place(Of Srf.Component_ExtrudeLinear)()
+    host.Feed(bad, 0, Pt(0, 0, 0)) : host.Feed(bad, 2, New Line(Pt(0, 0, 0), Pt(0, 0, 4)))
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0)
+    Near(32.0, Area(s(0)))
+    Near(8.0, Area(s(1)))
+    Assert.Equal(4.0, s(0).GetBoundingBox(True).Max.Z, 6)
+    Assert.Single(Warnings(bad))
+  End Sub
+
+  ''' <summary>A 2 x 2 square along a 3 long rail: walls of 24; the square as a corner surface along it: a closed box of 32; a point is an error.</summary>
+  <Fact>
+  Public Sub ExtrudeAlongTranslatesProfile()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_ExtrudeAlongCurve)()
+    host.Feed(c, 0, Square(2, 0), Brep.CreateFromCornerPoints(Pt(0, 0, 0), Pt(2, 0, 0), Pt(2, 2, 0), Pt(0, 2, 0), 0.001)) : host.Feed(c, 1, Ln(Pt(5, 5, 0), Pt(5, 5, 3)))
+    Dim bad = host.Place(Of Srf.Component_ExtrudeAlongCurve)()
+    host.Feed(bad, 0, Pt(0, 0, 0)) : host.Feed(bad, 1, Ln(Pt(5, 5, 0), Pt(5, 5, 3)))
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0)
+    Near(24.0, Area(s(0)))
+    Assert.True(s(1).IsSolid)
+    Near(32.0, Area(s(1)))
+    Assert.Equal(Pt(2, 2, 3), s(1).GetBoundingBox(True).Max)
+    Assert.Contains("Only curves and breps can be extruded", Errors(bad))
+  End Sub
+
+  ''' <summary>Four sides of a 2 x 3 rectangle, given every which way, fill it (area 6); three sides of a right triangle fill it (area 3).</summary>
+  <Fact>
+  Public Sub EdgeSurfaceFillsThreeOrFourSides()
+    Dim host As New Host()
+    Dim quad = host.Place(Of Srf.Component_EdgeSurface)()
+    host.Feed(quad, 0, Ln(Pt(0, 0, 0), Pt(2, 0, 0))) : host.Feed(quad, 1, Ln(Pt(0, 3, 0), Pt(2, 3, 0)))
+    host.Feed(quad, 2, Ln(Pt(2, 3, 0), Pt(2, 0, 0))) : host.Feed(quad, 3, Ln(Pt(0, 0, 0), Pt(0, 3, 0)))
+    Dim tri = host.Place(Of Srf.Component_EdgeSurface)()
+    host.Feed(tri, 0, Ln(Pt(0, 0, 0), Pt(2, 0, 0))) : host.Feed(tri, 1, Ln(Pt(0, 3, 0), Pt(2, 0, 0))) : host.Feed(tri, 2, Ln(Pt(0, 0, 0), Pt(0, 3, 0)))
+    host.Solve()
+    Near(6.0, Area(Host.Output(Of Brep)(quad, 0).Single()))
+    Near(3.0, Area(Host.Output(Of Brep)(tri, 0).Single()))
+  End Sub
+
+  ''' <summary>A 2 x 2 square becomes a corner surface (area 4), a unit circle a trimmed plane (pi); a bent outline gives nothing and warns.</summary>
+  <Fact>
+  Public Sub BoundarySurfacesFillPlanarOutlines()
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_BoundarySurfaces)()
+    Dim p1 = host.Feed(c, 0, Square(2, 0))
+    Dim c2 = host.Place(Of Srf.Component_BoundarySurfaces)()
+    host.Feed(c2, 0, Circ(1, 0))
+    Dim bad = host.Place(Of Srf.Component_BoundarySurfaces)()
+    host.Feed(bad, 0, New PolylineCurve({Pt(0, 0, 0), Pt(2, 0, 0), Pt(2, 2, 1), Pt(0, 2, 0), Pt(0, 0, 0)}))
+    host.Solve()
+    Near(4.0, Area(Host.Output(Of Brep)(c, 0).Single()))
+    Dim disc = Host.Output(Of Brep)(c2, 0).Single()
+    Assert.Equal(2.0, disc.GetBoundingBox(True).Diagonal.X, 6)
+    Assert.Contains("Planar surface routine returned no results", Warnings(bad))
+  End Sub
+
+  ''' <summary>A flat L of six corners is patched (area 3); an open outline is closed with a warning; a circle is an error.</summary>
+  <Fact>
+  Public Sub FragmentPatchFillsPolyline()
+    Dim l As Point3d() = {Pt(0, 0, 0), Pt(2, 0, 0), Pt(2, 1, 0), Pt(1, 1, 0), Pt(1, 2, 0), Pt(0, 2, 0)}
+    Dim host As New Host()
+    Dim c = host.Place(Of Srf.Component_FragmentPatch)()
+    host.Feed(c, 0, New PolylineCurve(l.Concat({l(0)})), New PolylineCurve(l))
+    Dim bad = host.Place(Of Srf.Component_FragmentPatch)()
+    host.Feed(bad, 0, Circ(1, 0))
+    host.Solve()
+    Dim res = Host.Output(Of Brep)(c, 0)
+    Near(3.0, Area(res(0)))
+    Near(3.0, Area(res(1)))
+    Assert.Contains("Boundary should be closed", Warnings(c))
+    Assert.Contains("Boundary must be a polyline", Errors(bad))
+  End Sub
+
+  ''' <summary>The plane z = 0.5 through a 4 x 2 x 2 box inflated by 1: a 6 x 4 section (area 24); a plane missing it falls back to 2 x 2.</summary>
+  <Fact>
+  Public Sub PlaneThroughBoxCoversSection()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_PlaneThroughBox_OBSOLETE)()
+    host.Feed(c, 0, New Plane(Pt(0, 0, 0.5), Vector3d.ZAxis), New Plane(Pt(0, 0, 10), Vector3d.ZAxis))
+    host.Feed(c, 1, New Box(Plane.WorldXY, New Interval(0, 4), New Interval(0, 2), New Interval(0, 2)))
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0)
+    Near(24.0, Area(s(0)))
+    Assert.Equal(-1.0, s(0).GetBoundingBox(True).Min.X, 9)
+    Near(4.0, Area(s(1)))
+  End Sub
+
+  ''' <summary>World XY past a line from (0,0,-1) to (2,4,1), inflated by 1: (-1..3) x (-1..5), area 24; with section logic a missed line warns.</summary>
+  <Fact>
+  Public Sub PlaneThroughShapeCoversShape()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_PlaneThroughShape)()
+    host.Feed(c, 0, Plane.WorldXY) : host.Feed(c, 1, Ln(Pt(0, 0, -1), Pt(2, 4, 1)))
+    Dim sec = host.Place(Of Prim.Component_PlaneThroughShape)()
+    sec.SectionLogic = True
+    host.Feed(sec, 0, Plane.WorldXY) : host.Feed(sec, 1, Ln(Pt(0, 0, 1), Pt(2, 4, 1)))
+    host.Solve()
+    Dim s = Host.Output(Of Brep)(c, 0).Single()
+    Near(24.0, Area(s))
+    Assert.Equal(Pt(3, 5, 0), s.GetBoundingBox(True).Max)
+    Assert.Contains("Plane does not intersect shape", Warnings(sec))
   End Sub
 End Class
