@@ -129,10 +129,6 @@ Namespace Rhino.Geometry
       Return MyBase.IsClosed(direction)
     End Function
 
-    Public Overrides Function IsPeriodic(direction As Integer) As Boolean
-      Return direction = 0 AndAlso IsClosed(0)
-    End Function
-
     Public Overrides Function Duplicate() As GeometryBase
       Return New RevSurface With {.m_curve = m_curve.DuplicateCurve(), .m_axis = m_axis, .m_angle = m_angle}
     End Function
@@ -146,7 +142,7 @@ Namespace Rhino.Geometry
   End Class
 
   ''' <summary>
-  ''' A profile (kept in world space) moved along the straight path from PathStart to PathEnd: u is the
+  ''' A profile (kept in world space) moved along the straight path from its start to its end: u is the
   ''' profile parameter, v runs from 0 to the path length (swapped after Transpose).
   ''' </summary>
   Partial Public Class Extrusion
@@ -158,18 +154,6 @@ Namespace Rhino.Geometry
 
     Public Sub New()
     End Sub
-
-    Public ReadOnly Property PathStart As Point3d
-      Get
-        Return m_start
-      End Get
-    End Property
-
-    Public ReadOnly Property PathEnd As Point3d
-      Get
-        Return m_end
-      End Get
-    End Property
 
     Public Property MiterPlaneNormalAtStart As Vector3d
     Public Property MiterPlaneNormalAtEnd As Vector3d

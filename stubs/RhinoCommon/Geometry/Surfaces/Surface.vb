@@ -29,10 +29,6 @@ Namespace Rhino.Geometry
       Return True
     End Function
 
-    Public Overridable Function IsPeriodic(direction As Integer) As Boolean
-      Return False
-    End Function
-
     ''' <summary>Box of a 41 x 41 grid of surface points.</summary>
     Public Overrides Function GetBoundingBox(accurate As Boolean) As BoundingBox
       Dim pts As New List(Of Point3d)
