@@ -259,4 +259,84 @@ Public Class SurfaceAnalysisTests
     Near(New Point3d(6, 2, 5), out(0).PointAtEnd)
     Near(New Point3d(6, 2, 6), out(1).PointAtEnd)
   End Sub
+  ''' <summary>A 10 x 5 rectangle with its face flipped, as a Brep.</summary>
+  Private Shared Function FlippedRect() As Brep
+    Dim b = Brep.CreateFromSurface(Rect(10, 5))
+    b.Flip()
+    Return b
+  End Function
+
+  ''' <summary>Legacy Evaluate Surface on a flipped rectangle: the normal follows the flip (-Z), the legacy frame does not (+Z) and says so.</summary>
+  <Fact>
+  Public Sub EvaluateSurfaceObsoleteLegacyFrame()
+    Dim host As New Host()
+    Dim c = host.Place(Of AnalysisComponents.Component_EvaluateSurface_OBSOLETE)()
+    c.CorrectFrame = False
+    host.Feed(c, 0, FlippedRect())
+    host.Feed(c, 1, New Point3d(2, 3, 0), New Point3d(4, 1, 0))
+    host.Solve()
+    Near(New Point3d(4, 1, 0), Host.Output(Of Point3d)(c, 0)(1))
+    Near(-Vector3d.ZAxis, Host.Output(Of Vector3d)(c, 1)(0))
+    Near(Vector3d.ZAxis, Host.Output(Of Plane)(c, 2)(0).ZAxis)
+    Assert.Contains("The current frame has not been flipped.", Messages(c, GH_RuntimeMessageLevel.Warning))
+  End Sub
+
+  ''' <summary>Surface Closest Point on a 10 x 5 rectangle: (2,3,4) drops to (2,3,0) at distance 4; (12,3,1) lands on the edge at (10,3,0), distance √5.</summary>
+  <Fact>
+  Public Sub SurfaceClosestPointOnRectangle()
+    Dim host As New Host()
+    Dim c = host.Place(Of AnalysisComponents.Component_SurfaceClosestPoint)()
+    host.Feed(c, 0, New Point3d(2, 3, 4), New Point3d(12, 3, 1))
+    host.Feed(c, 1, Rect(10, 5))
+    host.Solve()
+    Near(New Point3d(2, 3, 0), Host.Output(Of Point3d)(c, 0)(0))
+    Near(New Point3d(10, 3, 0), Host.Output(Of Point3d)(c, 0)(1))
+    Near(New Point3d(10, 3, 0), Host.Output(Of Point3d)(c, 1)(1))
+    Near(4, Host.Output(Of Double)(c, 2)(0))
+    Near(Math.Sqrt(5), Host.Output(Of Double)(c, 2)(1))
+  End Sub
+
+  ''' <summary>Reverse Surface: reversing U moves {0,0} to (10,0,0) and keeps the normal; adding W turns the normal down.</summary>
+  <Fact>
+  Public Sub ReverseSurfaceDirections()
+    Dim host As New Host()
+    Dim c = host.Place(Of SurfaceComponents.Component_ReverseSurface)()
+    host.Feed(c, 0, Rect(10, 5))
+    host.Feed(c, 1, True)
+    host.Feed(c, 2, False)
+    host.Feed(c, 3, False, True)
+    host.Solve()
+    Dim out = Host.Output(Of Brep)(c, 0)
+    Near(New Point3d(10, 0, 0), out(0).Faces(0).PointAt(0, 0))
+    Near(Vector3d.ZAxis, out(0).Faces(0).NormalAt(1, 1))
+    Near(-Vector3d.ZAxis, out(1).Faces(0).NormalAt(1, 1))
+  End Sub
+
+  ''' <summary>Offset Surface by 2: the rectangle rises to z = 2, the flipped one sinks to z = -2 (along its face normal), the trimmed triangle stays trimmed.</summary>
+  <Fact>
+  Public Sub OffsetSurfaceAlongFaceNormal()
+    Dim host As New Host()
+    Dim c = host.Place(Of SurfaceComponents.Component_OffsetSurface)()
+    host.Feed(c, 0, Rect(10, 5), FlippedRect(), Triangle())
+    host.Feed(c, 1, 2.0)
+    host.Solve()
+    Dim out = Host.Output(Of Brep)(c, 0)
+    Near(New Point3d(3, 4, 2), out(0).Faces(0).PointAt(3, 4))
+    Near(New Point3d(3, 4, -2), out(1).Faces(0).PointAt(3, 4))
+    Assert.False(out(2).IsSurface)
+    Near(2, Math.Abs(out(2).GetBoundingBox(True).Center.Z))
+  End Sub
+
+  ''' <summary>Offset Surface Loose by 1 moves each control point along the normal at its Greville point: the bowl's middle point (0,0,-2) to (0,0,-1), the rectangle's corner (10,5,0) to (10,5,1).</summary>
+  <Fact>
+  Public Sub OffsetSurfaceLooseMovesControlPoints()
+    Dim host As New Host()
+    Dim c = host.Place(Of SurfaceComponents.Component_OffsetSurfaceLoose)()
+    host.Feed(c, 0, Bowl(1), Rect(10, 5))
+    host.Feed(c, 1, 1.0)
+    host.Solve()
+    Dim out = Host.Output(Of Brep)(c, 0)
+    Near(New Point3d(0, 0, -1), out(0).Faces(0).ToNurbsSurface().Points.GetControlPoint(1, 1).Location)
+    Near(New Point3d(10, 5, 1), out(1).Faces(0).ToNurbsSurface().Points.GetControlPoint(1, 1).Location)
+  End Sub
 End Class
