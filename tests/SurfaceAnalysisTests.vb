@@ -53,6 +53,11 @@ Public Class SurfaceAnalysisTests
     Dim f = Host.Output(Of Plane)(c, 4)(0)
     Near(New Point3d(2, 3, 0), f.Origin)
     Near(Vector3d.ZAxis, f.ZAxis)
+    Dim bad = host.Place(Of AnalysisComponents.Component_EvaluateSurface)()
+    host.Feed(bad, 0, Rect(10, 5))
+    host.Feed(bad, 1, New Point3d(Double.NaN, 1, 0))
+    host.Solve()
+    Assert.Contains("Surface could not be evaluated at (NaN,1)", Messages(bad, GH_RuntimeMessageLevel.Error))
   End Sub
 
   ''' <summary>A sphere of radius 5 (normal outwards): Gaussian curvature 1/5² = 0.04, mean -1/5 at any point; a {uv} beyond the domain warns.</summary>
@@ -294,6 +299,11 @@ Public Class SurfaceAnalysisTests
     Near(New Point3d(10, 3, 0), Host.Output(Of Point3d)(c, 1)(1))
     Near(4, Host.Output(Of Double)(c, 2)(0))
     Near(Math.Sqrt(5), Host.Output(Of Double)(c, 2)(1))
+    Dim bad = host.Place(Of AnalysisComponents.Component_SurfaceClosestPoint)()
+    host.Feed(bad, 0, New Point3d(Double.NaN, 0, 0))
+    host.Feed(bad, 1, Rect(10, 5))
+    host.Solve()
+    Assert.Contains("Brep.GetClosestPoint failed", Messages(bad, GH_RuntimeMessageLevel.Error))
   End Sub
 
   ''' <summary>Reverse Surface: reversing U moves {0,0} to (10,0,0) and keeps the normal; adding W turns the normal down.</summary>
