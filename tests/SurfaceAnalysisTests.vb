@@ -189,14 +189,16 @@ Public Class SurfaceAnalysisTests
     Assert.True(Host.Output(Of Boolean)(lone, 1)(0))
   End Sub
 
-  ''' <summary>A rectangle is planar with its plane's origin under the box centre (5, 2.5, 0); the bowl is not planar.</summary>
+  ''' <summary>A rectangle is planar with its plane's origin under the box centre (5, 2.5, 0); the bowl is not, nor is a trimmed piece of it (tested on samples inside its trims).</summary>
   <Fact>
   Public Sub IsPlanarOfRectangleAndBowl()
     Dim host As New Host()
     Dim c = host.Place(Of AnalysisComponents.Component_SurfaceIsPlanar)()
-    host.Feed(c, 0, Rect(10, 5), Bowl(1))
+    Dim corner = Brep.CreatePlanarBreps(New PolylineCurve(New Point3d() {New Point3d(0, 0, 0), New Point3d(0.5, 0, 0), New Point3d(0, 0.5, 0), New Point3d(0, 0, 0)}))(0)
+    host.Feed(c, 0, Rect(10, 5), Bowl(1), Brep.CreateTrimmedSurface(corner.Faces(0), Bowl(1), 0.01))
     host.Solve()
-    Assert.Equal({True, False}, Host.Output(Of Boolean)(c, 0))
+    Assert.Equal({True, False, False}, Host.Output(Of Boolean)(c, 0))
+    Assert.Equal("", Messages(c, GH_RuntimeMessageLevel.Warning))
     Dim p = Host.Output(Of Plane)(c, 1)(0)
     Near(New Point3d(5, 2.5, 0), p.Origin)
     Near(1, Math.Abs(p.ZAxis.Z))
