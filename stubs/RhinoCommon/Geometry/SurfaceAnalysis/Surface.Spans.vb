@@ -1,4 +1,4 @@
-' Stand-in for RhinoCommon (host of Surface Components): spans of surfaces (the distinct knots of a NURBS surface; one span for any other surface) the NURBS form of a face, and the control point grid of a NurbsSurface with its Greville points.
+' Stand-in for RhinoCommon (host of Surface Components): spans of surfaces (the distinct knots of a NURBS surface; one span for any other surface), the NURBS form of a face, and the control point grid of a NurbsSurface with its Greville points.
 Namespace Rhino.Geometry
   Partial Public MustInherit Class Surface
     ''' <summary>The span boundaries in a direction: the domain's ends for a surface without knots.</summary>
