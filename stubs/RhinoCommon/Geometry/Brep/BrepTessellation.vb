@@ -93,9 +93,9 @@ Namespace Rhino.Geometry
       Return True
     End Function
 
-    ''' <summary>Each segment's ends, with 64 steps between on a curved surface.</summary>
+    ''' <summary>Each segment's ends, with 256 steps between on a curved surface.</summary>
     Friend Overrides Function SampleParameters() As List(Of Double)
-      Dim steps As Integer = If(m_srf Is Nothing OrElse BrepTessellation.IsAffine(m_srf), 1, 64)
+      Dim steps As Integer = If(m_srf Is Nothing OrElse BrepTessellation.IsAffine(m_srf), 1, 256)
       Return UniformParameters(m_domain, steps * Math.Max(1, m_pts.Count - 1))
     End Function
 

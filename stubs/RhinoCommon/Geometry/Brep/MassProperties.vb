@@ -1,6 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): area and volume mass properties, integrated exactly over
-' flat triangles: a Brep's faces tessellated (BrepTessellation.FaceTriangles), a planar closed curve's fine polygon.
-' The errors given are the change from a tessellation half as fine (zero on affine faces). The overload over a list
+' flat triangles: a Brep's faces tessellated (BrepTessellation.FaceTriangles) at two densities and extrapolated
+' (Richardson), a planar closed curve's fine polygon, a mesh's faces. The errors given are the change from the finer
+' tessellation to the extrapolated value (zero on affine faces), or from a polygon half as fine. The overload over a list
 ' of curves is in Curves/AreaMassProperties.Curves.vb. The tolerance and the
 ' flags of the Compute overloads are accepted; every moment is always computed.
 Imports System.Collections.Generic
@@ -40,6 +41,23 @@ Namespace Rhino.Geometry
       Next
       S(0) += m / d * (q(0) + sx * sx) : S(1) += m / d * (q(1) + sy * sy) : S(2) += m / d * (q(2) + sz * sz)
       S(3) += m / d * (q(3) + sx * sy) : S(4) += m / d * (q(4) + sy * sz) : S(5) += m / d * (q(5) + sz * sx)
+    End Sub
+
+    ''' <summary>Richardson's step for an error going with the square of the size: (4 fine - coarse) / 3.</summary>
+    Public Shared Function Extrapolate(fine As MassSums, coarse As MassSums) As MassSums
+      Dim r As New MassSums()
+      r.Mass = (4 * fine.Mass - coarse.Mass) / 3
+      r.First = (4 * fine.First - coarse.First) / 3
+      For i As Integer = 0 To 5
+        r.S(i) = (4 * fine.S(i) - coarse.S(i)) / 3
+      Next
+      Return r
+    End Function
+
+    ''' <summary>The Brep's sums extrapolated from two tessellations, and the finer of them (to measure the error by).</summary>
+    Public Shared Sub OfBrep(brep As Brep, solid As Boolean, ByRef best As MassSums, ByRef fine As MassSums)
+      fine = OfBrep(brep, solid, 64)
+      best = Extrapolate(fine, OfBrep(brep, solid, 32))
     End Sub
 
     Public Sub Merge(other As MassSums)
@@ -229,8 +247,6 @@ Namespace Rhino.Geometry
   Partial Public Class AreaMassProperties
     Inherits MassPropertiesBase
 
-    Friend Const Divisions As Integer = 64
-
     Friend Sub New()
     End Sub
 
@@ -242,7 +258,9 @@ Namespace Rhino.Geometry
 
     Public Shared Function Compute(brep As Brep) As AreaMassProperties
       If brep Is Nothing Then Return Nothing
-      Return New AreaMassProperties(MassSums.OfBrep(brep, False, Divisions), MassSums.OfBrep(brep, False, Divisions \ 2))
+      Dim best As MassSums = Nothing, fine As MassSums = Nothing
+      MassSums.OfBrep(brep, False, best, fine)
+      Return New AreaMassProperties(best, fine)
     End Function
 
     Public Shared Function Compute(brep As Brep, area As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As AreaMassProperties
@@ -284,8 +302,6 @@ Namespace Rhino.Geometry
   Public Class VolumeMassProperties
     Inherits MassPropertiesBase
 
-    Friend Const Divisions As Integer = 64
-
     Friend Sub New(fine As MassSums, coarse As MassSums)
       MyBase.New(fine, coarse)
     End Sub
@@ -317,7 +333,9 @@ Namespace Rhino.Geometry
     ''' <summary>By the divergence theorem over the faces' tessellation (an open Brep counts as closed through the origin).</summary>
     Public Shared Function Compute(brep As Brep) As VolumeMassProperties
       If brep Is Nothing Then Return Nothing
-      Return New VolumeMassProperties(MassSums.OfBrep(brep, True, Divisions), MassSums.OfBrep(brep, True, Divisions \ 2))
+      Dim best As MassSums = Nothing, fine As MassSums = Nothing
+      MassSums.OfBrep(brep, True, best, fine)
+      Return New VolumeMassProperties(best, fine)
     End Function
 
     ''' <summary>By the divergence theorem over the mesh's faces (an open mesh counts as closed through the origin).</summary>
