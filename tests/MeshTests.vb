@@ -538,4 +538,140 @@ Public Class MeshTests
     Assert.True(Host.Output(Of Mesh)(d, 0)(0).IsClosed)
     Assert.Equal({"Mesh Difference failed"}, gone.RuntimeMessages(GH_RuntimeMessageLevel.Error))
   End Sub
+
+  ''' <summary>Grid(2, 1) with dark red at vertex 1, green at 5 and blue at 4.</summary>
+  Private Shared Function Coloured() As Mesh
+    Dim m = Grid(2, 1)
+    m.VertexColors.CreateMonotoneMesh(Color.White)
+    m.VertexColors(1) = Color.FromArgb(200, 0, 0) : m.VertexColors(5) = Color.FromArgb(0, 100, 0) : m.VertexColors(4) = Color.FromArgb(0, 0, 100)
+    Return m
+  End Function
+
+  Private Shared Sub FeedText(host As Host, component As IGH_Component, index As Integer, text As String)
+    Dim source As New Grasshopper.Kernel.Parameters.Param_String()
+    source.SetPersistentValue(text)
+    host.Document.AddObject(source, False)
+    component.Params.Input(index).AddSource(source)
+  End Sub
+
+  <Fact>
+  Public Sub ClosestPointAndEval()
+    Dim host As New Host()
+    Dim cp = host.Place(Of Component_MeshClosestPoint)()
+    host.Feed(cp, 0, New Point3d(1.25, 0.5, 2), New Point3d(-1, 0.5, 0))
+    host.Feed(cp, 1, Coloured())
+    Dim ev = host.Place(Of Component_MeshEvaluate)()
+    host.Feed(ev, 0, Coloured())
+    ev.Params.Input(1).AddSource(cp.Params.Output(2))
+    host.Solve()
+    Near(New Point3d(1.25, 0.5, 0), Host.Output(Of Point3d)(cp, 0)(0))
+    Near(New Point3d(0, 0.5, 0), Host.Output(Of Point3d)(cp, 0)(1))
+    Assert.Equal({1, 0}, Host.Output(Of Integer)(cp, 1))
+    ' (1.25, 0.5) lies in the half A-C-D of face 1, 2, 5, 4: half of vertex 1, a quarter each of 5 and 4.
+    Assert.Equal("1[0.500;0.000;0.250;0.250]", Host.Output(cp, 2)(0))
+    Near(New Point3d(1.25, 0.5, 0), Host.Output(Of Point3d)(ev, 0)(0))
+    Assert.Equal(Vector3d.ZAxis, Host.Output(Of Vector3d)(ev, 1)(0))
+    Assert.Equal(Color.FromArgb(100, 25, 25).ToArgb(), Host.Output(Of Color)(ev, 2)(0).ToArgb())
+
+    Dim host2 As New Host()
+    Dim bad = host2.Place(Of Component_MeshEvaluate)()
+    host2.Feed(bad, 0, Coloured())
+    FeedText(host2, bad, 1, "7[0.25;0.25;0.25;0.25]")
+    host2.Solve()
+    Assert.Equal({"Mesh parameter has an invalid face index"}, bad.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  <Fact>
+  Public Sub ClosestPointOnEmptyMesh()
+    Dim host As New Host()
+    Dim cp = host.Place(Of Component_MeshClosestPoint)()
+    host.Feed(cp, 0, New Point3d(1, 1, 1))
+    host.Feed(cp, 1, New Mesh())
+    host.Solve()
+    Assert.Equal({"Closest point could not be solved"}, cp.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  <Fact>
+  Public Sub SphereExFromSixPatches()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshSphere2)()
+    host.Feed(c, 0, New Plane(New Point3d(1, 2, 3), Vector3d.ZAxis))
+    host.Solve()
+    ' Six patches of 5 x 5 quads on radius 10.
+    Dim m = Host.Output(Of Mesh)(c, 0)(0)
+    Assert.Equal(150, m.Faces.Count)
+    Assert.Equal(216, m.Vertices.Count)
+    Assert.All(m.Vertices.ToPoint3dArray(), Sub(p) Assert.Equal(10.0, p.DistanceTo(New Point3d(1, 2, 3)), 4))
+    Assert.True(m.IsClosed)
+
+    Dim host2 As New Host()
+    Dim c2 = host2.Place(Of Component_MeshSphere2)()
+    host2.Feed(c2, 2, 0)
+    host2.Solve()
+    Assert.Equal(6, Host.Output(Of Mesh)(c2, 0)(0).Faces.Count)
+    Assert.Equal({"At least one face is required."}, c2.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+  End Sub
+
+  <Fact>
+  Public Sub WeldAndUnweld()
+    Dim welded = Cube(2)
+    welded.Weld(Math.PI)
+    Dim host As New Host()
+    Dim w = host.Place(Of Component_MeshWeld)()
+    host.Feed(w, 0, Cube(2))
+    Dim u = host.Place(Of Component_MeshUnweld)()
+    host.Feed(u, 0, welded)
+    DirectCast(u.Params.Input(1), Grasshopper.Kernel.Parameters.Param_Number).UseDegrees = True
+    host.Feed(u, 1, 45.0)
+    host.Solve()
+    ' The 24 corners of the six sides meet at the cube's 8 corners; an unweld at 45 degrees parts them again.
+    Assert.Equal(8, Host.Output(Of Mesh)(w, 0)(0).Vertices.Count)
+    Dim r = Host.Output(Of Mesh)(u, 0)(0)
+    Assert.Equal(24, r.Vertices.Count)
+    Assert.Equal(-1.0F, r.Normals(r.Faces(0).A).Z)
+  End Sub
+
+  <Fact>
+  Public Sub SprayBlendsBySquareDistance()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshColourSpray)()
+    host.Feed(c, 0, Grid(2, 1))
+    host.Feed(c, 1, New Point3d(0, 0, 0), New Point3d(2, 1, 0))
+    host.Feed(c, 2, Color.Red, Color.Blue)
+    host.Solve()
+    ' Vertex 1 lies 1 from red and sqrt(2) from blue: weights 1 and 1/2.
+    Dim m = Host.Output(Of Mesh)(c, 0)(0)
+    Assert.Equal(Color.Red.ToArgb(), m.VertexColors(0).ToArgb())
+    Assert.Equal(Color.FromArgb(170, 0, 85).ToArgb(), m.VertexColors(1).ToArgb())
+
+    Dim host2 As New Host()
+    Dim c2 = host2.Place(Of Component_MeshColourSpray)()
+    host2.Feed(c2, 0, Grid(2, 1))
+    host2.Feed(c2, 1, New Point3d(0, 0, 0), New Point3d(2, 1, 0))
+    host2.Feed(c2, 2, Color.Red)
+    host2.Solve()
+    Assert.Equal({"You must supply equal numbers of points and colours"}, c2.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  <Fact>
+  Public Sub MeshSurfaceGrid()
+    Dim host As New Host()
+    Dim c = host.Place(Of Component_MeshSurfaceUV)()
+    host.Feed(c, 0, New PlaneSurface(Plane.WorldXY, New Interval(0, 4), New Interval(0, 2)))
+    host.Feed(c, 1, 4)
+    host.Feed(c, 2, 2)
+    Dim q = host.Place(Of Component_MeshSurfaceUV)()
+    host.Feed(q, 0, New PlaneSurface(Plane.WorldXY, New Interval(0, 4), New Interval(0, 2)))
+    host.Feed(q, 4, True)
+    host.Solve()
+    Dim m = Host.Output(Of Mesh)(c, 0)(0)
+    Assert.Equal(8, m.Faces.Count)
+    Assert.Equal(15, m.Vertices.Count)
+    Assert.Equal(8.0, Area(m), 9)
+    ' Equalized, the 5 x 5 grid is spaced by length: its second row lies at u = 0.8.
+    Dim e = Host.Output(Of Mesh)(q, 0)(0)
+    Assert.Equal(25, e.Faces.Count)
+    Assert.Equal(8.0, Area(e), 6)
+    Near(New Point3d(0.8, 0, 0), e.Vertices.Point3dAt(6))
+  End Sub
 End Class

@@ -273,7 +273,7 @@ Public Class GH_MeshPoint
       If Not String.IsNullOrEmpty(str) Then
         ' Requires at least one character before "[" and four non-empty parts separated by ";"
         ' inside the brackets, for example "5[0.25;0.25;0.5;0]".
-        If str Like "*?[*?;*?;*?;*?]" Then
+        If str Like "*?[[]*?;*?;*?;*?]" Then
           Dim left_index As Integer = str.IndexOf("["c)
           Dim right_index As Integer = str.LastIndexOf("]"c)
           ' The face index is the text before the first "[". The weights are the text between that

@@ -84,11 +84,6 @@ Namespace Grasshopper.Kernel.Parameters
         Return New Guid("{3C1E2A4B-7D55-4E0B-9C8F-0A61F2B7D302}")
       End Get
     End Property
-    ''' <summary>Replaces the persistent data with one value.</summary>
-    Public Sub SetPersistentData(value As GH_MeshingParameters)
-      PersistentData.Clear()
-      SetPersistentValue(value)
-    End Sub
   End Class
 End Namespace
 

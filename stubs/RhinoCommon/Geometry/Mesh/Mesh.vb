@@ -287,8 +287,9 @@ Namespace Rhino.Geometry
       Return m.V(index)
     End Function
 
+    ''' <summary>Sets the vertex, or adds it when index is Count.</summary>
     Public Function SetVertex(index As Integer, vertex As Point3d) As Boolean
-      m.V(index) = vertex
+      If index = m.V.Count Then m.V.Add(vertex) Else m.V(index) = vertex
       m.Touch()
       Return True
     End Function
@@ -499,8 +500,9 @@ Namespace Rhino.Geometry
       Return m.N.Count - 1
     End Function
 
+    ''' <summary>Sets the normal, or adds it when index is Count.</summary>
     Public Function SetNormal(index As Integer, normal As Vector3d) As Boolean
-      m.N(index) = Mesh.ToF(normal)
+      If index = m.N.Count Then m.N.Add(Mesh.ToF(normal)) Else m.N(index) = Mesh.ToF(normal)
       Return True
     End Function
 
@@ -585,8 +587,9 @@ Namespace Rhino.Geometry
       Return m.C.Count - 1
     End Function
 
+    ''' <summary>Sets the colour, or adds it when index is Count.</summary>
     Public Function SetColor(index As Integer, colour As Color) As Boolean
-      m.C(index) = colour
+      If index = m.C.Count Then m.C.Add(colour) Else m.C(index) = colour
       Return True
     End Function
 
