@@ -133,6 +133,15 @@ Namespace Rhino.Geometry
       End Get
     End Property
 
+    ''' <summary>Closed, with no topology edge bordering more than two faces.</summary>
+    Public ReadOnly Property IsSolid As Boolean
+      Get
+        If Not IsClosed Then Return False
+        Dim t As MeshTopologyEdgeList = TopologyEdges
+        Return Enumerable.Range(0, t.Count).All(Function(e) t.GetConnectedFaces(e).Length = 2)
+      End Get
+    End Property
+
     Public Sub Append(other As Mesh)
       If other Is Nothing Then Return
       Dim off As Integer = V.Count

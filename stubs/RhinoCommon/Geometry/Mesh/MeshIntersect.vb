@@ -60,6 +60,11 @@ Namespace Rhino.Geometry.Intersect
       Return Chain(links, pointOf).ToArray()
     End Function
 
+    ''' <summary>As MeshPlane; the cache and tolerance are accepted and not used.</summary>
+    Public Shared Function MeshPlane(mesh As Mesh, intersectionCache As MeshIntersectionCache, plane As Plane, tolerance As Double) As Polyline()
+      Return MeshPlane(mesh, plane)
+    End Function
+
     Friend Shared Function EdgeKey(a As Integer, b As Integer) As Long
       Return CLng(Math.Min(a, b)) * Integer.MaxValue + Math.Max(a, b)
     End Function

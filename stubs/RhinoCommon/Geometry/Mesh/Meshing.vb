@@ -5,6 +5,7 @@
 ' GridAngle, GridAspectRatio, MinimumEdgeLength and the tolerances are kept but not honoured.
 Namespace Rhino.Geometry
   Public Class MeshingParameters
+    Implements IDisposable
     Public Property JaggedSeams As Boolean
     Public Property RefineGrid As Boolean = True
     Public Property SimplePlanes As Boolean
@@ -17,6 +18,9 @@ Namespace Rhino.Geometry
     Public Property Tolerance As Double
     Public Property MinimumTolerance As Double
     Public Property RelativeTolerance As Double
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+    End Sub
 
     Public Function Duplicate() As MeshingParameters
       Return DirectCast(MemberwiseClone(), MeshingParameters)
