@@ -239,16 +239,19 @@ Namespace Grasshopper.Kernel
 
     Public Overridable ReadOnly Property IsPreviewCapable As Boolean Implements IGH_PreviewObject.IsPreviewCapable
       Get
-        Return _params.Output.Any(Function(p) TypeOf p Is IGH_PreviewObject)
+        Return _params.Output.Any(Function(p) GetType(IGH_GeometricGoo).IsAssignableFrom(p.Type))
       End Get
     End Property
 
+    ''' <summary>The box of the geometry in the outputs, which is what the component previews.</summary>
     Public Overridable ReadOnly Property ClippingBox As BoundingBox Implements IGH_PreviewObject.ClippingBox
       Get
         Dim box As BoundingBox = BoundingBox.Empty
         For Each p As IGH_Param In _params.Output
-          Dim preview As IGH_PreviewObject = TryCast(p, IGH_PreviewObject)
-          If preview IsNot Nothing Then box.Union(preview.ClippingBox)
+          For Each goo As IGH_Goo In p.VolatileData.AllData(True)
+            Dim geometry As IGH_GeometricGoo = TryCast(goo, IGH_GeometricGoo)
+            If geometry IsNot Nothing Then box.Union(geometry.Boundingbox)
+          Next
         Next
         Return box
       End Get
