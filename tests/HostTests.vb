@@ -16,6 +16,52 @@ Public Class HostTests
     GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(target, New Object() {New KeyEventArgs(key)})
   End Sub
 
+  ''' <summary>The host's upgrade: the plug-in is loaded, then each object's upgrader runs and the document solves.</summary>
+  Private Shared Function Upgrade(host As Host) As List(Of IGH_DocumentObject)
+    Grasshopper.Instances.ComponentServer.LoadAssembly(GetType(SurfaceComponentsInfo).Assembly)
+    Return host.Document.UpgradeObjects()
+  End Function
+
+  ''' <summary>A parameter like the output, wired to read from it.</summary>
+  Private Shared Function Recipient(host As Host, output As IGH_Param) As IGH_Param
+    Dim r As IGH_Param = GH_ComponentParamServer.CreateDuplicate(output)
+    host.Document.AddObject(r, False)
+    r.AddSource(output)
+    Return r
+  End Function
+
+  Private Shared Function Box(param As IGH_Param, index As Integer) As BoundingBox
+    Return DirectCast(param.VolatileData.AllData(True)(index), Grasshopper.Kernel.Types.IGH_GeometricGoo).Boundingbox
+  End Function
+
+  ''' <summary>Both old pipe components become the new ones in their place, with their sources and recipients, and solve.</summary>
+  <Fact>
+  Public Sub PipeUpgradersSwapComponentsAndKeepWires()
+    Dim host As New Host()
+    Dim rail As New LineCurve(New Point3d(0, 0, 0), New Point3d(10, 0, 0))
+    Dim old = host.Place(Of Component_PipeSurface_OBSOLETE)()
+    Dim railSource = host.Feed(old, 0, rail)
+    Dim radius = host.Feed(old, 1, 2.0)
+    Dim pipes = Recipient(host, old.Params.Output(0))
+    Dim oldEx = host.Place(Of Component_PipeSurfaceEx_OBSOLETE)()
+    host.Feed(oldEx, 0, rail)
+    host.Feed(oldEx, 1, 0.0, 10.0)
+    Dim radii = host.Feed(oldEx, 2, 1.0, 3.0)
+    Dim pipesEx = Recipient(host, oldEx.Params.Output(0))
+
+    Dim upgraded = Upgrade(host)
+    Dim pipe = Assert.IsType(Of Component_PipeSurface)(upgraded(0))
+    Dim pipeEx = Assert.IsType(Of Component_PipeSurfaceEx)(upgraded(1))
+    Assert.DoesNotContain(old, host.Document.Objects)
+    Assert.Same(railSource, pipe.Params.Input(0).Sources.Single())
+    Assert.Same(radius, pipe.Params.Input(1).Sources.Single())
+    Assert.Same(pipe.Params.Output(0), pipes.Sources.Single())
+    Assert.Same(radii, pipeEx.Params.Input(2).Sources.Single())
+    Assert.Same(pipeEx.Params.Output(0), pipesEx.Sources.Single())
+    Assert.Equal(2.0, Box(pipes, 0).Max.Z, 2)
+    Assert.Equal(3.0, Box(pipesEx, 0).Max.Z, 2)
+  End Sub
+
   ''' <summary>Loft Options builds one LoftOptions per Type; rebuild wins over refit; an unknown type is an error.</summary>
   <Fact>
   Public Sub LoftOptionsComponentBuildsOptions()
