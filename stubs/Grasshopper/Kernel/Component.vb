@@ -165,8 +165,9 @@ Namespace Grasshopper.Kernel
       End Get
     End Property
 
-    ''' <summary>Makes the init code (the text typed after the component's name) the persistent value of an input, when it converts to the input's type.</summary>
+    ''' <summary>Makes the init code (the text typed after the component's name) the persistent value of an input, when there is such an input and the text converts to its type.</summary>
     Protected Function AssignInitCodeToInputParameter(index As Integer, code As String) As Boolean
+      If index < 0 OrElse index >= _params.Input.Count Then Return False
       Dim param As IGH_TextAssignable = TryCast(_params.Input(index), IGH_TextAssignable)
       Return param IsNot Nothing AndAlso param.AssignFromText(code)
     End Function
