@@ -122,6 +122,7 @@ Public Class HostTests
     Assert.Equal(" Straight Closed Loft {Rebuild: 2}", edited.ToString())
     Assert.Equal(2D, numFit.Value)
     Assert.False(given.ClosedLoft)
+    ui.Dispose()
   End Sub
 
   ''' <summary>Param_LoftOptions: the single prompt stores defaults, the plural one cancels; its menu editor stores on Enter and restores on Escape.</summary>
@@ -142,6 +143,7 @@ Public Class HostTests
     PressKey(Find(Of NumericUpDown)(ui, "numFit"), Keys.Enter)
     Assert.Equal(" Closed Loft", param.VolatileData.AllData(True).Single().ToString())
 
+    menu.Dispose()
     menu = New ContextMenuStrip()
     param.AppendMenuItems(menu)
     ui = DirectCast(DirectCast(DirectCast(menu.Items(0), ToolStripMenuItem).DropDown.Items(0), ToolStripControlHost).Control, LoftOptionsUI)
@@ -149,6 +151,7 @@ Public Class HostTests
     Find(Of ComboBox)(ui, "cmbType").SelectedIndex = 2
     PressKey(ui, Keys.Escape)
     Assert.Equal(" Closed Loft", param.VolatileData.AllData(True).Single().ToString())
+    menu.Dispose()
   End Sub
 
   ''' <summary>LoftOptionsDialog is a modal Eto dialog holding LoftOptionsUI: OK closes it with True, Cancel with False.</summary>
@@ -163,6 +166,7 @@ Public Class HostTests
       Assert.Equal(ok, dialog.ShowModal())
       Assert.Same(form, dialog.UI.FindForm())
       Assert.Equal("Loft Options", form.Text)
+      dialog.Dispose()
     Next
   End Sub
 End Class
