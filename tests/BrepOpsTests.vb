@@ -95,4 +95,98 @@ Public Class BrepOpsTests
     Assert.Equal(1, overlaps.Count)
     Assert.Equal(1.0, overlaps(0).GetLength(), 6)
   End Sub
+
+  <Fact>
+  Public Sub SolidBooleansOfOverlappingCubes()
+    ' Unit cubes at 0 and at 0.5 share a cube of side 0.5 (volume 0.125).
+    Dim host As New Host()
+    Dim union = host.Place(Of SolidComponents.Component_BooleanUnion)()
+    host.Feed(union, 0, Cube(0, 0, 0, 1), Cube(0.5, 0.5, 0.5, 1))
+    Dim inter = host.Place(Of SolidComponents.Component_BooleanIntersection)()
+    host.Feed(inter, 0, Cube(0, 0, 0, 1))
+    host.Feed(inter, 1, Cube(0.5, 0.5, 0.5, 1), Cube(3, 0, 0, 1))
+    Dim diff = host.Place(Of SolidComponents.Component_BooleanDifference)()
+    host.Feed(diff, 0, Cube(0, 0, 0, 1))
+    host.Feed(diff, 1, Cube(0.5, 0.5, 0.5, 1), Cube(3, 0, 0, 1))
+    host.Solve()
+    Dim u = Host.Output(Of Brep)(union, 0)
+    Assert.Equal(1, u.Count)
+    Assert.True(u(0).IsSolid)
+    Assert.Equal(12, u(0).Faces.Count)
+    Assert.Equal(1.875, Volume(u(0)), 9)
+    Dim i = Host.Output(Of Brep)(inter, 0)
+    Assert.Equal(1, i.Count)
+    Assert.Equal(6, i(0).Faces.Count)
+    Assert.Equal(0.125, Volume(i(0)), 9)
+    Dim d = Host.Output(Of Brep)(diff, 0)
+    Assert.Equal(1, d.Count)
+    Assert.Equal(9, d(0).Faces.Count)
+    Assert.Equal(0.875, Volume(d(0)), 9)
+  End Sub
+
+  <Fact>
+  Public Sub SplitsAndTrimOfACubeByCubes()
+    Dim host As New Host()
+    ' Split by the cube at 0.5: the cube's skin outside it (six faces) and the corner inside it (three faces).
+    Dim split = host.Place(Of SolidComponents.Component_SplitBrep)()
+    host.Feed(split, 0, Cube(0, 0, 0, 1))
+    host.Feed(split, 1, Cube(0.5, 0.5, 0.5, 1))
+    ' A second cutter at -0.5 splits the outer skin again; the corner piece it misses stays.
+    Dim multi = host.Place(Of SolidComponents.Component_SplitBrepMultiple)()
+    host.Feed(multi, 0, Cube(0, 0, 0, 1))
+    host.Feed(multi, 1, Cube(0.5, 0.5, 0.5, 1), Cube(-0.5, -0.5, -0.5, 1))
+    ' Trim drops the corner inside the cutter.
+    Dim trim = host.Place(Of SolidComponents.Component_BooleanTrim)()
+    host.Feed(trim, 0, Cube(0, 0, 0, 1))
+    host.Feed(trim, 1, Cube(0.5, 0.5, 0.5, 1))
+    host.Solve()
+    Dim pieces = Host.Output(Of Brep)(split, 0)
+    Assert.Equal(2, pieces.Count)
+    Assert.Equal(6, pieces(0).Faces.Count)
+    Assert.Equal(3, pieces(1).Faces.Count)
+    Assert.Equal(3, Host.Output(Of Brep)(multi, 0).Count)
+    Dim trimmed = Host.Output(Of Brep)(trim, 0)
+    Assert.Equal(1, trimmed.Count)
+    Assert.Equal(6, trimmed(0).Faces.Count)
+    Assert.False(trimmed(0).IsSolid)
+  End Sub
+
+  <Fact>
+  Public Sub SplitThatMissesAndTrimByAnOpenShapeAreReported()
+    Dim host As New Host()
+    Dim split = host.Place(Of SolidComponents.Component_SplitBrep)()
+    host.Feed(split, 0, Cube(0, 0, 0, 1))
+    host.Feed(split, 1, Cube(3, 0, 0, 1))
+    Dim trim = host.Place(Of SolidComponents.Component_BooleanTrim)()
+    host.Feed(trim, 0, Cube(0, 0, 0, 1))
+    host.Feed(trim, 1, Brep.CreateFromSurface(New PlaneSurface(Plane.WorldXY, New Interval(0, 1), New Interval(0, 1))))
+    host.Solve()
+    Assert.Contains("Split did not succeed", split.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+    Assert.Equal(1, Host.Output(Of Brep)(split, 0).Count)
+    Assert.Contains("It is only possible to trim with closed Breps", trim.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+    Assert.Equal(6, Host.Output(Of Brep)(trim, 0)(0).Faces.Count)
+  End Sub
+
+  <Fact>
+  Public Sub BrepLineTreatsTheLineAsUnboundedAndObsoleteOneLimitsToFirst()
+    ' A short line inside the box still finds both walls x = 0 and x = 2.
+    Dim box As Brep = Brep.CreateFromBox(New BoundingBox(New Point3d(0, 0, 0), New Point3d(2, 1, 1)))
+    Dim pts = SolveBothWays(Of SolidComponents.Component_BRepLineIntersect)(
+      Sub(h, c)
+        h.Feed(c, 0, box)
+        h.Feed(c, 1, New Line(New Point3d(0.5, 0.5, 0.5), New Point3d(1, 0.5, 0.5)), New Line(New Point3d(1, 0.5, 0), New Point3d(1, 0.5, 0.2)))
+      End Sub, 1).Cast(Of Point3d)().OrderBy(Function(p) p.X + 10 * p.Z) ' bottom, walls, top.ToList()
+    Assert.Equal(4, pts.Count)
+    Assert.Equal(0.0, pts(0).DistanceTo(New Point3d(1, 0.5, 0)), 9)
+    Assert.Equal(0.0, pts(1).DistanceTo(New Point3d(0, 0.5, 0.5)), 9)
+    Assert.Equal(0.0, pts(2).DistanceTo(New Point3d(2, 0.5, 0.5)), 9)
+    Assert.Equal(0.0, pts(3).DistanceTo(New Point3d(1, 0.5, 1)), 9)
+    Dim host As New Host()
+    Dim old = host.Place(Of SolidComponents.Component_BRepLineIntersect_OBSOLETE)()
+    host.Feed(old, 0, box)
+    host.Feed(old, 1, New Line(New Point3d(-1, 0.5, 0.5), New Point3d(3, 0.5, 0.5)))
+    host.Feed(old, 2, True)
+    host.Solve()
+    Assert.Equal(1, Host.Output(Of Point3d)(old, 1).Count)
+  End Sub
 End Class
