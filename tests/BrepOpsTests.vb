@@ -189,4 +189,19 @@ Public Class BrepOpsTests
     host.Solve()
     Assert.Equal(1, Host.Output(Of Point3d)(old, 1).Count)
   End Sub
+
+  <Fact>
+  Public Sub BoxSlitsCutHalfSlotsIntoCrossingSlabsAndRejectACube()
+    ' Slabs 1 x 10 x 4 crossing at right angles: each loses half the 1 x 1 x 4 overlap, 40 - 2 = 38.
+    Dim host As New Host()
+    Dim c = host.Place(Of SolidComponents.Component_BoxSlits)()
+    host.Feed(c, 0, New Box(New BoundingBox(New Point3d(-0.5, -5, 0), New Point3d(0.5, 5, 4))), New Box(New BoundingBox(New Point3d(-5, -0.5, 0), New Point3d(5, 0.5, 4))), New Box(New BoundingBox(New Point3d(20, 0, 0), New Point3d(21, 1, 1))))
+    host.Solve()
+    ' The cube gets no Brep: only the two slabs come out.
+    Dim breps = Host.Output(Of Brep)(c, 0)
+    Assert.Equal(2, breps.Count)
+    Assert.Equal(38.0, Volume(breps(0)), 9)
+    Assert.Equal(38.0, Volume(breps(1)), 9)
+    Assert.Contains("Box must be a clear slab, in that one dimension is clearly shorter than the other two", c.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
 End Class
