@@ -8,23 +8,8 @@ Public Class BrepOpsTests
     Return Brep.CreateFromBox(New BoundingBox(New Point3d(x0, y0, z0), New Point3d(x0 + size, y0 + size, z0 + size)))
   End Function
 
-  ''' <summary>Volume enclosed by a Brep of planar faces: each loop's corners (one per trim) fanned from the first.</summary>
   Private Shared Function Volume(b As Brep) As Double
-    Dim v As Double = 0
-    For Each f As BrepFace In b.Faces
-      For Each lp As BrepLoop In f.Loops
-        Dim c As Curve = lp.To3dCurve()
-        Dim m As Integer = lp.Trims.Count
-        Dim p As New List(Of Vector3d)
-        For k As Integer = 0 To m - 1
-          p.Add(New Vector3d(c.PointAt(c.Domain.ParameterAt(k / m))))
-        Next
-        For k As Integer = 1 To m - 2
-          v += p(0) * Vector3d.CrossProduct(p(k), p(k + 1)) / 6
-        Next
-      Next
-    Next
-    Return v
+    Return VolumeMassProperties.Compute(b).Volume
   End Function
 
   ''' <summary>Solves the task-capable component with tasks on and off; both must give the same output values.</summary>
