@@ -56,6 +56,27 @@ Namespace Rhino.Geometry
     ''' neighbours merged into one face (outer loop and holes), and edges shared by the two faces they border.
     ''' </summary>
     Friend Shared Function FromPolygons(polys As List(Of Point3d())) As Brep
+      Return Build(Weld(polys))
+    End Function
+
+    ''' <summary>Polygons as loops of merged vertex indices, T-junctions mended; Source is each loop's polygon index.</summary>
+    Friend NotInheritable Class Welded
+      Public Verts As New List(Of Point3d)
+      Public Loops As New List(Of List(Of Integer))
+      Public Normals As New List(Of Vector3d)
+      Public Source As New List(Of Integer)
+      Public Tol As Double
+      Public Grid As PointGrid
+      Public Function Vid(p As Point3d) As Integer
+        Dim j As Integer = Grid.Find(p, Verts)
+        If j >= 0 Then Return j
+        Verts.Add(p)
+        Grid.Add(p, Verts.Count - 1)
+        Return Verts.Count - 1
+      End Function
+    End Class
+
+    Friend Shared Function Weld(polys As List(Of Point3d())) As Welded
       ' Merge vertices.
       Dim scale As Double = 1.0
       For Each p As Point3d() In polys
@@ -63,23 +84,14 @@ Namespace Rhino.Geometry
           scale = Math.Max(scale, Math.Max(Math.Abs(q.X), Math.Max(Math.Abs(q.Y), Math.Abs(q.Z))))
         Next
       Next
-      Dim tol As Double = 0.000001 * scale
-      Dim verts As New List(Of Point3d)
-      Dim grid As New PointGrid(tol)
-      Dim vid As Func(Of Point3d, Integer) =
-        Function(p As Point3d)
-          Dim j As Integer = grid.Find(p, verts)
-          If j >= 0 Then Return j
-          verts.Add(p)
-          grid.Add(p, verts.Count - 1)
-          Return verts.Count - 1
-        End Function
-      Dim loops As New List(Of List(Of Integer))
-      Dim normals As New List(Of Vector3d)
-      For Each p As Point3d() In polys
+      Dim w As New Welded With {.Tol = 0.000001 * scale}
+      w.Grid = New PointGrid(w.Tol)
+      Dim tol As Double = w.Tol, verts As List(Of Point3d) = w.Verts, loops As List(Of List(Of Integer)) = w.Loops
+      For pi As Integer = 0 To polys.Count - 1
+        Dim p As Point3d() = polys(pi)
         Dim l As New List(Of Integer)
         For Each q As Point3d In p
-          Dim i As Integer = vid(q)
+          Dim i As Integer = w.Vid(q)
           If l.Count = 0 OrElse l(l.Count - 1) <> i Then l.Add(i)
         Next
         While l.Count > 1 AndAlso l(0) = l(l.Count - 1)
@@ -89,7 +101,7 @@ Namespace Rhino.Geometry
         Dim n As Vector3d = BrepCurveSampling.NewellNormal(p)
         If n.Length <= tol * tol Then Continue For
         n.Unitize()
-        loops.Add(l) : normals.Add(n)
+        loops.Add(l) : w.Normals.Add(n) : w.Source.Add(pi)
       Next
       ' Mend T-junctions: put on each side every vertex lying inside it (vertices found by x through a sorted index).
       Dim order As Integer() = Enumerable.Range(0, verts.Count).ToArray()
@@ -128,6 +140,12 @@ Namespace Rhino.Geometry
         Next
         loops(li) = mended
       Next
+      Return w
+    End Function
+
+    Private Shared Function Build(wd As Welded) As Brep
+      Dim tol As Double = wd.Tol, verts As List(Of Point3d) = wd.Verts, loops As List(Of List(Of Integer)) = wd.Loops, normals As List(Of Vector3d) = wd.Normals
+      Dim vid As Func(Of Point3d, Integer) = AddressOf wd.Vid
       ' Group coplanar polygons joined by a shared side.
       Dim parent(loops.Count - 1) As Integer
       For i As Integer = 0 To loops.Count - 1 : parent(i) = i : Next
