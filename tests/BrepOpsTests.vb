@@ -189,4 +189,28 @@ Public Class BrepOpsTests
     Assert.Equal(38.0, Volume(breps(1)), 9)
     Assert.Contains("Box must be a clear slab, in that one dimension is clearly shorter than the other two", c.RuntimeMessages(GH_RuntimeMessageLevel.Error))
   End Sub
+
+  <Fact>
+  Public Sub BoundaryVolumeEnclosesTheCubeSixPlanesBoundAndWarnsForTwo()
+    ' Six 3 x 3 squares on the planes of the unit cube's faces, each reaching 1 past it: the cube, volume 1, six faces.
+    Dim sheets As New List(Of Object)
+    For Each n As Vector3d In {Vector3d.XAxis, Vector3d.YAxis, Vector3d.ZAxis}
+      For Each at As Double In {0.0, 1.0}
+        Dim pl As New Plane(New Point3d(0.5, 0.5, 0.5) + (at - 0.5) * n, n)
+        sheets.Add(Brep.CreateFromSurface(New PlaneSurface(pl, New Interval(-1.5, 1.5), New Interval(-1.5, 1.5))))
+      Next
+    Next
+    Dim host As New Host()
+    Dim c = host.Place(Of SolidComponents.Component_CreateSolid)()
+    host.Feed(c, 0, sheets.ToArray())
+    Dim open = host.Place(Of SolidComponents.Component_CreateSolid)()
+    host.Feed(open, 0, sheets(0), sheets(1))
+    host.Solve()
+    Dim solid = Host.Output(Of Brep)(c, 0)
+    Assert.Equal(1, solid.Count)
+    Assert.True(solid(0).IsSolid)
+    Assert.Equal(6, solid(0).Faces.Count)
+    Assert.Equal(1.0, Volume(solid(0)), 9)
+    Assert.Contains("Boundaries did not define a valid solid", open.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+  End Sub
 End Class
