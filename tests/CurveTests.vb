@@ -93,4 +93,66 @@ Public Class CurveTests
     Assert.Equal({"An empty A region was ignored."}, component.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
     Assert.Equal({"No valid curves remained after projection in Group A"}, component.RuntimeMessages(GH_RuntimeMessageLevel.Error))
   End Sub
+
+  Private Shared Function Square4() As Surface
+    Return New PlaneSurface(Plane.WorldXY, New Interval(0, 4), New Interval(0, 4))
+  End Function
+
+  ''' <summary>A polyline going down through the 4x4 square at (1,1) and back up at (3,2): two events, uv equal to xy, normals +Z, tangents down then up.</summary>
+  <Fact>
+  Public Sub SurfaceCurveFindsBothCrossings()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_SurfaceCurveIntersect)()
+    host.Feed(component, 0, Square4())
+    host.Feed(component, 1, New PolylineCurve({New Point3d(1, 1, 1), New Point3d(1, 1, -1), New Point3d(3, 2, -1), New Point3d(3, 2, 1)}))
+    host.Solve()
+    Dim pts = Host.Output(Of Point3d)(component, 1)
+    Assert.Equal(2, pts.Count)
+    Assert.True(pts(0).DistanceTo(New Point3d(1, 1, 0)) < 0.000001 AndAlso pts(1).DistanceTo(New Point3d(3, 2, 0)) < 0.000001)
+    Assert.True(Host.Output(Of Point3d)(component, 2)(1).DistanceTo(New Point3d(3, 2, 0)) < 0.0001)
+    Assert.Equal(1.0, Host.Output(Of Vector3d)(component, 3)(0).Z, 6)
+    Assert.Equal({0.5, 2.5}, Host.Output(Of Double)(component, 4).Select(Function(t) Math.Round(t, 4)))
+    Assert.Equal({-1.0, 1.0}, Host.Output(Of Vector3d)(component, 5).Select(Function(v) Math.Round(v.Z, 4)))
+  End Sub
+
+  ''' <summary>Two short lines above the square, carried on through it: hits at (1,1,0) and (3,3,0).</summary>
+  <Fact>
+  Public Sub SurfaceLineExtendsLinesThroughSurface()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_SurfaceLineIntersect)()
+    host.Feed(component, 0, Square4())
+    host.Feed(component, 1, New Line(New Point3d(1, 1, 2), New Point3d(1, 1, 3)), New Line(New Point3d(2, 3, 1), New Point3d(2.5, 3, 0.5)))
+    host.Solve()
+    Dim pts = Host.Output(Of Point3d)(component, 1)
+    Assert.Equal(2, pts.Count)
+    Assert.True(pts(0).DistanceTo(New Point3d(1, 1, 0)) < 0.000001 AndAlso pts(1).DistanceTo(New Point3d(3, 3, 0)) < 0.000001)
+    Assert.True(Host.Output(Of Point3d)(component, 2)(1).DistanceTo(New Point3d(3, 3, 0)) < 0.0001)
+    Assert.Equal(1.0, Host.Output(Of Vector3d)(component, 3)(1).Z, 6)
+  End Sub
+
+  ''' <summary>The obsolete version does not widen the flat square's box, so a line beside it cannot be carried through it.</summary>
+  <Fact>
+  Public Sub SurfaceLineObsoleteReportsMissedBox()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_SurfaceLineIntersect_OBSOLETE)()
+    host.Feed(component, 0, Square4())
+    host.Feed(component, 1, New Line(New Point3d(10, 10, 5), New Point3d(11, 10, 5)))
+    host.Solve()
+    Assert.Equal({"Ray could not be projected."}, component.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  ''' <summary>The square cut by the line x = 2 and by a circle of radius 0.5 at (1,1): the right half (8), the left half with a hole (8 - pi/4) and the disc (pi/4).</summary>
+  <Fact>
+  Public Sub SurfaceSplitCutsHalvesAndDisc()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_SurfaceCurveSplit)()
+    host.Feed(component, 0, Square4())
+    host.Feed(component, 1, New LineCurve(New Point3d(2, -1, 0), New Point3d(2, 5, 0)), New Circle(New Plane(New Point3d(1, 1, 0), Vector3d.ZAxis), 0.5))
+    host.Solve()
+    Dim areas = Host.Output(Of Brep)(component, 0).Select(Function(b) AreaMassProperties.Compute(b).Area).OrderBy(Function(a) a).ToList()
+    Assert.Equal(3, areas.Count)
+    Assert.Equal(Math.PI / 4, areas(0), 0.001)
+    Assert.Equal(8 - Math.PI / 4, areas(1), 0.001)
+    Assert.Equal(8.0, areas(2), 0.001)
+  End Sub
 End Class

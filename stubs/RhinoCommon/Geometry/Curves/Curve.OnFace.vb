@@ -4,48 +4,71 @@ Imports Clipper2Lib
 
 Namespace Rhino.Geometry
   Partial Public MustInherit Class Curve
-    ''' <summary>Closest UV points on the face of at least 128 samples along the curve.</summary>
-    Friend Function PullToUV(face As Surface) As List(Of Point2d)
+    ''' <summary>At least 128 parameters along the curve, its own samples included.</summary>
+    Private Function PullParameters() As List(Of Double)
       Dim ts As List(Of Double) = SampleParameters()
       Dim k As Integer = Math.Max(1, CInt(Math.Ceiling(128 / Math.Max(1, ts.Count - 1))))
-      Dim uv As New List(Of Point2d)
-      For i As Integer = 0 To ts.Count - 1
-        For j As Integer = If(i = 0, k, 1) To k
-          Dim t As Double = If(i = 0, ts(0), ts(i - 1) + (ts(i) - ts(i - 1)) * j / k)
-          Dim u As Double, v As Double
-          face.ClosestPoint(PointAt(t), u, v)
-          uv.Add(New Point2d(u, v))
+      Dim res As New List(Of Double) From {ts(0)}
+      For i As Integer = 1 To ts.Count - 1
+        For j As Integer = 1 To k
+          res.Add(ts(i - 1) + (ts(i) - ts(i - 1)) * j / k)
         Next
       Next
-      Return uv
+      Return res
     End Function
 
-    ''' <summary>The curve pulled onto the face: the parts whose closest points fall inside the face's trims, traced on its surface.</summary>
+    Private Function UVAt(face As Surface, t As Double) As Point2d
+      Dim u As Double, v As Double
+      face.ClosestPoint(PointAt(t), u, v)
+      Return New Point2d(u, v)
+    End Function
+
+    ''' <summary>Closest UV points on the face of at least 128 samples along the curve.</summary>
+    Friend Function PullToUV(face As Surface) As List(Of Point2d)
+      Return PullParameters().Select(Function(t) UVAt(face, t)).ToList()
+    End Function
+
+    ''' <summary>The curve pulled onto the face: the parts whose closest points fall inside the face's trims (ends found by bisection), traced on its surface.</summary>
     Public Function PullToBrepFace(face As BrepFace, tolerance As Double) As Curve()
-      Dim uv As List(Of Point2d) = PullToUV(face)
+      ' On the face: the closest point lies inside the trims, or on them with the curve there too.
+      Dim onFace As Func(Of Double, Boolean) =
+        Function(t)
+          Dim q As Point2d = UVAt(face, t)
+          Dim rel As PointFaceRelation = face.IsPointOnFace(q.X, q.Y)
+          Return rel = PointFaceRelation.Interior OrElse (rel = PointFaceRelation.Boundary AndAlso PointAt(t).DistanceTo(face.PointAt(q.X, q.Y)) <= Math.Max(tolerance, 0.01))
+        End Function
+      Dim edge As Func(Of Double, Double, Double) =
+        Function(inside, outside)
+          For k As Integer = 0 To 50
+            Dim m As Double = 0.5 * (inside + outside)
+            If onFace(m) Then inside = m Else outside = m
+          Next
+          Return inside
+        End Function
+      Dim ts As List(Of Double) = PullParameters()
+      Dim ins As List(Of Boolean) = ts.Select(onFace).ToList()
       Dim result As New List(Of Curve)
-      Dim run As New List(Of Point2d)
-      For i As Integer = 0 To uv.Count
-        If i < uv.Count AndAlso face.IsInsideTrims(uv(i)) Then
-          run.Add(uv(i))
-        Else
-          If run.Count > 1 Then result.Add(New BrepTraceCurve(face.UnderlyingSurface().DuplicateSurface(), run))
-          run = New List(Of Point2d)
-        End If
-      Next
+      Dim i As Integer = 0
+      While i < ts.Count
+        If Not ins(i) Then i += 1 : Continue While
+        Dim j As Integer = i
+        While j + 1 < ts.Count AndAlso ins(j + 1)
+          j += 1
+        End While
+        Dim run As New List(Of Point2d)
+        If i > 0 Then run.Add(UVAt(face, edge(ts(i), ts(i - 1))))
+        For k As Integer = i To j
+          run.Add(UVAt(face, ts(k)))
+        Next
+        If j < ts.Count - 1 Then run.Add(UVAt(face, edge(ts(j), ts(j + 1))))
+        If run.Count > 1 Then result.Add(New BrepTraceCurve(face.UnderlyingSurface().DuplicateSurface(), run))
+        i = j + 1
+      End While
       Return result.ToArray()
     End Function
   End Class
 
   Partial Public Class BrepFace
-    ''' <summary>Inside the outer loop's polygon and outside every inner one.</summary>
-    Friend Function IsInsideTrims(p As Point2d) As Boolean
-      For Each lp As BrepLoop In Loops
-        If BrepTessellation.Inside(lp.Polygon(), p) <> (lp.LoopType = BrepLoopType.Outer) Then Return False
-      Next
-      Return True
-    End Function
-
     ''' <summary>A Brep of the pieces the curves cut the face into, each on the face's surface with its own trims; Nothing when no curve reaches the face.</summary>
     Public Function Split(curves As IEnumerable(Of Curve), tolerance As Double) As Brep
       Dim u As Interval = Domain(0), v As Interval = Domain(1)
@@ -76,7 +99,7 @@ Namespace Rhino.Geometry
       Dim groups As List(Of List(Of PathD)) = outers.Select(Function(o) New List(Of PathD) From {o}).ToList()
       For Each hole As PathD In pieces.Where(Function(p) Clipper.Area(p) < -1.0E-09)
         Dim h As PathD = hole
-        Dim owner As List(Of PathD) = groups.Where(Function(l) Clipper.PointInPolygon(h(0), l(0)) <> PointInPolygonResult.IsOutside).OrderBy(Function(l) Clipper.Area(l(0))).FirstOrDefault()
+        Dim owner As List(Of PathD) = groups.Where(Function(l) Clipper.PointInPolygon(h(0), l(0), 8) <> PointInPolygonResult.IsOutside).OrderBy(Function(l) Clipper.Area(l(0))).FirstOrDefault()
         If owner IsNot Nothing Then owner.Add(h)
       Next
       Dim result As New Brep()
