@@ -61,18 +61,23 @@ Public Class SurfaceTests
     Near(3 * Math.PI * Math.Sqrt(10), Area(Host.Output(Of Brep)(c, 0).Single()))
   End Sub
 
-  ''' <summary>Two U and two V lines around a 2 x 3 rectangle give it back (area 6); one U curve is an error.</summary>
+  ''' <summary>
+  ''' U lines along y = 0 and y = 3, V lines along x = 0 and x = 2 and between them a parabola rising to z 1: the surface
+  ''' holds all five (its top at z 1, its corners those of the 2 x 3 rectangle); one U curve is an error.
+  ''' </summary>
   <Fact>
-  Public Sub NetworkSurfaceFillsGridAndNeedsTwoCurves()
+  Public Sub NetworkSurfaceHoldsBothFamilies()
     Dim host As New Host()
     Dim c = host.Place(Of Srf.Component_NetworkSurface)()
     host.Feed(c, 0, Ln(Pt(0, 0, 0), Pt(2, 0, 0)), Ln(Pt(0, 3, 0), Pt(2, 3, 0)))
-    host.Feed(c, 1, Ln(Pt(0, 0, 0), Pt(0, 3, 0)), Ln(Pt(2, 0, 0), Pt(2, 3, 0)))
+    host.Feed(c, 1, Ln(Pt(0, 0, 0), Pt(0, 3, 0)), NurbsCurve.Create(False, 2, {Pt(1, 0, 0), Pt(1, 1.5, 2), Pt(1, 3, 0)}), Ln(Pt(2, 0, 0), Pt(2, 3, 0)))
     Dim bad = host.Place(Of Srf.Component_NetworkSurface)()
     host.Feed(bad, 0, Ln(Pt(0, 0, 0), Pt(2, 0, 0)))
     host.Feed(bad, 1, Ln(Pt(0, 0, 0), Pt(0, 3, 0)), Ln(Pt(2, 0, 0), Pt(2, 3, 0)))
     host.Solve()
-    Near(6.0, Area(Host.Output(Of Brep)(c, 0).Single()))
+    Dim f = Host.Output(Of Brep)(c, 0).Single().Faces(0)
+    Assert.Equal(1.0, f.GetBoundingBox(True).Max.Z, 3)
+    Assert.True(f.PointAt(f.Domain(0).T1, f.Domain(1).T1).DistanceTo(Pt(2, 3, 0)) < 0.000001)
     Assert.Contains("At least two curves are needed in the U direction", Errors(bad))
   End Sub
 

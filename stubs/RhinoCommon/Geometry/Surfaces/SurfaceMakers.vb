@@ -1,6 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): surface makers without an exact short method (ruled, extrusion to a
-' point, rail revolution, network), built as splines through samples of their curves. The network surface lofts the U curves
-' (the V curves are only counted); its continuity settings and tolerances are accepted and ignored.
+' point, rail revolution, network), built as splines through samples of their curves. The network surface is a Gordon surface on
+' parameters averaged from the curves' crossings (curves taken in the order given); its continuity settings and tolerances
+' are accepted and ignored.
 Namespace Rhino.Geometry
   Partial Public MustInherit Class Surface
     ''' <summary>The profile moved along the direction vector (an Extrusion, exact).</summary>
@@ -70,15 +71,49 @@ Namespace Rhino.Geometry
       Return NurbsSurface.Interpolate(grid, s.Select(Function(x) profile.Domain.ParameterAt(x)).ToArray(), t.Select(Function(x) rail.Domain.ParameterAt(x)).ToArray(), 3, 3)
     End Function
 
-    ''' <summary>A loft through the U curves in their order (see the file header); error is 0 on success.</summary>
+    ''' <summary>
+    ''' A Gordon surface: the loft of the U curves plus the loft of the V curves minus the spline through their crossings
+    ''' (see the file header); error is 0 on success.
+    ''' </summary>
     Public Shared Function CreateNetworkSurface(uCurves As IEnumerable(Of Curve), uContinuityStart As Integer, uContinuityEnd As Integer, vCurves As IEnumerable(Of Curve), vContinuityStart As Integer, vContinuityEnd As Integer, edgeTolerance As Double, interiorTolerance As Double, angleTolerance As Double, ByRef [error] As Integer) As NurbsSurface
-      Dim us As List(Of Curve) = uCurves.Where(Function(c) c IsNot Nothing).ToList()
-      If us.Count < 2 OrElse vCurves.Count(Function(c) c IsNot Nothing) < 2 Then
-        [error] = 1
-        Return Nothing
-      End If
+      Dim us As List(Of Curve) = uCurves.Where(Function(c) c IsNot Nothing).ToList(), vs As List(Of Curve) = vCurves.Where(Function(c) c IsNot Nothing).ToList()
+      [error] = 1
+      If us.Count < 2 OrElse vs.Count < 2 Then Return Nothing
+      ' Crossings by alternating closest points; s(i, j) on U curve i, r(i, j) on V curve j (normalized).
+      Dim s(us.Count - 1, vs.Count - 1) As Double, r(us.Count - 1, vs.Count - 1) As Double, x(us.Count - 1, vs.Count - 1) As Point3d
+      For i As Integer = 0 To us.Count - 1
+        For j As Integer = 0 To vs.Count - 1
+          Dim p As Point3d = SurfaceMaking.At(vs(j), 0.5), tu As Double, tv As Double
+          For k As Integer = 1 To 12
+            us(i).ClosestPoint(p, tu) : p = us(i).PointAt(tu)
+            vs(j).ClosestPoint(p, tv) : p = vs(j).PointAt(tv)
+          Next
+          If p.DistanceTo(us(i).PointAt(tu)) > Math.Max(edgeTolerance, 0.001) * 10 Then Return Nothing
+          s(i, j) = us(i).Domain.NormalizedParameterAt(tu) : r(i, j) = vs(j).Domain.NormalizedParameterAt(tv) : x(i, j) = p
+        Next
+      Next
+      Dim uAt As Double() = Enumerable.Range(0, vs.Count).Select(Function(j) Enumerable.Range(0, us.Count).Average(Function(i) s(i, j))).ToArray()
+      Dim vAt As Double() = Enumerable.Range(0, us.Count).Select(Function(i) Enumerable.Range(0, vs.Count).Average(Function(j) r(i, j))).ToArray()
+      If Not Increasing(uAt) OrElse Not Increasing(vAt) Then Return Nothing
+      Dim bu As List(Of Integer) = Nothing, bv As List(Of Integer) = Nothing
+      Dim su As Double() = SurfaceMaking.RowParams(us, bu), sv As Double() = SurfaceMaking.RowParams(vs, bv)
+      Dim unit As New Interval(0, 1)
+      Dim loftU As NurbsSurface = SurfaceMaking.ThroughRows(us.Select(Function(c) SurfaceMaking.Row(c, su)).ToList(), su, bu, unit, vAt, 3)
+      Dim loftV As NurbsSurface = SurfaceMaking.ThroughRows(vs.Select(Function(c) SurfaceMaking.Row(c, sv)).ToList(), sv, bv, unit, uAt, 3)
+      Dim grid(vs.Count - 1, us.Count - 1) As Point3d
+      For i As Integer = 0 To us.Count - 1
+        For j As Integer = 0 To vs.Count - 1 : grid(j, i) = x(i, j) : Next
+      Next
+      Dim cross As NurbsSurface = NurbsSurface.Interpolate(grid, uAt, vAt, 3, 3)
       [error] = 0
-      Return Loft.Through(us, Point3d.Unset, Point3d.Unset, LoftType.Normal, False)
+      Return SurfaceMaking.FromFunction(Function(u, v) loftU.PointAt(u, v) + (loftV.PointAt(v, u) - cross.PointAt(u, v)), unit, unit)
+    End Function
+
+    Private Shared Function Increasing(t As Double()) As Boolean
+      For i As Integer = 1 To t.Length - 1
+        If Not t(i) > t(i - 1) Then Return False
+      Next
+      Return True
     End Function
   End Class
 
