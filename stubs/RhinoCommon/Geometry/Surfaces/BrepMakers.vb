@@ -1,7 +1,8 @@
 ' Stand-in for RhinoCommon (host of Surface Components): the Brep makers built from surfaces: loft, sweeps along one and two
 ' rails, pipes, patch, edge surface, corner points and the quad sphere. Each builds a spline surface through samples of its
 ' input (see SurfaceMaking) and hands it to Brep.CreateFromSurface. Ignored: loft rebuild counts and refit tolerances, sweep
-' frame types, blends, miters, rebuild and refit settings (frames are rotation-minimizing), pipe blending and rail fitting
+' frame types, blends, miter types, rebuild and refit settings (frames are rotation-minimizing, sections mitered at rail
+' corners), pipe blending and rail fitting
 ' (radii between the given parameters are interpolated linearly), patch spans, trimming, spacing, flexibility and fixed edges
 ' (the patch is a Coons fill of the closed boundary curve, else the plane fitted to the input spanning its extents), and the
 ' tolerances beyond the sampling.
@@ -114,6 +115,7 @@ Namespace Rhino.Geometry
         Dim f As Plane = fr(i), r As Double = radiusAt(s(i))
         rows.Add(ang.Select(Function(a) f.PointAt(r * Math.Cos(a), r * Math.Sin(a))).ToArray())
       Next
+      SurfaceMaking.MiterRows(rows, rail, s, br)
       ' u is the angle, v the rail parameter (C0 at the rail's kinks).
       Dim tube As NurbsSurface = SurfaceMaking.ThroughRows(rows, ang.Select(Function(a) a / (2 * Math.PI)).ToArray(), Nothing, New Interval(0, 2 * Math.PI), s.Select(Function(x) rail.Domain.ParameterAt(x)).ToArray(), 3, br)
       Dim parts As New List(Of Brep) From {CreateFromSurface(tube)}
@@ -257,6 +259,7 @@ Namespace Rhino.Geometry
                                                          Return f.PointAt(l.X, l.Y, l.Z)
                                                        End Function).ToArray())
       Next
+      SurfaceMaking.MiterRows(rows, rail, t, bt)
       Return SurfaceMaking.ThroughRows(rows, s, bs, secs(0).Domain, t.Select(Function(x) rail.Domain.ParameterAt(x)).ToArray(), 3, bt)
     End Function
 

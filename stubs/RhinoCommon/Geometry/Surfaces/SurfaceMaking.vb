@@ -174,6 +174,35 @@ Namespace Rhino.Geometry
       Return NurbsSurface.Interpolate(g, u, v, 3, 3)
     End Function
 
+    ''' <summary>
+    ''' Miters rows of sections carried along a rail at its corners (stations s, corner indices breaks): the row at a corner
+    ''' is stretched along the bend by 1 / cos(half the bend) so it lies on the bisecting plane, and points of the
+    ''' neighbouring rows that pass that plane are moved back onto it along the rail tangent.
+    ''' </summary>
+    Sub MiterRows(rows As IList(Of Point3d()), rail As Curve, s As Double(), breaks As List(Of Integer))
+      Const h As Double = 0.0001
+      If breaks Is Nothing Then Return
+      For Each kb As Integer In breaks
+        Dim k As Point3d = At(rail, s(kb))
+        Dim tin As Vector3d = k - At(rail, s(kb) - h), tout As Vector3d = At(rail, s(kb) + h) - k
+        If Not tin.Unitize() OrElse Not tout.Unitize() Then Continue For
+        Dim d As Vector3d = tout - tin, bis As Vector3d = tin + tout
+        If Not d.Unitize() OrElse Not bis.Unitize() Then Continue For
+        Dim stretch As Double = 1 / (bis * tin) - 1
+        rows(kb) = rows(kb).Select(Function(p) p + stretch * ((p - k) * d) * d).ToArray()
+        Dim lo As Integer = breaks.Where(Function(b) b < kb).DefaultIfEmpty(0).Max(), hi As Integer = breaks.Where(Function(b) b > kb).DefaultIfEmpty(s.Length - 1).Min()
+        For i As Integer = lo To hi
+          If i = kb Then Continue For
+          Dim t As Vector3d = TangentAt(rail, s(i)), before As Boolean = i < kb
+          rows(i) = rows(i).Select(Function(p)
+                                     Dim side As Double = (p - k) * bis
+                                     If (before AndAlso side <= 0) OrElse (Not before AndAlso side >= 0) OrElse Math.Abs(t * bis) < 0.000001 Then Return p
+                                     Return p - (side / (t * bis)) * t
+                                   End Function).ToArray()
+        Next
+      Next
+    End Sub
+
     ''' <summary>Rotation-minimizing frames (X axis, Y axis) at the points with the given unit tangents.</summary>
     Function Frames(pts As Point3d(), tangents As Vector3d()) As Plane()
       Dim n As Integer = pts.Length
