@@ -230,4 +230,26 @@ Public Class BrepTests
     Assert.Equal({New Vector3d(0, 0, 1), New Vector3d(1, 0, 0), Vector3d.Zero}, Host.Output(Of Vector3d)(c, 1))
     Assert.Equal({2.0, 2.0, Math.Round(Math.Sqrt(3), 12)}, Host.Output(Of Double)(c, 2).Select(Function(d) Math.Round(d, 12)))
   End Sub
+
+  <Fact>
+  Public Sub Collisions()
+    Dim host As New Host()
+    Dim one = host.Place(Of AC.Component_CollisionOneToMany)()
+    Dim many = host.Place(Of AC.Component_CollisionManyToMany)()
+    Dim odd = host.Place(Of AC.Component_CollisionOneToMany)()
+    Dim small As Brep = Brep.CreateFromBox(Block(New Interval(0.2, 0.4), New Interval(0.2, 0.4), New Interval(0.2, 0.4)))
+    host.Feed(one, 0, Cube(), New Point3d(10, 10, 10))
+    host.Feed(one, 1, New Point3d(3, 3, 3), small)
+    host.Feed(many, 0, Cube(), Cube(0.5), Cube(5))
+    host.Feed(odd, 0, Plane.WorldXY)
+    host.Feed(odd, 1, Cube())
+    host.Solve()
+    ' the cube holds the small box; the far point touches nothing
+    Assert.Equal({True, False}, Host.Output(Of Boolean)(one, 0))
+    Assert.Equal({1, -1}, Host.Output(Of Integer)(one, 1))
+    Assert.Equal({True, True, False}, Host.Output(Of Boolean)(many, 0))
+    Assert.Equal({1, 0, -1}, Host.Output(Of Integer)(many, 1))
+    Assert.Contains("Collider is of an unhandled type [Plane]", Errors(odd, GH_RuntimeMessageLevel.Warning))
+    Assert.Equal({False}, Host.Output(Of Boolean)(odd, 0))
+  End Sub
 End Class
