@@ -252,4 +252,47 @@ Public Class BrepTests
     Assert.Contains("Collider is of an unhandled type [Plane]", Errors(odd, GH_RuntimeMessageLevel.Warning))
     Assert.Equal({False}, Host.Output(Of Boolean)(odd, 0))
   End Sub
+
+  <Fact>
+  Public Sub VolumeMomentsAndProperties()
+    Dim host As New Host()
+    Dim moments = host.Place(Of AC.Component_VolumeMoments)()
+    Dim volume = host.Place(Of AC.Component_VolumeProperties)()
+    Dim ball As Brep = Brep.CreateFromSurface(New Sphere(New Plane(New Point3d(1, 2, 3), Vector3d.ZAxis), 1).ToNurbsSurface())
+    host.Feed(moments, 0, Cube(), ball, New Point3d(1, 1, 1))
+    host.Feed(volume, 0, Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3)))
+    host.Solve()
+    ' a unit sphere: V = 4π/3, I = 2/5 V r²
+    Dim v = Host.Output(Of Double)(moments, 0)
+    Assert.Equal(1.0, v(0), 9)
+    Assert.Equal(4 * Math.PI / 3, v(1), 3)
+    Near(New Point3d(1, 2, 3), Host.Output(Of Point3d)(moments, 1)(1), 0.001)
+    Dim i As Double = 0.4 * 4 * Math.PI / 3
+    Near(New Vector3d(i, i, i), Host.Output(Of Vector3d)(moments, 2)(1), 0.002)
+    Assert.Contains("Volume properties could not be solved on Point.", Errors(moments, GH_RuntimeMessageLevel.Error))
+    Assert.Equal(6.0, Host.Output(Of Double)(volume, 0)(0), 9)
+    Near(New Point3d(0.5, 1, 1.5), Host.Output(Of Point3d)(volume, 1)(0))
+  End Sub
+
+  <Fact>
+  Public Sub CapHoles()
+    Dim host As New Host()
+    Dim cap = host.Place(Of SC.Component_CapPlanarHoles)()
+    Dim capEx = host.Place(Of SC.Component_CapHoles)()
+    Dim bent = host.Place(Of SC.Component_CapPlanarHoles)()
+    Dim tube As Brep = Brep.CreateFromSurface(New Cylinder(New Circle(Plane.WorldXY, 1), 2).ToNurbsSurface())
+    host.Feed(cap, 0, tube)
+    host.Feed(capEx, 0, Brep.JoinBreps(Faces(Cube(), 1), 0.01)(0))
+    ' the bottom and one side of the cube: their open outline is not planar
+    host.Feed(bent, 0, Brep.JoinBreps(Faces(Cube(), 1, 3, 4, 5), 0.01)(0))
+    host.Solve()
+    Dim can As Brep = Host.Output(Of Brep)(cap, 0)(0)
+    Assert.True(can.IsSolid)
+    Assert.Equal(3, can.Faces.Count)
+    Assert.Equal(2 * Math.PI, VolumeMassProperties.Compute(can).Volume, 3)
+    Assert.Equal(6, Host.Output(Of Brep)(capEx, 0)(0).Faces.Count)
+    Assert.Equal(1, Host.Output(Of Integer)(capEx, 1)(0))
+    Assert.True(Host.Output(Of Boolean)(capEx, 2)(0))
+    Assert.Contains("Capping algorithm failed to return a result.", Errors(bent, GH_RuntimeMessageLevel.Error))
+  End Sub
 End Class
