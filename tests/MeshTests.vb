@@ -427,6 +427,14 @@ Public Class MeshTests
     Assert.Equal(24, rs.Vertices.Count)
     Assert.True(Enumerable.Range(0, 6).All(Function(i) rs.Faces(i).IsQuad))
     Assert.Equal(24.0, Area(rs), 6)
+
+    Dim host2 As New Host()
+    Dim holed = host2.Place(Of Component_MeshBrepSimple)()
+    Dim outer As Curve = New PolylineCurve(New Rectangle3d(Plane.WorldXY, 4, 4).ToPolyline())
+    Dim hole As Curve = New PolylineCurve(New Rectangle3d(New Plane(New Point3d(1, 1, 0), Vector3d.ZAxis), 1, 1).ToPolyline())
+    host2.Feed(holed, 0, Brep.CreatePlanarBreps({outer, hole})(0))
+    host2.Solve()
+    Assert.Equal({"Face[0] in the brep has more than one loop, it cannot be meshed."}, holed.RuntimeMessages(GH_RuntimeMessageLevel.Error))
   End Sub
 
   <Fact>
@@ -528,6 +536,9 @@ Public Class MeshTests
     Dim d = host.Place(Of Component_MeshBooleanDifference)()
     host.Feed(d, 0, Cube(2))
     host.Feed(d, 1, Mesh.CreateFromBox(Box(1, 1, 1, 2), 1, 1, 1))
+    Dim apart = host.Place(Of Component_MeshBooleanIntersection)()
+    host.Feed(apart, 0, Cube(2))
+    host.Feed(apart, 1, Mesh.CreateFromBox(Box(5, 5, 5, 1), 1, 1, 1))
     Dim gone = host.Place(Of Component_MeshBooleanDifference)()
     host.Feed(gone, 0, Cube(2))
     host.Feed(gone, 1, Mesh.CreateFromBox(Box(-1, -1, -1, 4), 1, 1, 1))
@@ -537,6 +548,7 @@ Public Class MeshTests
     Assert.Equal(7.0, Volume(Host.Output(Of Mesh)(d, 0).Single()), 6)
     Assert.True(Host.Output(Of Mesh)(d, 0)(0).IsClosed)
     Assert.Equal({"Mesh Difference failed"}, gone.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+    Assert.Equal({"Mesh Intersection failed"}, apart.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
   End Sub
 
   ''' <summary>Grid(2, 1) with dark red at vertex 1, green at 5 and blue at 4.</summary>
