@@ -1,7 +1,13 @@
+Imports System.Drawing
 Imports System.Windows.Forms
 Imports Grasshopper.Kernel
+Imports Rhino.Display
 Imports Rhino.Geometry
 Imports SurfaceComponents.SurfaceComponents
+Imports SurfaceComponents.AnalysisComponents
+Imports SurfaceComponents.MeshComponents
+Imports SurfaceComponents.PrimitiveComponents
+Imports SurfaceComponents.SolidComponents
 Imports LoftSimplify = SurfaceComponents.SurfaceComponents.LoftSimplify
 Imports Xunit
 
@@ -34,6 +40,45 @@ Public Class HostTests
     Return DirectCast(param.VolatileData.AllData(True)(index), Grasshopper.Kernel.Types.IGH_GeometricGoo).Boundingbox
   End Function
 
+  ''' <summary>
+  ''' Writes the component's state into a chunk and reads it into a new one of the same type, as saving and opening a
+  ''' file does; the new one goes into the document wired to the same sources as the original.
+  ''' </summary>
+  Private Shared Function RoundTrip(Of T As {GH_Component, New})(host As Host, original As T) As T
+    Dim chunk As New GH_IO.Serialization.GH_Chunk()
+    Assert.True(original.Write(chunk))
+    Dim copy As New T()
+    Assert.True(copy.Read(chunk))
+    host.Document.AddObject(copy, False)
+    For i As Integer = 0 To original.Params.Input.Count - 1
+      For Each source As IGH_Param In original.Params.Input(i).Sources
+        copy.Params.Input(i).AddSource(source)
+      Next
+    Next
+    Return copy
+  End Function
+
+  ''' <summary>Builds the object's context menu as a right click does: the checked state of the item of that text (Nothing when there is none), clicking it when asked.</summary>
+  Private Shared Function Menu(obj As GH_DocumentObject, text As String, Optional click As Boolean = False) As Boolean?
+    Using strip As New ContextMenuStrip()
+      obj.AppendMenuItems(strip)
+      Dim item = strip.Items.OfType(Of ToolStripMenuItem)().FirstOrDefault(Function(i) i.Text = text)
+      If item Is Nothing Then Return Nothing
+      Dim checked As Boolean = item.Checked
+      If click Then item.PerformClick()
+      Return checked
+    End Using
+  End Function
+
+  ''' <summary>The component's preview, meshes then wires, into a new recording pipeline seen from a perspective camera.</summary>
+  Private Shared Function Preview(component As IGH_PreviewObject) As DisplayPipeline
+    Dim display As New DisplayPipeline()
+    Dim args As New GH_PreviewArgs(display, New RhinoViewport(New Point3d(30, -40, 50), New Point3d(0, 0, 0), True))
+    component.DrawViewportMeshes(args)
+    component.DrawViewportWires(args)
+    Return display
+  End Function
+
   ''' <summary>Both old pipe components become the new ones in their place, with their sources and recipients, and solve.</summary>
   <Fact>
   Public Sub PipeUpgradersSwapComponentsAndKeepWires()
@@ -60,6 +105,256 @@ Public Class HostTests
     Assert.Same(pipeEx.Params.Output(0), pipesEx.Sources.Single())
     Assert.Equal(2.0, Box(pipes, 0).Max.Z, 2)
     Assert.Equal(3.0, Box(pipesEx, 0).Max.Z, 2)
+  End Sub
+
+  ''' <summary>Reverse Surface: its arrows (on by default) draw three per sample into the pipeline at points inside the clipping box; the checked menu item turns them off and re-solves; a component restored from what it wrote has them off and solves the same.</summary>
+  <Fact>
+  Public Sub ReverseSurfaceArrowsPreviewToggleAndSave()
+    Dim host As New Host()
+    Dim reverse = host.Place(Of Component_ReverseSurface)()
+    host.Feed(reverse, 0, New PlaneSurface(Plane.WorldXY, New Interval(0, 4), New Interval(0, 2)))
+    host.Feed(reverse, 3, True)
+    host.Solve()
+    Dim display = Preview(reverse)
+    Assert.Equal(27, display.Calls.Count)
+    Dim clip = reverse.ClippingBox
+    Assert.Equal(New Point3d(4, 2, 0), clip.Max)
+    Assert.All(display.Calls, Sub(c) Assert.True(clip.Contains(DirectCast(c.Geometry, Line).From)))
+    Assert.All(display.Calls.Where(Function(c) c.Colour.B = 255), Sub(c) Assert.Equal(-1.0, DirectCast(c.Geometry, Line).Direction.Z, 6))
+
+    Assert.True(Menu(reverse, "Show Arrows", click:=True))
+    Assert.Empty(Preview(reverse).Calls)
+    Assert.False(Menu(reverse, "Show Arrows"))
+    Dim restored = RoundTrip(host, reverse)
+    host.Solve()
+    Assert.False(Menu(restored, "Show Arrows"))
+    Assert.Empty(Preview(restored).Calls)
+    Assert.Equal(Box(reverse.Params.Output(0), 0), Box(restored.Params.Output(0), 0))
+  End Sub
+
+  ''' <summary>Evaluate Surface [obsolete]: one read from a file without the flag uses legacy frames and keeps that through Write and Read; its "Correct frame" item switches it, records an undo and re-solves.</summary>
+  <Fact>
+  Public Sub EvaluateSurfaceObsoleteCorrectFrameMenuAndSave()
+    Dim host As New Host()
+    Dim legacy = host.Place(Of Component_EvaluateSurface_OBSOLETE)()
+    legacy.Read(New GH_IO.Serialization.GH_Chunk())
+    host.Feed(legacy, 0, New PlaneSurface(Plane.WorldXY, New Interval(0, 4), New Interval(0, 2)))
+    host.Feed(legacy, 1, New Point3d(1, 2, 0))
+    Dim restored = RoundTrip(host, legacy)
+    host.Solve()
+    Assert.Equal("Legacy Frame", restored.Message)
+    Assert.Equal(New Point3d(1, 2, 0), Host.Output(Of Point3d)(restored, 0).Single())
+    Assert.Equal(Host.Output(Of Plane)(legacy, 2).Single(), Host.Output(Of Plane)(restored, 2).Single())
+
+    Assert.False(Menu(legacy, "Correct frame", click:=True))
+    Assert.True(legacy.CorrectFrame)
+    Assert.Null(legacy.Message)
+    Assert.Equal("Correct Frame", host.Document.UndoRecords.Last().Name)
+    Assert.Null(Menu(legacy, "Correct frame"))
+    Assert.True(RoundTrip(host, legacy).CorrectFrame)
+  End Sub
+
+  ''' <summary>The Evaluate Surface upgrader puts the new component in place; the old Frame recipient moves to the new Frame output, index 4.</summary>
+  <Fact>
+  Public Sub EvaluateSurfaceUpgraderMovesFrameWire()
+    Dim host As New Host()
+    Dim old = host.Place(Of Component_EvaluateSurface_OBSOLETE)()
+    Dim surface = host.Feed(old, 0, New PlaneSurface(New Plane(New Point3d(0, 0, 5), Vector3d.ZAxis), New Interval(0, 4), New Interval(0, 2)))
+    Dim uv = host.Feed(old, 1, New Point3d(1, 2, 0))
+    Dim points = Recipient(host, old.Params.Output(0))
+    Dim frames = Recipient(host, old.Params.Output(2))
+    Dim evaluate = Assert.IsType(Of Component_EvaluateSurface)(Upgrade(host).Single())
+    Assert.Same(surface, evaluate.Params.Input(0).Sources.Single())
+    Assert.Same(uv, evaluate.Params.Input(1).Sources.Single())
+    Assert.Same(evaluate.Params.Output(0), points.Sources.Single())
+    Assert.Same(evaluate.Params.Output(4), frames.Sources.Single())
+    Assert.Equal(New Point3d(1, 2, 5), DirectCast(frames.VolatileData.AllData(True).Single().ScriptVariable(), Plane).Origin)
+  End Sub
+
+  ''' <summary>Both Offset Surface components take their distance from the init code; text that is no number leaves it as it was.</summary>
+  <Fact>
+  Public Sub OffsetSurfaceInitCodeSetsDistance()
+    Dim host As New Host()
+    Dim offset = host.Place(Of Component_OffsetSurface)()
+    Dim loose = host.Place(Of Component_OffsetSurfaceLoose)()
+    For Each component As IGH_Component In {offset, loose}
+      DirectCast(component, IGH_InitCodeAware).SetInitCode("2.5")
+      DirectCast(component, IGH_InitCodeAware).SetInitCode("far")
+      host.Feed(component, 0, New PlaneSurface(Plane.WorldXY, New Interval(0, 4), New Interval(0, 2)))
+    Next
+    host.Solve()
+    Assert.Equal(2.5, Box(offset.Params.Output(0), 0).Min.Z, 3)
+    Assert.Equal(2.5, Box(loose.Params.Output(0), 0).Max.Z, 3)
+  End Sub
+
+  ''' <summary>Mesh Spray: the menu shows the spray mode checked; picking Furthest records an undo and re-solves with the far colour at each vertex; a component restored from what it wrote sprays the same.</summary>
+  <Fact>
+  Public Sub MeshSprayModeMenuAndSave()
+    Dim host As New Host()
+    Dim spray = host.Place(Of Component_MeshColourSpray)()
+    host.Feed(spray, 0, Mesh.CreateFromPlane(Plane.WorldXY, New Interval(0, 10), New Interval(0, 1), 1, 1))
+    host.Feed(spray, 1, New Point3d(0, 0, 0), New Point3d(10, 0, 0))
+    host.Feed(spray, 2, Color.Red, Color.Blue)
+    host.Solve()
+    Assert.True(Menu(spray, "Blend (square)"))
+    Assert.False(Menu(spray, "Furthest", click:=True))
+    Assert.Equal("Spray Furthest", host.Document.UndoRecords.Last().Name)
+    Assert.True(Menu(spray, "Furthest"))
+    Dim restored = RoundTrip(host, spray)
+    host.Solve()
+    For Each component In {spray, restored}
+      Dim mesh = Host.Output(Of Mesh)(component, 0).Single()
+      For i As Integer = 0 To mesh.Vertices.Count - 1
+        Assert.Equal(If(mesh.Vertices(i).X < 5, Color.Blue, Color.Red).ToArgb(), mesh.VertexColors(i).ToArgb())
+      Next
+    Next
+  End Sub
+
+  ''' <summary>A parameter holding mesh points of its own, to wire into Mesh Evaluate.</summary>
+  Private Class MeshPointSource
+    Inherits GH_PersistentParam(Of GH_MeshPoint)
+    Public Sub New()
+      MyBase.New(New GH_InstanceDescription("Mesh Point", "MP", "Mesh points", "Params", "Primitive"))
+    End Sub
+    Public Overrides ReadOnly Property ComponentGuid As Guid
+      Get
+        Return New Guid("{5B0E7F2A-61C4-4E0B-9C55-2D4B1E0F7A31}")
+      End Get
+    End Property
+  End Class
+
+  ''' <summary>GH_MeshPoint writes its face index and four weights and reads them back; Mesh Evaluate gives the same point for the restored one, the centre of the quad.</summary>
+  <Fact>
+  Public Sub MeshPointRoundTripEvaluatesTheSame()
+    Dim original As New GH_MeshPoint() With {.Index = 0}
+    For k As Integer = 0 To 3
+      original(k) = 0.25
+    Next
+    Dim chunk As New GH_IO.Serialization.GH_Chunk()
+    original.Write(chunk)
+    Dim restored As New GH_MeshPoint()
+    restored.Read(chunk)
+    Dim host As New Host()
+    Dim points As New List(Of Point3d)
+    For Each mp In {original, restored}
+      Dim evaluate = host.Place(Of Component_MeshEvaluate)()
+      host.Feed(evaluate, 0, Mesh.CreateFromPlane(Plane.WorldXY, New Interval(0, 10), New Interval(0, 1), 1, 1))
+      Dim source As New MeshPointSource()
+      source.SetPersistentValue(mp)
+      host.Document.AddObject(source, False)
+      evaluate.Params.Input(1).AddSource(source)
+      host.Solve()
+      points.Add(Host.Output(Of Point3d)(evaluate, 0).Single())
+    Next
+    Assert.Equal(original.ToString(), restored.ToString())
+    Assert.Equal(New Point3d(5, 0.5, 0), points(0))
+    Assert.Equal(points(0), points(1))
+  End Sub
+
+  ''' <summary>Mesh Sphere Ex takes its face count from the init code: 3 gives six patches of 3 x 3 quads; text that is no integer changes nothing.</summary>
+  <Fact>
+  Public Sub MeshSphereInitCodeSetsCount()
+    Dim host As New Host()
+    Dim sphere = host.Place(Of Component_MeshSphere2)()
+    sphere.SetInitCode("3")
+    sphere.SetInitCode("many")
+    host.Solve()
+    Assert.Equal(54, Host.Output(Of Mesh)(sphere, 0).Single().Faces.Count)
+  End Sub
+
+  ''' <summary>Plane Through Shape: "Section Only" (off by default) records an undo and re-solves to the rectangle around where the plane cuts the shape, not around its box; a component restored from what it wrote solves the same.</summary>
+  <Fact>
+  Public Sub PlaneThroughShapeSectionMenuAndSave()
+    Dim host As New Host()
+    Dim through = host.Place(Of Component_PlaneThroughShape)()
+    host.Feed(through, 0, New Plane(New Point3d(0, 0, 3), Vector3d.ZAxis))
+    host.Feed(through, 1, New ArcCurve(New Circle(New Plane(Point3d.Origin, Vector3d.YAxis), 5)))
+    host.Solve()
+    Assert.Equal(-6.0, Box(through.Params.Output(0), 0).Min.X, 3)
+    Assert.False(Menu(through, "Section Only", click:=True))
+    Assert.Equal("Section Only", host.Document.UndoRecords.Last().Name)
+    Assert.Equal("Section", through.Message)
+    Dim restored = RoundTrip(host, through)
+    host.Solve()
+    Assert.True(Menu(restored, "Section Only"))
+    For Each component In {through, restored}
+      Assert.Equal(-5.0, Box(component.Params.Output(0), 0).Min.X, 3)
+      Assert.Equal(1.0, Box(component.Params.Output(0), 0).Max.Y, 3)
+    Next
+  End Sub
+
+  ''' <summary>Loft reads the options that Loft Options builds: a closed straight loft through three lines is three flat strips; Developable is refused with the reason the options give.</summary>
+  <Fact>
+  Public Sub LoftReadsOptionsFromLoftOptions()
+    Dim host As New Host()
+    Dim options = host.Place(Of Component_LoftOptions)()
+    host.Feed(options, 0, True)
+    host.Feed(options, 4, 3, 4)
+    Dim loft = host.Place(Of Component_LoftSurface)()
+    host.Feed(loft, 0, New LineCurve(New Point3d(0, 0, 0), New Point3d(10, 0, 0)), New LineCurve(New Point3d(0, 5, 5), New Point3d(10, 5, 5)), New LineCurve(New Point3d(0, 10, 0), New Point3d(10, 10, 0)))
+    loft.Params.Input(1).AddSource(options.Params.Output(0))
+    host.Solve()
+    Dim area = AreaMassProperties.Compute(Host.Output(Of Brep)(loft, 0).Single()).Area
+    Assert.InRange(area, 0.98 * 10 * (2 * Math.Sqrt(50) + 10), 1.02 * 10 * (2 * Math.Sqrt(50) + 10))
+    Assert.Equal("Developable is no longer a valid loft type.", loft.RuntimeMessages(GH_RuntimeMessageLevel.Error).Single())
+  End Sub
+
+  ''' <summary>The old Sweep 2 component, saved in files before, stood in by a component of its id.</summary>
+  Private Class OldSweep2
+    Inherits GH_Component
+    Public Sub New()
+      MyBase.New("Sweep2", "Swp2", "Old two-rail sweep", "Surface", "Freeform")
+    End Sub
+    Protected Overrides Sub RegisterInputParams(pManager As GH_InputParamManager)
+      pManager.AddCurveParameter("Rail 1", "R1", "First rail curve", GH_ParamAccess.item)
+      pManager.AddCurveParameter("Rail 2", "R2", "Second rail curve", GH_ParamAccess.item)
+      pManager.AddCurveParameter("Sections", "S", "Section curves", GH_ParamAccess.list)
+    End Sub
+    Protected Overrides Sub RegisterOutputParams(pManager As GH_OutputParamManager)
+      pManager.AddBrepParameter("Brep", "S", "Resulting Brep", GH_ParamAccess.list)
+    End Sub
+    Protected Overrides Sub SolveInstance(DA As IGH_DataAccess)
+    End Sub
+    Public Overrides ReadOnly Property ComponentGuid As Guid
+      Get
+        Return New Guid("{F2935F94-8E47-45df-919B-797044C1BACD}")
+      End Get
+    End Property
+  End Class
+
+  ''' <summary>The Sweep 2 upgrader swaps in Component_Sweep2; the swap moves each wire to the parameter of the same index, and the sweep solves between the rails.</summary>
+  <Fact>
+  Public Sub Sweep2UpgraderSwapsWithWires()
+    Dim host As New Host()
+    Dim old = host.Place(Of OldSweep2)()
+    Dim rail1 = host.Feed(old, 0, New LineCurve(New Point3d(0, 0, 0), New Point3d(0, 10, 0)))
+    host.Feed(old, 1, New LineCurve(New Point3d(4, 0, 0), New Point3d(4, 10, 0)))
+    Dim sections = host.Feed(old, 2, New LineCurve(New Point3d(0, 0, 0), New Point3d(4, 0, 0)))
+    Dim breps = Recipient(host, old.Params.Output(0))
+    Dim sweep = Assert.IsType(Of Component_Sweep2)(Upgrade(host).Single())
+    Assert.Same(rail1, sweep.Params.Input(0).Sources.Single())
+    Assert.Same(sections, sweep.Params.Input(2).Sources.Single())
+    Assert.Same(sweep.Params.Output(0), breps.Sources.Single())
+    Assert.InRange(Box(breps, 0).Max.DistanceTo(New Point3d(4, 10, 0)), 0, 0.001)
+  End Sub
+
+  ''' <summary>Surface | Line: "Limit To First" keeps only the first of the two points where a line crosses a sphere, records an undo and re-solves; a component restored from what it wrote solves the same.</summary>
+  <Fact>
+  Public Sub SurfaceLineLimitToFirstMenuAndSave()
+    Dim host As New Host()
+    Dim intersect = host.Place(Of Component_SurfaceLineIntersect)()
+    host.Feed(intersect, 0, New Sphere(Plane.WorldXY, 5).ToNurbsSurface())
+    host.Feed(intersect, 1, New Line(New Point3d(-1, 0, 0), New Point3d(1, 0, 0)))
+    host.Solve()
+    Assert.Equal(2, Host.Output(intersect, 1).Count)
+    Assert.False(Menu(intersect, "Limit To First", click:=True))
+    Assert.Equal("Limit First", intersect.Message)
+    Dim restored = RoundTrip(host, intersect)
+    host.Solve()
+    Assert.True(Menu(restored, "Limit To First"))
+    For Each component In {intersect, restored}
+      Assert.Equal(-5.0, Host.Output(Of Point3d)(component, 1).Single().X, 2)
+    Next
   End Sub
 
   ''' <summary>Loft Options builds one LoftOptions per Type; rebuild wins over refit; an unknown type is an error.</summary>
