@@ -16,10 +16,10 @@ Module Program
     Next
     Console.WriteLine("{0} objects", components.Count)
 
-    ' A definition: a box wired into Deconstruct Box, solved, its outputs printed.
+    ' A definition: a box wired into Volume, solved, its outputs printed.
     Dim document As New GH_Document()
-    Dim component = DirectCast(Instances.ComponentServer.EmitObject(New Guid("{DB7D83B1-2898-4ef9-9BE5-4E94B4E2048D}")), IGH_Component)
-    Dim source = New Grasshopper.Kernel.Parameters.Param_Box()
+    Dim component = DirectCast(Instances.ComponentServer.EmitObject(New Guid("{7C0523E8-79C9-45A2-8777-CF0D46BC5432}")), IGH_Component)
+    Dim source = New Grasshopper.Kernel.Parameters.Param_Geometry()
     source.SetPersistentValue(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4)))
     document.AddObject(source, False)
     document.AddObject(component, False)
