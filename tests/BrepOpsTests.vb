@@ -153,7 +153,7 @@ Public Class BrepOpsTests
   End Sub
 
   <Fact>
-  Public Sub BrepLineTreatsTheLineAsUnboundedAndObsoleteOneLimitsToFirst()
+  Public Sub BrepLineTreatsTheLineAsUnboundedAndObsoleteOneLimitsToFirstAndReportsAMiss()
     ' A short line inside the box still finds both walls x = 0 and x = 2.
     Dim box As Brep = Brep.CreateFromBox(New BoundingBox(New Point3d(0, 0, 0), New Point3d(2, 1, 1)))
     Dim pts = SolveBothWays(Of SolidComponents.Component_BRepLineIntersect)(
@@ -169,10 +169,12 @@ Public Class BrepOpsTests
     Dim host As New Host()
     Dim old = host.Place(Of SolidComponents.Component_BRepLineIntersect_OBSOLETE)()
     host.Feed(old, 0, box)
-    host.Feed(old, 1, New Line(New Point3d(-1, 0.5, 0.5), New Point3d(3, 0.5, 0.5)))
+    ' Limited to the first point; a line passing beside the box is reported.
+    host.Feed(old, 1, New Line(New Point3d(-1, 0.5, 0.5), New Point3d(3, 0.5, 0.5)), New Line(New Point3d(0, 5, 0), New Point3d(1, 5, 0)))
     host.Feed(old, 2, True)
     host.Solve()
     Assert.Equal(1, Host.Output(Of Point3d)(old, 1).Count)
+    Assert.Contains("Line through box operation could not be resolved", old.RuntimeMessages(GH_RuntimeMessageLevel.Error))
   End Sub
 
   <Fact>
