@@ -4,12 +4,7 @@ Namespace Rhino.Geometry
   Partial Public Class Brep
 
     Public Shared Function CreateBooleanUnion(breps As IEnumerable(Of Brep), tolerance As Double) As Brep()
-      Dim acc As List(Of Point3d()) = Nothing
-      For Each b As Brep In breps
-        If b Is Nothing Then Continue For
-        Dim p As List(Of Point3d()) = BrepOpsCore.Polygons(b, BrepOpsCore.CoarseDivisions)
-        acc = If(acc Is Nothing, p, BspCsg.Union(acc, p))
-      Next
+      Dim acc As List(Of Point3d()) = UnionOf(breps)
       If acc Is Nothing Then Return New Brep() {}
       Return BrepOpsCore.Pieces(acc, tolerance).ToArray()
     End Function
@@ -31,7 +26,7 @@ Namespace Rhino.Geometry
       For Each a As Brep In firstSet
         If a Is Nothing Then Continue For
         If b Is Nothing Then r.Add(a.DuplicateBrep()) : Continue For
-        r.AddRange(BrepOpsCore.Pieces(BspCsg.Difference(BrepOpsCore.Polygons(a, BrepOpsCore.CoarseDivisions), b), tolerance))
+        r.AddRange(BrepOpsCore.Pieces(BspCsg.Difference(BrepOpsCore.Polygons(a, BrepOpsCore.Divisions), b), tolerance))
       Next
       Return r.ToArray()
     End Function
@@ -44,7 +39,7 @@ Namespace Rhino.Geometry
     Public Function Split(cutter As Brep, intersectionTolerance As Double) As Brep()
       If cutter Is Nothing Then Return New Brep() {}
       Dim outside As List(Of Point3d()) = Nothing, inside As List(Of Point3d()) = Nothing
-      BspCsg.Split(BrepOpsCore.Polygons(Me, BrepOpsCore.CoarseDivisions), BrepOpsCore.Polygons(cutter, BrepOpsCore.CoarseDivisions), outside, inside)
+      BspCsg.Split(BrepOpsCore.Polygons(Me, BrepOpsCore.Divisions), BrepOpsCore.Polygons(cutter, BrepOpsCore.Divisions), outside, inside)
       If outside.Count = 0 OrElse inside.Count = 0 Then Return New Brep() {}
       Dim r As List(Of Brep) = BrepOpsCore.Pieces(outside, intersectionTolerance)
       r.AddRange(BrepOpsCore.Pieces(inside, intersectionTolerance))
@@ -56,7 +51,7 @@ Namespace Rhino.Geometry
       If breps Is Nothing Then Return Nothing
       For Each b As Brep In breps
         If b Is Nothing Then Continue For
-        Dim p As List(Of Point3d()) = BrepOpsCore.Polygons(b, BrepOpsCore.CoarseDivisions)
+        Dim p As List(Of Point3d()) = BrepOpsCore.Polygons(b, BrepOpsCore.Divisions)
         acc = If(acc Is Nothing, p, BspCsg.Union(acc, p))
       Next
       Return acc

@@ -7,7 +7,7 @@ Namespace Rhino.Geometry
     Public Shared Function CreateSolid(breps As IEnumerable(Of Brep), tolerance As Double) As Brep()
       Dim inputs As New List(Of List(Of Point3d()))
       For Each b As Brep In breps
-        If b IsNot Nothing Then inputs.Add(BrepOpsCore.Polygons(b, BrepOpsCore.CoarseDivisions))
+        If b IsNot Nothing Then inputs.Add(BrepOpsCore.Polygons(b, BrepOpsCore.Divisions))
       Next
       Dim tol As Double = Math.Max(tolerance, 0.000001)
       ' Pieces: the connected polygons of one input that lie on one side of each other input.

@@ -4,9 +4,8 @@ Namespace Rhino.Geometry
     Private Sub New()
     End Sub
 
-    ''' <summary>UV divisions of curved faces for sections and curve hits, and for triangle-triangle work and booleans.</summary>
-    Friend Const FineDivisions As Integer = 48
-    Friend Const CoarseDivisions As Integer = 24
+    ''' <summary>UV divisions of curved faces for every operation here (about 1e-3 relative accuracy on curved shapes).</summary>
+    Friend Const Divisions As Integer = 48
 
     Friend NotInheritable Class TessTri
       Public P As Point3d()

@@ -13,7 +13,7 @@ Namespace Rhino.Geometry.Intersect
       Dim w As Double = n * New Vector3d(plane.Origin)
       Dim tol As Double = Math.Max(tolerance, RhinoMath.ZeroTolerance)
       Dim segs As New List(Of Line), touches As New List(Of Point3d)
-      For Each t As BrepOpsCore.TessTri In BrepOpsCore.Tessellate(brep, BrepOpsCore.FineDivisions)
+      For Each t As BrepOpsCore.TessTri In BrepOpsCore.Tessellate(brep, BrepOpsCore.Divisions)
         Dim pts As List(Of Point3d) = TriangleOps.CutByPlane(t.P, n, w, 0.000000001)
         Dim refined As New List(Of Point3d)
         For Each p As Point3d In pts
@@ -37,7 +37,7 @@ Namespace Rhino.Geometry.Intersect
       If brepA Is Nothing OrElse brepB Is Nothing Then Return False
       Dim tol As Double = Math.Max(tolerance, RhinoMath.ZeroTolerance)
       Dim segs As New List(Of Line), touches As New List(Of Point3d)
-      TriangleOps.TriTri(BrepOpsCore.Polygons(brepA, BrepOpsCore.FineDivisions), BrepOpsCore.Polygons(brepB, BrepOpsCore.FineDivisions), 0.000000001, segs, touches)
+      TriangleOps.TriTri(BrepOpsCore.Polygons(brepA, BrepOpsCore.Divisions), BrepOpsCore.Polygons(brepB, BrepOpsCore.Divisions), 0.000000001, segs, touches)
       Dim chains As List(Of List(Of Point3d)) = TriangleOps.Chain(segs, 0.5 * tol)
       intersectionCurves = ToCurves(chains)
       intersectionPoints = TriangleOps.Distinct(touches, tol, chains)
@@ -63,7 +63,7 @@ Namespace Rhino.Geometry.Intersect
         ts(i) = dom.ParameterAt(i / count)
         cp(i) = curve.PointAt(ts(i))
       Next
-      Dim tris As List(Of BrepOpsCore.TessTri) = BrepOpsCore.Tessellate(brep, BrepOpsCore.FineDivisions)
+      Dim tris As List(Of BrepOpsCore.TessTri) = BrepOpsCore.Tessellate(brep, BrepOpsCore.Divisions)
       Dim hits As New List(Of KeyValuePair(Of Double, Point3d))
       Dim overlaps As New List(Of Interval)
       For i As Integer = 0 To count - 1
