@@ -1,4 +1,4 @@
-' Stand-in for RhinoCommon (host of Surface Components): curve intersection results (IntersectionEvent, CurveIntersections) and the curve-plane, line-plane, line-line and curve-curve intersections.
+' Stand-in for RhinoCommon (host of Surface Components): curve intersection results (IntersectionEvent, CurveIntersections) and the curve-plane, line-plane and curve-curve intersections.
 ' Curves are crossed on their sample polylines and each crossing is refined by bisection on PointAt; a run of samples within tolerance of the plane is an overlap.
 Namespace Rhino.Geometry.Intersect
   Public Class IntersectionEvent
@@ -56,29 +56,6 @@ Namespace Rhino.Geometry.Intersect
       If Math.Abs(den) <= RhinoMath.ZeroTolerance * Math.Max(1, line.Direction.Length * n.Length) Then Return False
       lineParameter = (n * (plane.Origin - line.From)) / den
       Return True
-    End Function
-
-    ''' <summary>Parameters of the closest points of two lines (clamped to the segments when finiteSegments); False when parallel (infinite lines) or, with a tolerance above 0, farther apart than it.</summary>
-    Public Shared Function LineLine(lineA As Line, lineB As Line, ByRef a As Double, ByRef b As Double, tolerance As Double, finiteSegments As Boolean) As Boolean
-      Dim d1 As Vector3d = lineA.Direction, d2 As Vector3d = lineB.Direction, r As Vector3d = lineA.From - lineB.From
-      Dim aa As Double = d1 * d1, ee As Double = d2 * d2, bb As Double = d1 * d2, cc As Double = d1 * r, ff As Double = d2 * r
-      If aa = 0 OrElse ee = 0 Then Return False
-      Dim den As Double = aa * ee - bb * bb
-      Dim parallel As Boolean = den <= 1.0E-12 * aa * ee
-      If parallel AndAlso Not finiteSegments Then Return False
-      a = If(parallel, 0, (bb * ff - cc * ee) / den)
-      b = (bb * a + ff) / ee
-      If finiteSegments Then
-        ' Clamp one, recompute the other, clamp again.
-        a = RhinoMath.Clamp(a, 0, 1)
-        b = RhinoMath.Clamp((bb * a + ff) / ee, 0, 1)
-        a = RhinoMath.Clamp((bb * b - cc) / aa, 0, 1)
-      End If
-      Return tolerance <= 0 OrElse lineA.PointAt(a).DistanceTo(lineB.PointAt(b)) <= tolerance
-    End Function
-
-    Public Shared Function LineLine(lineA As Line, lineB As Line, ByRef a As Double, ByRef b As Double) As Boolean
-      Return LineLine(lineA, lineB, a, b, 0.0, False)
     End Function
 
     ''' <summary>Points where the curve crosses the plane, and overlaps where it lies in it, ordered along the curve.</summary>
