@@ -380,7 +380,7 @@ Public Class SurfaceTests
     host.Feed(bad, 0, Pt(0, 0, 0)) : host.Feed(bad, 1, Pt(1, 1, 3))
     host.Solve()
     Near(4 * Math.Sqrt(10), Area(Host.Output(Of Brep)(c, 0).Single()))
-    Assert.Single(Warnings(bad))
+    Assert.Contains("Cannot extrude Point geometry.", Warnings(bad))
   End Sub
 
   ''' <summary>A 2 x 2 square along upright axes of length 4 and 1: walls of 32 and 8; a point cannot be extruded.</summary>
@@ -396,7 +396,7 @@ Public Class SurfaceTests
     Near(32.0, Area(s(0)))
     Near(8.0, Area(s(1)))
     Assert.Equal(4.0, s(0).GetBoundingBox(True).Max.Z, 6)
-    Assert.Single(Warnings(bad))
+    Assert.Contains("Cannot extrude Point geometry.", Warnings(bad))
   End Sub
 
   ''' <summary>A 2 x 2 square along a 3 long rail: walls of 24; the square as a corner surface along it: a closed box of 32; a point is an error.</summary>
