@@ -1,5 +1,5 @@
-' Stand-in for RhinoCommon (host of Surface Components): the NURBS forms of Sphere, Cylinder and Cone, exact rational
-' (quadratic circles of 9 control points), u the angle from 0 to 2 pi; Cone and Cylinder as surfaces of revolution of a line.
+' Stand-in for RhinoCommon (host of Surface Components): the NURBS form of Sphere, exact rational (quadratic circles of 9
+' control points); Cone and Cylinder as surfaces of revolution of a line.
 Namespace Rhino.Geometry
   Friend Module RationalCircle
     ReadOnly W As Double = Math.Sqrt(0.5)
@@ -28,31 +28,19 @@ Namespace Rhino.Geometry
     End Function
   End Structure
 
-  Partial Public Structure Cylinder
-    ''' <summary>The side line from Height1 to Height2 turned about the base plane's Z axis.</summary>
-    Public Function ToRevSurface() As RevSurface
-      Dim o As Point3d = BasePlane.Origin + Radius * BasePlane.XAxis
-      Return RevSurface.Create(New LineCurve(o + Height1 * BasePlane.ZAxis, o + Height2 * BasePlane.ZAxis), New Line(BasePlane.Origin, BasePlane.Origin + BasePlane.ZAxis))
-    End Function
-
-    ''' <summary>u the angle, v the height from the lower to the higher of Height1 and Height2.</summary>
-    Public Function ToNurbsSurface() As NurbsSurface
-      Dim h0 As Double = Math.Min(Height1, Height2), h1 As Double = Math.Max(Height1, Height2)
-      Return RationalCircle.Revolve(BasePlane, {Radius, Radius}, {h0, h1}, {1, 1}, 1, {h0, h0, h1, h1})
-    End Function
-  End Structure
-
   Partial Public Structure Cone
     ''' <summary>The line from the apex to the base circle turned about the plane's Z axis.</summary>
     Public Function ToRevSurface() As RevSurface
       Dim o As Point3d = Plane.Origin
       Return RevSurface.Create(New LineCurve(o, o + Radius * Plane.XAxis + Height * Plane.ZAxis), New Line(o, o + Plane.ZAxis))
     End Function
+  End Structure
 
-    ''' <summary>u the angle, v from the apex (0) to the base circle (the slant length).</summary>
-    Public Function ToNurbsSurface() As NurbsSurface
-      Dim s As Double = Math.Sqrt(Height * Height + Radius * Radius)
-      Return RationalCircle.Revolve(Plane, {0, Radius}, {0, Height}, {1, 1}, 1, {0, 0, s, s})
+  Partial Public Structure Cylinder
+    ''' <summary>The side line from Height1 to Height2 turned about the base plane's Z axis.</summary>
+    Public Function ToRevSurface() As RevSurface
+      Dim o As Point3d = BasePlane.Origin + Radius * BasePlane.XAxis
+      Return RevSurface.Create(New LineCurve(o + Height1 * BasePlane.ZAxis, o + Height2 * BasePlane.ZAxis), New Line(BasePlane.Origin, BasePlane.Origin + BasePlane.ZAxis))
     End Function
   End Structure
 End Namespace
