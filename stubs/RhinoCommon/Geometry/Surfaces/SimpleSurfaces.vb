@@ -1,5 +1,6 @@
 ' Stand-in for RhinoCommon (host of Surface Components): PlaneSurface, SumSurface, RevSurface and Extrusion, each
-' evaluated exactly from its plane, curves, axis or path. Extrusion miter planes are kept but not applied (ends stay square).
+' evaluated exactly from its plane, curves, axis or path. Extrusion miter planes are kept but not applied (ends stay square), and
+' its cap flag is accepted and ignored (the extrusion is its side only).
 Namespace Rhino.Geometry
   ''' <summary>A rectangle of a plane: PointAt(u, v) = Plane.PointAt(u, v) over the two extents.</summary>
   Partial Public Class PlaneSurface
