@@ -1,5 +1,5 @@
-' Stand-in for RhinoCommon (host of Surface Components): the NURBS form of Sphere, exact rational (quadratic circles of 9
-' control points); Cone and Cylinder as surfaces of revolution of a line.
+' Stand-in for RhinoCommon (host of Surface Components): the NURBS forms of Sphere and Cylinder, exact rational (quadratic
+' circles of 9 control points); Cone and Cylinder as surfaces of revolution of a line.
 Namespace Rhino.Geometry
   Friend Module RationalCircle
     ReadOnly W As Double = Math.Sqrt(0.5)
@@ -37,6 +37,12 @@ Namespace Rhino.Geometry
   End Structure
 
   Partial Public Structure Cylinder
+    ''' <summary>u the angle, v the height from the lower to the higher of Height1 and Height2.</summary>
+    Public Function ToNurbsSurface() As NurbsSurface
+      Dim h0 As Double = Math.Min(Height1, Height2), h1 As Double = Math.Max(Height1, Height2)
+      Return RationalCircle.Revolve(BasePlane, {Radius, Radius}, {h0, h1}, {1, 1}, 1, {h0, h0, h1, h1})
+    End Function
+
     ''' <summary>The side line from Height1 to Height2 turned about the base plane's Z axis.</summary>
     Public Function ToRevSurface() As RevSurface
       Dim o As Point3d = BasePlane.Origin + Radius * BasePlane.XAxis
