@@ -166,11 +166,12 @@ Public Class BrepTests
     Assert.Equal(results(0), results(1))
     Dim h As New Host()
     Dim many = h.Place(Of AC.Component_BrepVolumeInclusionMultiple)()
-    h.Feed(many, 0, Cube(), Cube(3))
+    h.Feed(many, 0, Cube(), Cube(3), Cube().Faces(0).DuplicateFace(False))
     h.Feed(many, 1, New Point3d(3.5, 0.2, 0.9), New Point3d(2, 0.5, 0.5))
     h.Solve()
     Assert.Equal({True, False}, Host.Output(Of Boolean)(many, 0))
-    Assert.Equal(1, Host.Output(Of Integer)(many, 1)(0))
+    Assert.Equal({1, -1}, Host.Output(Of Integer)(many, 1))
+    Assert.Contains("Only closed Breps are supported", Errors(many, GH_RuntimeMessageLevel.Warning))
   End Sub
 
   <Fact>
