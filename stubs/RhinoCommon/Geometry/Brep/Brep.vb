@@ -925,6 +925,13 @@ Namespace Rhino.Geometry
     End Function
   End Class
 
+  Partial Public Class Surface
+    ''' <summary>A Brep of one face on the whole surface (a capped extrusion may give its caps too).</summary>
+    Public Overridable Function ToBrep() As Brep
+      Return Brep.CreateFromSurface(Me)
+    End Function
+  End Class
+
   Partial Public Structure Box
     Public Function ToBrep() As Brep
       Return Brep.CreateFromBox(Me)

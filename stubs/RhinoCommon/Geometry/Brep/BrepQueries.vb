@@ -23,9 +23,23 @@ Namespace Rhino.Geometry
     ''' its (s, t)) and the face normal there, following the face's orientation. maximumDistance 0 or less: no limit.
     ''' </summary>
     Public Function ClosestPoint(testPoint As Point3d, ByRef pointOnBrep As Point3d, ByRef ci As ComponentIndex, ByRef s As Double, ByRef t As Double, maximumDistance As Double, ByRef normal As Vector3d) As Boolean
-      Dim bestD As Double = Double.MaxValue, bestFace As BrepFace = Nothing, bestUV As Point2d
+      Return ClosestPoint(Tessellate(), testPoint, pointOnBrep, ci, s, t, maximumDistance, normal)
+    End Function
+
+    ''' <summary>Each face's tessellation for the queries, in face order.</summary>
+    Private Function Tessellate() As List(Of FaceTessellation)
+      Dim all As New List(Of FaceTessellation)
       For Each f As BrepFace In m_faces
-        Dim tess As FaceTessellation = BrepTessellation.FaceTriangles(f, QueryDivisions)
+        all.Add(BrepTessellation.FaceTriangles(f, QueryDivisions))
+      Next
+      Return all
+    End Function
+
+    Private Function ClosestPoint(tessellations As List(Of FaceTessellation), testPoint As Point3d, ByRef pointOnBrep As Point3d, ByRef ci As ComponentIndex, ByRef s As Double, ByRef t As Double, maximumDistance As Double, ByRef normal As Vector3d) As Boolean
+      Dim bestD As Double = Double.MaxValue, bestFace As BrepFace = Nothing, bestUV As Point2d
+      For fi As Integer = 0 To m_faces.Count - 1
+        Dim f As BrepFace = m_faces(fi)
+        Dim tess As FaceTessellation = tessellations(fi)
         For Each tri As Integer() In tess.Triangles
           Dim w As Double() = Nothing
           Dim q As Point3d = BrepGeometry.ClosestOnTriangle(testPoint, tess.Points(tri(0)), tess.Points(tri(1)), tess.Points(tri(2)), w)
@@ -46,7 +60,11 @@ Namespace Rhino.Geometry
       s = bestUV.X : t = bestUV.Y
       ci = New ComponentIndex(ComponentIndexType.BrepFace, bestFace.FaceIndex)
       ' on a vertex or an edge when it lies there (to a tiny fraction of the Brep's size)
-      Dim size As Double = GetBoundingBox(False).Diagonal.Length
+      Dim all As New List(Of Point3d)
+      For Each tess As FaceTessellation In tessellations
+        all.AddRange(tess.Points)
+      Next
+      Dim size As Double = New BoundingBox(all).Diagonal.Length
       Dim near As Double = 0.000001 * (size + 1)
       For Each v As BrepVertex In m_vertices
         If v.Location.DistanceTo(pointOnBrep) <= near Then
@@ -76,14 +94,14 @@ Namespace Rhino.Geometry
     ''' </summary>
     Public Function IsPointInside(point As Point3d, tolerance As Double, strictlyIn As Boolean) As Boolean
       If Not IsSolid Then Return False
-      Dim cp As Point3d = ClosestPoint(point)
-      If cp.IsValid AndAlso cp.DistanceTo(point) <= tolerance Then Return Not strictlyIn
+      Dim tessellations As List(Of FaceTessellation) = Tessellate()
+      Dim cp As Point3d, ci As ComponentIndex, u, v As Double, n As Vector3d
+      If ClosestPoint(tessellations, point, cp, ci, u, v, 0, n) AndAlso cp.DistanceTo(point) <= tolerance Then Return Not strictlyIn
       Dim dirs As Vector3d() = {New Vector3d(0.5773, 0.5774, 0.5775), New Vector3d(-0.4312, 0.7071, -0.5603), New Vector3d(0.1234, -0.3217, 0.9388)}
       Dim votes As Integer = 0
       For Each d As Vector3d In dirs
         Dim hits As Integer = 0
-        For Each f As BrepFace In m_faces
-          Dim tess As FaceTessellation = BrepTessellation.FaceTriangles(f, QueryDivisions)
+        For Each tess As FaceTessellation In tessellations
           For Each tri As Integer() In tess.Triangles
             If BrepGeometry.RayHitsTriangle(point, d, tess.Points(tri(0)), tess.Points(tri(1)), tess.Points(tri(2))) Then hits += 1
           Next

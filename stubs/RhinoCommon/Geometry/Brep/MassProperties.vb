@@ -7,13 +7,6 @@
 Imports System.Collections.Generic
 
 Namespace Rhino.Geometry
-  Partial Public Class Surface
-    ''' <summary>A Brep of one face on the whole surface.</summary>
-    Public Function ToBrep() As Brep
-      Return Brep.CreateFromSurface(Me)
-    End Function
-  End Class
-
   ''' <summary>Sums the mass, first moments and second moments (xx, yy, zz, xy, yz, zx) of triangles or tetrahedra.</summary>
   Friend Class MassSums
     Public Mass As Double
