@@ -23,7 +23,7 @@ Namespace Grasshopper.Kernel
         Case TypeOf data Is BrepFace
           Return False
         Case TypeOf data Is Surface
-          made = Brep.CreateFromSurface(DirectCast(data, Surface))
+          made = DirectCast(data, Surface).ToBrep()
         Case TypeOf data Is Box
           made = Brep.CreateFromBox(DirectCast(data, Box))
         Case TypeOf data Is BoundingBox
