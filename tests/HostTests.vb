@@ -357,6 +357,61 @@ Public Class HostTests
     Next
   End Sub
 
+  ''' <summary>
+  ''' Brep Topology, with its preview on: a face mesh per face and an edge curve per edge go into the pipeline inside the clipping box,
+  ''' with the model transform popped again; "Perspective only" records an undo, asks the views to redraw and then draws nothing in a
+  ''' parallel view; a component restored from what it wrote keeps the flag and solves the same.
+  ''' </summary>
+  <Fact>
+  Public Sub BrepTopologyPreviewMenuAndSave()
+    Dim host As New Host()
+    Dim topology = host.Place(Of Component_BRepTopology)()
+    host.Feed(topology, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    host.Solve()
+    topology.Hidden = False
+    Dim clip = topology.ClippingBox
+    Assert.Equal(New Point3d(2, 3, 4), clip.Max)
+    Dim display = Preview(topology)
+    Assert.Equal(6, display.Calls.Where(Function(c) c.Kind = "DrawMeshFalseColors").Count())
+    Dim edges = display.Calls.Where(Function(c) c.Kind = "DrawCurve").ToList()
+    Assert.Equal(12, edges.Count)
+    Assert.All(display.Calls.Where(Function(c) c.Kind = "DrawMeshFalseColors" OrElse c.Kind = "DrawCurve"), Sub(c) Assert.True(clip.Contains(c.Box.Min) AndAlso clip.Contains(c.Box.Max)))
+    Assert.Equal(0, display.ModelTransformDepth)
+
+    Dim redraws As Integer = Rhino.RhinoDoc.ActiveDoc.Views.RedrawCount
+    Assert.False(Menu(topology, "Perspective only", click:=True))
+    Assert.Equal("Perspective Only", host.Document.UndoRecords.Last().Name)
+    Assert.Equal(redraws + 1, Rhino.RhinoDoc.ActiveDoc.Views.RedrawCount)
+    Dim parallel As New DisplayPipeline()
+    topology.DrawViewportWires(New GH_PreviewArgs(parallel, New RhinoViewport(New Point3d(0, 0, 50), Point3d.Origin, False)))
+    Assert.Empty(parallel.Calls)
+    Dim restored = RoundTrip(host, topology)
+    host.Solve()
+    Assert.True(Menu(restored, "Perspective only"))
+    Assert.False(restored.Hidden)
+    Assert.Equal(Host.Output(topology, 2), Host.Output(restored, 2))
+    Assert.Equal(24, Host.Output(restored, 1).Count)
+  End Sub
+
+  ''' <summary>Brep | Line: "Limit To First" keeps the first of the two points where a line crosses a box, records an undo and re-solves; a component restored from what it wrote solves the same.</summary>
+  <Fact>
+  Public Sub BrepLineLimitToFirstMenuAndSave()
+    Dim host As New Host()
+    Dim intersect = host.Place(Of Component_BRepLineIntersect)()
+    host.Feed(intersect, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    host.Feed(intersect, 1, New Line(New Point3d(-1, 1.5, 2), New Point3d(1, 1.5, 2)))
+    host.Solve()
+    Assert.Equal(2, Host.Output(intersect, 1).Count)
+    Assert.False(Menu(intersect, "Limit To First", click:=True))
+    Assert.Equal("Limit First", host.Document.UndoRecords.Last().Name)
+    Dim restored = RoundTrip(host, intersect)
+    host.Solve()
+    Assert.Equal("Limit First", restored.Message)
+    For Each component In {intersect, restored}
+      Assert.Equal(0.0, Host.Output(Of Point3d)(component, 1).Single().X, 3)
+    Next
+  End Sub
+
   ''' <summary>Loft Options builds one LoftOptions per Type; rebuild wins over refit; an unknown type is an error.</summary>
   <Fact>
   Public Sub LoftOptionsComponentBuildsOptions()
