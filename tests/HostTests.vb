@@ -412,6 +412,64 @@ Public Class HostTests
     Next
   End Sub
 
+  ''' <summary>The old Volume component becomes the variable mass-properties one, with its source and both recipients, and solves a 2 x 3 x 4 box.</summary>
+  <Fact>
+  Public Sub VolumeUpgraderSwapsInMassPropertiesComponent()
+    Dim host As New Host()
+    Dim old = host.Place(Of Component_VolumeProperties_OBSOLETE)()
+    Dim geometry = host.Feed(old, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    Dim volumes = Recipient(host, old.Params.Output(0))
+    Dim centroids = Recipient(host, old.Params.Output(1))
+    Dim volume = Assert.IsType(Of Component_VolumeProperties)(Upgrade(host).Single())
+    Assert.Same(geometry, volume.Params.Input(0).Sources.Single())
+    Assert.Same(volume.Params.Output(0), volumes.Sources.Single())
+    Assert.Same(volume.Params.Output(1), centroids.Sources.Single())
+    Assert.Equal(24.0, CDbl(volumes.VolatileData.AllData(True).Single().ScriptVariable()), 2)
+    Assert.InRange(DirectCast(centroids.VolatileData.AllData(True).Single().ScriptVariable(), Point3d).DistanceTo(New Point3d(1, 1.5, 2)), 0, 0.01)
+  End Sub
+
+  ''' <summary>The host inserts an output as the zoomable interface does: asks, creates, registers, maintains, solves.</summary>
+  Private Shared Function InsertOutput(component As GH_Component, index As Integer) As IGH_Param
+    Dim variable = DirectCast(component, IGH_VariableParameterComponent)
+    If Not variable.CanInsertParameter(GH_ParameterSide.Output, index) Then Return Nothing
+    Dim param As IGH_Param = variable.CreateParameter(GH_ParameterSide.Output, index)
+    component.Params.RegisterOutputParam(param, index)
+    variable.VariableParameterMaintenance()
+    component.ExpireSolution(True)
+    Return param
+  End Function
+
+  ''' <summary>The host removes an output as the zoomable interface does: asks, destroys, unregisters, maintains, solves.</summary>
+  Private Shared Function RemoveOutput(component As GH_Component, index As Integer) As Boolean
+    Dim variable = DirectCast(component, IGH_VariableParameterComponent)
+    If Not variable.CanRemoveParameter(GH_ParameterSide.Output, index) Then Return False
+    Dim param As IGH_Param = component.Params.Output(index)
+    If Not variable.DestroyParameter(GH_ParameterSide.Output, index) Then Return False
+    component.Params.UnregisterParameter(param)
+    variable.VariableParameterMaintenance()
+    component.ExpireSolution(True)
+    Return True
+  End Function
+
+  ''' <summary>Volume's outputs are variable: the optional "Volume (error)" goes in between Volume and Centroid and is filled, then comes out again; the Geometry input can't be removed.</summary>
+  <Fact>
+  Public Sub VolumeOutputsInsertAndRemove()
+    Dim host As New Host()
+    Dim volume = host.Place(Of Component_VolumeProperties)()
+    host.Feed(volume, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    host.Solve()
+    Assert.False(DirectCast(volume, IGH_VariableParameterComponent).CanInsertParameter(GH_ParameterSide.Output, 0))
+    Dim errors = InsertOutput(volume, 1)
+    Assert.Equal("Volume (error)", errors.Name)
+    Assert.Equal({"Volume", "Volume (error)", "Centroid"}, volume.Params.Output.Select(Function(p) p.Name))
+    Assert.Equal(1, errors.VolatileDataCount)
+    Assert.Equal(24.0, Host.Output(Of Double)(volume, 0).Single(), 2)
+    Assert.True(RemoveOutput(volume, 1))
+    Assert.Equal({"Volume", "Centroid"}, volume.Params.Output.Select(Function(p) p.Name))
+    Assert.False(DirectCast(volume, IGH_VariableParameterComponent).CanRemoveParameter(GH_ParameterSide.Input, 0))
+  End Sub
+
+
   ''' <summary>Loft Options builds one LoftOptions per Type; rebuild wins over refit; an unknown type is an error.</summary>
   <Fact>
   Public Sub LoftOptionsComponentBuildsOptions()
