@@ -357,6 +357,119 @@ Public Class HostTests
     Next
   End Sub
 
+  ''' <summary>
+  ''' Brep Topology, with its preview on: a face mesh per face and an edge curve per edge go into the pipeline inside the clipping box,
+  ''' with the model transform popped again; "Perspective only" records an undo, asks the views to redraw and then draws nothing in a
+  ''' parallel view; a component restored from what it wrote keeps the flag and solves the same.
+  ''' </summary>
+  <Fact>
+  Public Sub BrepTopologyPreviewMenuAndSave()
+    Dim host As New Host()
+    Dim topology = host.Place(Of Component_BRepTopology)()
+    host.Feed(topology, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    host.Solve()
+    topology.Hidden = False
+    Dim clip = topology.ClippingBox
+    Assert.Equal(New Point3d(2, 3, 4), clip.Max)
+    Dim display = Preview(topology)
+    Assert.Equal(6, display.Calls.Where(Function(c) c.Kind = "DrawMeshFalseColors").Count())
+    Dim edges = display.Calls.Where(Function(c) c.Kind = "DrawCurve").ToList()
+    Assert.Equal(12, edges.Count)
+    Assert.All(display.Calls.Where(Function(c) c.Kind = "DrawMeshFalseColors" OrElse c.Kind = "DrawCurve"), Sub(c) Assert.True(clip.Contains(c.Box.Min) AndAlso clip.Contains(c.Box.Max)))
+    Assert.Equal(0, display.ModelTransformDepth)
+
+    Dim redraws As Integer = Rhino.RhinoDoc.ActiveDoc.Views.RedrawCount
+    Assert.False(Menu(topology, "Perspective only", click:=True))
+    Assert.Equal("Perspective Only", host.Document.UndoRecords.Last().Name)
+    Assert.Equal(redraws + 1, Rhino.RhinoDoc.ActiveDoc.Views.RedrawCount)
+    Dim parallel As New DisplayPipeline()
+    topology.DrawViewportWires(New GH_PreviewArgs(parallel, New RhinoViewport(New Point3d(0, 0, 50), Point3d.Origin, False)))
+    Assert.Empty(parallel.Calls)
+    Dim restored = RoundTrip(host, topology)
+    host.Solve()
+    Assert.True(Menu(restored, "Perspective only"))
+    Assert.False(restored.Hidden)
+    Assert.Equal(Host.Output(topology, 2), Host.Output(restored, 2))
+    Assert.Equal(24, Host.Output(restored, 1).Count)
+  End Sub
+
+  ''' <summary>Brep | Line: "Limit To First" keeps the first of the two points where a line crosses a box, records an undo and re-solves; a component restored from what it wrote solves the same.</summary>
+  <Fact>
+  Public Sub BrepLineLimitToFirstMenuAndSave()
+    Dim host As New Host()
+    Dim intersect = host.Place(Of Component_BRepLineIntersect)()
+    host.Feed(intersect, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    host.Feed(intersect, 1, New Line(New Point3d(-1, 1.5, 2), New Point3d(1, 1.5, 2)))
+    host.Solve()
+    Assert.Equal(2, Host.Output(intersect, 1).Count)
+    Assert.False(Menu(intersect, "Limit To First", click:=True))
+    Assert.Equal("Limit First", host.Document.UndoRecords.Last().Name)
+    Dim restored = RoundTrip(host, intersect)
+    host.Solve()
+    Assert.Equal("Limit First", restored.Message)
+    For Each component In {intersect, restored}
+      Assert.Equal(0.0, Host.Output(Of Point3d)(component, 1).Single().X, 3)
+    Next
+  End Sub
+
+  ''' <summary>The old Volume component becomes the variable mass-properties one, with its source and both recipients, and solves a 2 x 3 x 4 box.</summary>
+  <Fact>
+  Public Sub VolumeUpgraderSwapsInMassPropertiesComponent()
+    Dim host As New Host()
+    Dim old = host.Place(Of Component_VolumeProperties_OBSOLETE)()
+    Dim geometry = host.Feed(old, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    Dim volumes = Recipient(host, old.Params.Output(0))
+    Dim centroids = Recipient(host, old.Params.Output(1))
+    Dim volume = Assert.IsType(Of Component_VolumeProperties)(Upgrade(host).Single())
+    Assert.Same(geometry, volume.Params.Input(0).Sources.Single())
+    Assert.Same(volume.Params.Output(0), volumes.Sources.Single())
+    Assert.Same(volume.Params.Output(1), centroids.Sources.Single())
+    Assert.Equal(24.0, CDbl(volumes.VolatileData.AllData(True).Single().ScriptVariable()), 2)
+    Assert.InRange(DirectCast(centroids.VolatileData.AllData(True).Single().ScriptVariable(), Point3d).DistanceTo(New Point3d(1, 1.5, 2)), 0, 0.01)
+  End Sub
+
+  ''' <summary>The host inserts an output as the zoomable interface does: asks, creates, registers, maintains, solves.</summary>
+  Private Shared Function InsertOutput(component As GH_Component, index As Integer) As IGH_Param
+    Dim variable = DirectCast(component, IGH_VariableParameterComponent)
+    If Not variable.CanInsertParameter(GH_ParameterSide.Output, index) Then Return Nothing
+    Dim param As IGH_Param = variable.CreateParameter(GH_ParameterSide.Output, index)
+    component.Params.RegisterOutputParam(param, index)
+    variable.VariableParameterMaintenance()
+    component.ExpireSolution(True)
+    Return param
+  End Function
+
+  ''' <summary>The host removes an output as the zoomable interface does: asks, destroys, unregisters, maintains, solves.</summary>
+  Private Shared Function RemoveOutput(component As GH_Component, index As Integer) As Boolean
+    Dim variable = DirectCast(component, IGH_VariableParameterComponent)
+    If Not variable.CanRemoveParameter(GH_ParameterSide.Output, index) Then Return False
+    Dim param As IGH_Param = component.Params.Output(index)
+    If Not variable.DestroyParameter(GH_ParameterSide.Output, index) Then Return False
+    component.Params.UnregisterParameter(param)
+    variable.VariableParameterMaintenance()
+    component.ExpireSolution(True)
+    Return True
+  End Function
+
+  ''' <summary>Volume's outputs are variable: the optional "Volume (error)" goes in between Volume and Centroid and is filled, then comes out again; the Geometry input can't be removed.</summary>
+  <Fact>
+  Public Sub VolumeOutputsInsertAndRemove()
+    Dim host As New Host()
+    Dim volume = host.Place(Of Component_VolumeProperties)()
+    host.Feed(volume, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    host.Solve()
+    Assert.False(DirectCast(volume, IGH_VariableParameterComponent).CanInsertParameter(GH_ParameterSide.Output, 0))
+    Dim errors = InsertOutput(volume, 1)
+    Assert.Equal("Volume (error)", errors.Name)
+    Assert.Equal({"Volume", "Volume (error)", "Centroid"}, volume.Params.Output.Select(Function(p) p.Name))
+    Assert.Equal(1, errors.VolatileDataCount)
+    Assert.Equal(24.0, Host.Output(Of Double)(volume, 0).Single(), 2)
+    Assert.True(RemoveOutput(volume, 1))
+    Assert.Equal({"Volume", "Centroid"}, volume.Params.Output.Select(Function(p) p.Name))
+    Assert.False(DirectCast(volume, IGH_VariableParameterComponent).CanRemoveParameter(GH_ParameterSide.Input, 0))
+  End Sub
+
+
   ''' <summary>Loft Options builds one LoftOptions per Type; rebuild wins over refit; an unknown type is an error.</summary>
   <Fact>
   Public Sub LoftOptionsComponentBuildsOptions()
