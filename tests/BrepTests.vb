@@ -297,18 +297,4 @@ Public Class BrepTests
     Assert.True(Host.Output(Of Boolean)(capEx, 2)(0))
     Assert.Contains("Capping algorithm failed to return a result.", Errors(bent, GH_RuntimeMessageLevel.Error))
   End Sub
-
-  <Fact>
-  Public Sub BoundaryVolume()
-    Dim host As New Host()
-    Dim solid = host.Place(Of SO.Component_CreateSolid)()
-    Dim open = host.Place(Of SO.Component_CreateSolid)()
-    host.Feed(solid, 0, Faces(Brep.CreateFromBox(Block(New Interval(0, 2), New Interval(0, 1), New Interval(0, 1)))).ToArray())
-    host.Feed(open, 0, Faces(Cube(), 2, 3, 4, 5).ToArray())
-    host.Solve()
-    Dim b As Brep = Host.Output(Of Brep)(solid, 0)(0)
-    Assert.Equal(6, b.Faces.Count)
-    Assert.Equal(2.0, VolumeMassProperties.Compute(b).Volume, 9)
-    Assert.Contains("Boundaries did not define a valid solid", Errors(open, GH_RuntimeMessageLevel.Warning))
-  End Sub
 End Class

@@ -2,7 +2,6 @@
 ' tessellation, then refined on the surface), point inclusion (rays against the tessellation), wireframe (edges and
 ' iso curves clipped by the trims), capping planar holes, merging coplanar faces, splitting kinky faces. The angle
 ' tolerance of JoinBreps is accepted and not used. A wireframe of density d has d iso curves each way inside a face.
-' CreateSolid joins boundaries that meet at their edges; boundaries that cross each other are not trimmed to each other.
 Imports System.Collections.Generic
 
 Namespace Rhino.Geometry
@@ -11,14 +10,6 @@ Namespace Rhino.Geometry
 
     Public Shared Function JoinBreps(brepsToJoin As IEnumerable(Of Brep), tolerance As Double, angleTolerance As Double) As Brep()
       Return JoinBreps(brepsToJoin, tolerance)
-    End Function
-
-    ''' <summary>The closed pieces of the boundaries joined at their edges; Nothing when none closes.</summary>
-    Public Shared Function CreateSolid(breps As IEnumerable(Of Brep), tolerance As Double) As Brep()
-      Dim joined As Brep() = JoinBreps(breps, tolerance)
-      If joined Is Nothing Then Return Nothing
-      Dim solids As Brep() = Array.FindAll(joined, Function(b) b.IsSolid)
-      Return If(solids.Length = 0, Nothing, solids)
     End Function
 
     Public Function ClosestPoint(testPoint As Point3d) As Point3d
