@@ -65,14 +65,14 @@ Public Class Component_BRepTopology : Inherits GH_Component
     Public Sub Dispose() Implements IDisposable.Dispose
       _brep = Nothing
       If (Not (_faces) Is Nothing) Then
-        For Each geometry As Rhino.Runtime.CommonObject In _faces
+        For Each geometry As CommonObject In _faces
           geometry.Dispose()
         Next
         Me._faces.Clear()
         Me._faces = Nothing
       End If
       If (Not (_edges) Is Nothing) Then
-        For Each geometry As Rhino.Runtime.CommonObject In _edges
+        For Each geometry As CommonObject In _edges
           geometry.Dispose()
         Next
         Me._edges.Clear()
