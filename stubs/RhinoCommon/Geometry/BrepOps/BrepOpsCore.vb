@@ -274,7 +274,7 @@ Namespace Rhino.Geometry
         m_tol = Math.Max(tolerance, 1.0E-12)
       End Sub
       Private Function Key(cx As Long, cy As Long, cz As Long) As Long
-        Return (cx * 73856093L) Xor (cy * 19349663L) Xor (cz * 83492791L)
+        Return BspCsg.CellKey(cx, cy, cz)
       End Function
       Public Function Find(p As Point3d, pts As List(Of Point3d)) As Integer
         Dim cx As Long = CLng(Math.Floor(p.X / m_tol)), cy As Long = CLng(Math.Floor(p.Y / m_tol)), cz As Long = CLng(Math.Floor(p.Z / m_tol))

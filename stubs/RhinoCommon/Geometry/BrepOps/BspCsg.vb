@@ -93,6 +93,7 @@ Namespace Rhino.Geometry
                                                  Return i
                                                End Function
       Dim cells As New Dictionary(Of Long, List(Of Integer))
+      Dim pts As New List(Of Point3d), owners As New List(Of Integer)
       Dim tol As Double = Math.Max(tolerance, 1.0E-9)
       For i As Integer = 0 To polys.Count - 1
         For Each p As Point3d In polys(i)
@@ -103,7 +104,7 @@ Namespace Rhino.Geometry
                 Dim lst As List(Of Integer) = Nothing
                 If cells.TryGetValue(CellKey(cx + dx, cy + dy, cz + dz), lst) Then
                   For Each j As Integer In lst
-                    parent(find(i)) = find(j)
+                    If owners(j) <> i AndAlso pts(j).DistanceTo(p) <= tol Then parent(find(i)) = find(owners(j))
                   Next
                 End If
               Next
@@ -112,7 +113,8 @@ Namespace Rhino.Geometry
           Dim key As Long = CellKey(cx, cy, cz)
           Dim own As List(Of Integer) = Nothing
           If Not cells.TryGetValue(key, own) Then own = New List(Of Integer) : cells(key) = own
-          If own.Count = 0 OrElse own(own.Count - 1) <> i Then own.Add(i)
+          own.Add(pts.Count)
+          pts.Add(p) : owners.Add(i)
         Next
       Next
       Dim groups As New Dictionary(Of Integer, List(Of Point3d()))
@@ -126,8 +128,9 @@ Namespace Rhino.Geometry
       Return result
     End Function
 
-    Private Shared Function CellKey(cx As Long, cy As Long, cz As Long) As Long
-      Return (cx * 73856093L) Xor (cy * 19349663L) Xor (cz * 83492791L)
+    ''' <summary>A hash of a grid cell (21 bits an axis, so far cells may share it; callers check distances).</summary>
+    Friend Shared Function CellKey(cx As Long, cy As Long, cz As Long) As Long
+      Return ((cx And &H1FFFFFL) << 42) Or ((cy And &H1FFFFFL) << 21) Or (cz And &H1FFFFFL)
     End Function
 
     ''' <summary>Signed volume enclosed by closed polygons (divergence theorem).</summary>
