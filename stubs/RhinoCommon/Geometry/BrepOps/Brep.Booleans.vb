@@ -35,15 +35,62 @@ Namespace Rhino.Geometry
       Return CreateBooleanDifference({firstBrep}, {secondBrep}, tolerance)
     End Function
 
-    ''' <summary>The faces cut where the cutter passes: the pieces outside the cutter, then those inside. Empty when the cutter misses.</summary>
+    ''' <summary>
+    ''' The faces cut where the cutter passes: the pieces outside the cutter, then those inside. Cuts the BSP makes beyond the
+    ''' cutter's own extent are joined back, so a cutter that does not cross a face leaves it whole. Empty when nothing is cut.
+    ''' </summary>
     Public Function Split(cutter As Brep, intersectionTolerance As Double) As Brep()
       If cutter Is Nothing Then Return New Brep() {}
+      Dim tol As Double = Math.Max(intersectionTolerance, 0.000001)
+      Dim cut As List(Of Point3d()) = BrepOpsCore.Polygons(cutter, BrepOpsCore.Divisions)
       Dim outside As List(Of Point3d()) = Nothing, inside As List(Of Point3d()) = Nothing
-      BspCsg.Split(BrepOpsCore.Polygons(Me, BrepOpsCore.Divisions), BrepOpsCore.Polygons(cutter, BrepOpsCore.Divisions), outside, inside)
+      BspCsg.Split(BrepOpsCore.Polygons(Me, BrepOpsCore.Divisions), cut, outside, inside)
       If outside.Count = 0 OrElse inside.Count = 0 Then Return New Brep() {}
-      Dim r As List(Of Brep) = BrepOpsCore.Pieces(outside, intersectionTolerance)
-      r.AddRange(BrepOpsCore.Pieces(inside, intersectionTolerance))
-      Return r.ToArray()
+      Dim pieces As List(Of List(Of Point3d())) = BspCsg.Components(outside, tol)
+      pieces.AddRange(BspCsg.Components(inside, tol))
+      ' Join two pieces wherever a side they share lies away from the cutter.
+      Dim all As New List(Of Point3d()), pieceOf As New List(Of Integer)
+      For k As Integer = 0 To pieces.Count - 1
+        For Each p As Point3d() In pieces(k)
+          all.Add(p) : pieceOf.Add(k)
+        Next
+      Next
+      Dim w As BrepOpsCore.Welded = BrepOpsCore.Weld(all)
+      Dim holder As New Dictionary(Of Long, Integer)
+      Dim parent(pieces.Count - 1) As Integer
+      For k As Integer = 0 To pieces.Count - 1 : parent(k) = k : Next
+      Dim find As Func(Of Integer, Integer) = Function(i)
+                                                 While parent(i) <> i
+                                                   i = parent(i)
+                                                 End While
+                                                 Return i
+                                               End Function
+      For li As Integer = 0 To w.Loops.Count - 1
+        Dim k As Integer = pieceOf(w.Source(li))
+        Dim l As List(Of Integer) = w.Loops(li)
+        For j As Integer = 0 To l.Count - 1
+          Dim a As Integer = l(j), b As Integer = l((j + 1) Mod l.Count)
+          Dim key As Long = CLng(Math.Min(a, b)) * 1000000000L + Math.Max(a, b)
+          Dim other As Integer
+          If Not holder.TryGetValue(key, other) Then holder(key) = k : Continue For
+          If find(other) = find(k) Then Continue For
+          Dim m As Point3d = 0.5 * (w.Verts(a) + w.Verts(b))
+          If TriangleOps.DistanceTo(m, cut) > tol Then parent(find(other)) = find(k)
+        Next
+      Next
+      Dim groups As New Dictionary(Of Integer, List(Of Point3d()))
+      Dim order As New List(Of Integer)
+      For k As Integer = 0 To pieces.Count - 1
+        Dim r As Integer = find(k)
+        If Not groups.ContainsKey(r) Then groups(r) = New List(Of Point3d()) : order.Add(r)
+        groups(r).AddRange(pieces(k))
+      Next
+      If order.Count < 2 Then Return New Brep() {}
+      Dim result As New List(Of Brep)
+      For Each r As Integer In order
+        result.Add(BrepOpsCore.FromPolygons(groups(r)))
+      Next
+      Return result.ToArray()
     End Function
 
     Private Shared Function UnionOf(breps As IEnumerable(Of Brep)) As List(Of Point3d())
