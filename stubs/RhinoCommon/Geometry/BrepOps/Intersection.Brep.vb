@@ -1,6 +1,6 @@
 ' Stand-in for RhinoCommon (host of Surface Components): Brep intersections (Brep | Plane, Brep | Curve, Brep | Brep, Surface | Surface) on the faces' tessellation.
 ' Plane sections and curve hits are refined onto the true surfaces by Newton steps; Brep | Brep curves stay on the tessellation.
-' Parts lying in a face (coplanar overlaps) give no Brep | Plane or Brep | Brep curves; a curve running in a face gives an overlap curve.
+' A plane or Brep lying along a face gives that face's outline (where the faces around it meet it); a curve running in a face gives an overlap curve.
 Namespace Rhino.Geometry.Intersect
   Partial Public Class Intersection
 
