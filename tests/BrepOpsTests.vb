@@ -66,17 +66,17 @@ Public Class BrepOpsTests
 
   <Fact>
   Public Sub BrepCurveGivesPointsThroughAndOverlapAlongAFace()
-    Dim host As New Host()
-    Dim c = host.Place(Of SolidComponents.Component_BRepCurveIntersect)()
-    host.Feed(c, 0, Cube(0, 0, 0, 1))
     ' Through the middle: two points. Along the face y = 0: one overlap of length 1, no points.
-    host.Feed(c, 1, New LineCurve(New Point3d(-1, 0.5, 0.5), New Point3d(2, 0.5, 0.5)), New LineCurve(New Point3d(-1, 0, 0.5), New Point3d(2, 0, 0.5)))
-    host.Solve()
-    Dim pts = Host.Output(Of Point3d)(c, 1)
+    Dim feed As Action(Of Host, SolidComponents.Component_BRepCurveIntersect) =
+      Sub(h, c)
+        h.Feed(c, 0, Cube(0, 0, 0, 1))
+        h.Feed(c, 1, New LineCurve(New Point3d(-1, 0.5, 0.5), New Point3d(2, 0.5, 0.5)), New LineCurve(New Point3d(-1, 0, 0.5), New Point3d(2, 0, 0.5)))
+      End Sub
+    Dim pts = SolveBothWays(feed, 1).Cast(Of Point3d)().ToList()
     Assert.Equal(2, pts.Count)
     Assert.Equal(0.0, pts(0).DistanceTo(New Point3d(0, 0.5, 0.5)), 9)
     Assert.Equal(0.0, pts(1).DistanceTo(New Point3d(1, 0.5, 0.5)), 9)
-    Dim overlaps = Host.Output(Of Curve)(c, 0)
+    Dim overlaps = SolveBothWays(feed, 0).Cast(Of Curve)().ToList()
     Assert.Equal(1, overlaps.Count)
     Assert.Equal(1.0, overlaps(0).GetLength(), 6)
   End Sub
