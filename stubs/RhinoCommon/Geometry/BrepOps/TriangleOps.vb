@@ -214,10 +214,13 @@ Namespace Rhino.Geometry
       Return s1 > s0
     End Function
 
-    ''' <summary>Joins segments whose ends meet (within tolerance) into polylines; closed loops repeat their first point at the end.</summary>
+    ''' <summary>
+    ''' Joins segments whose ends meet into polylines (ends that coincide first, then open ends within tolerance, so short
+    ''' segments are kept); closed loops repeat their first point at the end.
+    ''' </summary>
     Friend Shared Function Chain(segments As IEnumerable(Of Line), tolerance As Double) As List(Of List(Of Point3d))
       Dim pts As New List(Of Point3d)
-      Dim grid As New BrepOpsCore.PointGrid(Math.Max(tolerance, 1.0E-9))
+      Dim grid As New BrepOpsCore.PointGrid(Math.Max(0.000001 * tolerance, 1.0E-12))
       Dim index As Func(Of Point3d, Integer) =
         Function(p As Point3d)
           Dim j As Integer = grid.Find(p, pts)
@@ -265,6 +268,34 @@ Namespace Rhino.Geometry
           Dim key As Long = CLng(Math.Min(kv.Key, j)) * 100000000L + Math.Max(kv.Key, j)
           If Not used.Contains(key) Then walk(kv.Key)
         Next
+      Next
+      ' Join open chains end to end within tolerance, and close those whose ends meet.
+      Dim joined As Boolean = True
+      While joined
+        joined = False
+        For a As Integer = 0 To result.Count - 1
+          Dim ca As List(Of Point3d) = result(a)
+          If ca(0) = ca(ca.Count - 1) Then Continue For
+          For b As Integer = a + 1 To result.Count - 1
+            Dim cb As List(Of Point3d) = result(b)
+            If cb(0) = cb(cb.Count - 1) Then Continue For
+            If ca(ca.Count - 1).DistanceTo(cb(cb.Count - 1)) <= tolerance OrElse ca(0).DistanceTo(cb(0)) <= tolerance Then cb.Reverse()
+            If ca(ca.Count - 1).DistanceTo(cb(0)) <= tolerance Then
+              ca.AddRange(cb.Skip(1))
+            ElseIf ca(0).DistanceTo(cb(cb.Count - 1)) <= tolerance Then
+              cb.AddRange(ca.Skip(1)) : result(a) = cb : ca = cb
+            Else
+              Continue For
+            End If
+            result.RemoveAt(b)
+            joined = True
+            Exit For
+          Next
+          If joined Then Exit For
+        Next
+      End While
+      For Each c As List(Of Point3d) In result
+        If c.Count > 3 AndAlso c(0) <> c(c.Count - 1) AndAlso c(0).DistanceTo(c(c.Count - 1)) <= tolerance Then c(c.Count - 1) = c(0)
       Next
       Return result
     End Function
