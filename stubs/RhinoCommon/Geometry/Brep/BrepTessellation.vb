@@ -429,6 +429,11 @@ Namespace Rhino.Geometry
         guard += 1
         Dim found As Boolean = False
         Dim bestI As Integer = -1, bestC As Double = Double.MinValue
+        ' only reflex corners can lie inside a convex corner's triangle
+        Dim reflex As New List(Of Integer)
+        For k As Integer = 0 To idx.Count - 1
+          If Cross(poly(idx((k + idx.Count - 1) Mod idx.Count)), poly(idx(k)), poly(idx((k + 1) Mod idx.Count))) <= eps Then reflex.Add(idx(k))
+        Next
         For k As Integer = 0 To idx.Count - 1
           Dim a As Point2d = poly(idx((k + idx.Count - 1) Mod idx.Count)), b As Point2d = poly(idx(k)), c As Point2d = poly(idx((k + 1) Mod idx.Count))
           Dim cr As Double = Cross(a, b, c)
@@ -441,7 +446,7 @@ Namespace Rhino.Geometry
           End If
           If cr < 0 Then Continue For
           Dim ear As Boolean = True
-          For Each j As Integer In idx
+          For Each j As Integer In reflex
             Dim p As Point2d = poly(j)
             If p.Equals(a) OrElse p.Equals(b) OrElse p.Equals(c) Then Continue For
             If Cross(a, b, p) >= 0 AndAlso Cross(b, c, p) >= 0 AndAlso Cross(c, a, p) >= 0 Then ear = False : Exit For

@@ -50,7 +50,12 @@ Namespace Rhino.Geometry
     ''' <summary>The Brep's sums extrapolated from two tessellations, and the finer of them (to measure the error by).</summary>
     Public Shared Sub OfBrep(brep As Brep, solid As Boolean, ByRef best As MassSums, ByRef fine As MassSums)
       fine = OfBrep(brep, solid, 64)
-      best = Extrapolate(fine, OfBrep(brep, solid, 32))
+      Dim flat As Boolean = True
+      For Each f As BrepFace In brep.Faces
+        flat = flat AndAlso BrepTessellation.IsAffine(f.UnderlyingSurface())
+      Next
+      ' affine faces are tessellated exactly at any density
+      best = If(flat, fine, Extrapolate(fine, OfBrep(brep, solid, 32)))
     End Sub
 
     Public Sub Merge(other As MassSums)
