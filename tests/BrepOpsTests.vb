@@ -8,23 +8,8 @@ Public Class BrepOpsTests
     Return Brep.CreateFromBox(New BoundingBox(New Point3d(x0, y0, z0), New Point3d(x0 + size, y0 + size, z0 + size)))
   End Function
 
-  ''' <summary>Volume enclosed by a Brep of planar faces: each loop's corners (one per trim) fanned from the first.</summary>
   Private Shared Function Volume(b As Brep) As Double
-    Dim v As Double = 0
-    For Each f As BrepFace In b.Faces
-      For Each lp As BrepLoop In f.Loops
-        Dim c As Curve = lp.To3dCurve()
-        Dim m As Integer = lp.Trims.Count
-        Dim p As New List(Of Vector3d)
-        For k As Integer = 0 To m - 1
-          p.Add(New Vector3d(c.PointAt(c.Domain.ParameterAt(k / m))))
-        Next
-        For k As Integer = 1 To m - 2
-          v += p(0) * Vector3d.CrossProduct(p(k), p(k + 1)) / 6
-        Next
-      Next
-    Next
-    Return v
+    Return VolumeMassProperties.Compute(b).Volume
   End Function
 
   ''' <summary>Solves the task-capable component with tasks on and off; both must give the same output values.</summary>
@@ -168,7 +153,7 @@ Public Class BrepOpsTests
   End Sub
 
   <Fact>
-  Public Sub BrepLineTreatsTheLineAsUnboundedAndObsoleteOneLimitsToFirst()
+  Public Sub BrepLineTreatsTheLineAsUnboundedAndObsoleteOneLimitsToFirstAndReportsAMiss()
     ' A short line inside the box still finds both walls x = 0 and x = 2.
     Dim box As Brep = Brep.CreateFromBox(New BoundingBox(New Point3d(0, 0, 0), New Point3d(2, 1, 1)))
     Dim pts = SolveBothWays(Of SolidComponents.Component_BRepLineIntersect)(
@@ -184,10 +169,12 @@ Public Class BrepOpsTests
     Dim host As New Host()
     Dim old = host.Place(Of SolidComponents.Component_BRepLineIntersect_OBSOLETE)()
     host.Feed(old, 0, box)
-    host.Feed(old, 1, New Line(New Point3d(-1, 0.5, 0.5), New Point3d(3, 0.5, 0.5)))
+    ' Limited to the first point; a line passing beside the box is reported.
+    host.Feed(old, 1, New Line(New Point3d(-1, 0.5, 0.5), New Point3d(3, 0.5, 0.5)), New Line(New Point3d(0, 5, 0), New Point3d(1, 5, 0)))
     host.Feed(old, 2, True)
     host.Solve()
     Assert.Equal(1, Host.Output(Of Point3d)(old, 1).Count)
+    Assert.Contains("Line through box operation could not be resolved", old.RuntimeMessages(GH_RuntimeMessageLevel.Error))
   End Sub
 
   <Fact>
@@ -203,5 +190,29 @@ Public Class BrepOpsTests
     Assert.Equal(38.0, Volume(breps(0)), 9)
     Assert.Equal(38.0, Volume(breps(1)), 9)
     Assert.Contains("Box must be a clear slab, in that one dimension is clearly shorter than the other two", c.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  <Fact>
+  Public Sub BoundaryVolumeEnclosesTheCubeSixPlanesBoundAndWarnsForTwo()
+    ' Six 3 x 3 squares on the planes of the unit cube's faces, each reaching 1 past it: the cube, volume 1, six faces.
+    Dim sheets As New List(Of Object)
+    For Each n As Vector3d In {Vector3d.XAxis, Vector3d.YAxis, Vector3d.ZAxis}
+      For Each at As Double In {0.0, 1.0}
+        Dim pl As New Plane(New Point3d(0.5, 0.5, 0.5) + (at - 0.5) * n, n)
+        sheets.Add(Brep.CreateFromSurface(New PlaneSurface(pl, New Interval(-1.5, 1.5), New Interval(-1.5, 1.5))))
+      Next
+    Next
+    Dim host As New Host()
+    Dim c = host.Place(Of SolidComponents.Component_CreateSolid)()
+    host.Feed(c, 0, sheets.ToArray())
+    Dim open = host.Place(Of SolidComponents.Component_CreateSolid)()
+    host.Feed(open, 0, sheets(0), sheets(1))
+    host.Solve()
+    Dim solid = Host.Output(Of Brep)(c, 0)
+    Assert.Equal(1, solid.Count)
+    Assert.True(solid(0).IsSolid)
+    Assert.Equal(6, solid(0).Faces.Count)
+    Assert.Equal(1.0, Volume(solid(0)), 9)
+    Assert.Contains("Boundaries did not define a valid solid", open.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
   End Sub
 End Class

@@ -235,7 +235,7 @@ Public Class Component_BRepTopology : Inherits GH_Component
       ' Create a tree from the face summits.
       Dim tree As New Grasshopper.Kernel.Geometry.SpatialTrees.Node3d(Of Point3d)( _
           New Grasshopper.Kernel.Geometry.SpatialTrees.Coordinates3d(Of Point3d) _
-          (Grasshopper.Kernel.Geometry.SpatialTrees.TreeDelegates.Point3dCoordinates), _
+          (AddressOf Grasshopper.Kernel.Geometry.SpatialTrees.TreeDelegates.Point3dCoordinates), _
           face.GetBoundingBox(True), 50)
 
       ' Divide each curves and add it to the tree if that representation.
