@@ -297,4 +297,20 @@ Public Class BrepTests
     Assert.True(Host.Output(Of Boolean)(capEx, 2)(0))
     Assert.Contains("Capping algorithm failed to return a result.", Errors(bent, GH_RuntimeMessageLevel.Error))
   End Sub
+  <Fact>
+  Public Sub BrepTopologyAdjacency()
+    Dim host As New Host()
+    Dim c = host.Place(Of AC.Component_BRepTopology)()
+    host.Feed(c, 0, Cube())
+    host.Solve()
+    ' the cube's bottom meets the four sides (never the top) along four edges; each edge borders two faces
+    Dim ff = c.Params.Output(0).VolatileData
+    Assert.Equal(6, ff.PathCount)
+    Dim bottom = ff.get_Branch(0).Cast(Of Grasshopper.Kernel.Types.GH_Integer)().Select(Function(g) g.Value).OrderBy(Function(i) i)
+    Assert.Equal({2, 3, 4, 5}, bottom)
+    Assert.Equal(24, Host.Output(Of Integer)(c, 1).Count)
+    Dim ef = c.Params.Output(2).VolatileData
+    Assert.Equal(12, ef.PathCount)
+    Assert.All(Enumerable.Range(0, 12), Sub(i) Assert.Equal(2, ef.get_Branch(i).Count))
+  End Sub
 End Class
