@@ -313,4 +313,22 @@ Public Class BrepTests
     Assert.Equal(12, ef.PathCount)
     Assert.All(Enumerable.Range(0, 12), Sub(i) Assert.Equal(2, ef.get_Branch(i).Count))
   End Sub
+  <Fact>
+  Public Sub AreaMomentsAndProperties()
+    Dim host As New Host()
+    Dim moments = host.Place(Of AC.Component_AreaMoments)()
+    Dim area = host.Place(Of AC.Component_AreaProperties)()
+    host.Feed(moments, 0, New Circle(Plane.WorldXY, 1), Cube(), New LineCurve(New Point3d(0, 0, 0), New Point3d(1, 0, 0)))
+    host.Feed(area, 0, New Rectangle3d(Plane.WorldXY, 3, 2), Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3)))
+    host.Solve()
+    ' a unit disc: A = π, Ixx = Iyy = π/4, Izz = π/2; the cube's shell as in the obsolete test
+    Dim a = Host.Output(Of Double)(moments, 0)
+    Assert.Equal(Math.PI, a(0), 3)
+    Assert.Equal(6.0, a(1), 9)
+    Near(New Vector3d(Math.PI / 4, Math.PI / 4, Math.PI / 2), Host.Output(Of Vector3d)(moments, 2)(0), 0.001)
+    Near(New Point3d(0.5, 0.5, 0.5), Host.Output(Of Point3d)(moments, 1)(1))
+    Assert.Contains("Curve must be closed for Area calculation", Errors(moments, GH_RuntimeMessageLevel.Error))
+    Assert.Equal({6.0, 22.0}, Host.Output(Of Double)(area, 0).Select(Function(v) Math.Round(v, 9)))
+    Near(New Point3d(1.5, 1, 0), Host.Output(Of Point3d)(area, 1)(0))
+  End Sub
 End Class
