@@ -280,13 +280,23 @@ Namespace Rhino.Geometry
 
     ''' <summary>Merges naked edges that run along each other within tolerance, then rebuilds the vertices.</summary>
     Friend Sub MatchEdges(tolerance As Double)
+      ' each naked edge's ends and box, to pass over pairs that cannot match
+      Dim ends As New Dictionary(Of BrepEdge, Point3d())
+      Dim boxes As New Dictionary(Of BrepEdge, BoundingBox)
+      For Each e As BrepEdge In m_edges
+        If e.TrimList.Count <> 1 Then Continue For
+        ends(e) = {e.PointAtStart, e.PointAtEnd}
+        Dim bb As New BoundingBox(BrepCurveSampling.Sample(e, 16))
+        bb.Inflate(tolerance + 0.1 * bb.Diagonal.Length)
+        boxes(e) = bb
+      Next
       Dim i As Integer = 0
       While i < m_edges.Count
         Dim a As BrepEdge = m_edges(i)
         If a.TrimList.Count = 1 Then
           For j As Integer = m_edges.Count - 1 To i + 1 Step -1
             Dim b As BrepEdge = m_edges(j)
-            If b.TrimList.Count <> 1 Then Continue For
+            If b.TrimList.Count <> 1 OrElse Not MayMatch(ends(a), ends(b), boxes(a), boxes(b), tolerance) Then Continue For
             Dim sameDir As Boolean
             If Not BrepCurveSampling.Coincide(a, b, tolerance, sameDir) Then Continue For
             For Each t As BrepTrim In b.TrimList
@@ -302,6 +312,14 @@ Namespace Rhino.Geometry
       End While
       RebuildVertices(tolerance)
     End Sub
+
+    Private Shared Function MayMatch(ea As Point3d(), eb As Point3d(), ba As BoundingBox, bb As BoundingBox, tolerance As Double) As Boolean
+      If ba.Max.X < bb.Min.X OrElse bb.Max.X < ba.Min.X OrElse ba.Max.Y < bb.Min.Y OrElse bb.Max.Y < ba.Min.Y OrElse ba.Max.Z < bb.Min.Z OrElse bb.Max.Z < ba.Min.Z Then Return False
+      Dim closedA As Boolean = ea(0).DistanceTo(ea(1)) <= tolerance, closedB As Boolean = eb(0).DistanceTo(eb(1)) <= tolerance
+      If closedA OrElse closedB Then Return closedA = closedB
+      Return (ea(0).DistanceTo(eb(0)) <= tolerance AndAlso ea(1).DistanceTo(eb(1)) <= tolerance) OrElse
+             (ea(0).DistanceTo(eb(1)) <= tolerance AndAlso ea(1).DistanceTo(eb(0)) <= tolerance)
+    End Function
 
     ''' <summary>Vertices at the edges' end points, merged within tolerance.</summary>
     Friend Sub RebuildVertices(tolerance As Double)
