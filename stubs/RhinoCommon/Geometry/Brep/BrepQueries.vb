@@ -475,11 +475,25 @@ Namespace Rhino.Geometry
             Dim b2 As Vector3d = Chord(srf, dir, t2 - h, t2, other.Mid), a2 As Vector3d = Chord(srf, dir, t2, t2 + h, other.Mid)
             If b2.Unitize() AndAlso a2.Unitize() Then smooth = Math.Max(smooth, Math.Acos(Math.Max(-1, Math.Min(1, b2 * a2))))
           Next
-          If worst > angle AndAlso worst > 3 * smooth Then cuts.Add(t)
+          If worst <= angle OrElse worst <= 3 * smooth Then Continue For
+          Dim kink As Double = Sharpest(srf, dir, t - h, t + h, other.Mid)
+          If kink - cuts(cuts.Count - 1) > 0.001 * h Then cuts.Add(kink)
         Next
       End If
       cuts.Add(d.T1)
       Return cuts
+    End Function
+
+    ''' <summary>Where in (t0, t1) the iso curve at o turns most sharply, to 1/64 of the span.</summary>
+    Private Function Sharpest(srf As Surface, dir As Integer, t0 As Double, t1 As Double, o As Double) As Double
+      Dim d As Double = (t1 - t0) / 64, best As Double = (t0 + t1) / 2, most As Double = -1
+      For k As Integer = 1 To 63
+        Dim t As Double = t0 + k * d
+        Dim a As Vector3d = Chord(srf, dir, t - d, t, o), b As Vector3d = Chord(srf, dir, t, t + d, o)
+        If Not a.Unitize() OrElse Not b.Unitize() Then Continue For
+        If 1 - a * b > most Then most = 1 - a * b : best = t
+      Next
+      Return best
     End Function
 
     Private Function Chord(srf As Surface, dir As Integer, t0 As Double, t1 As Double, o As Double) As Vector3d
