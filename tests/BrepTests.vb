@@ -283,7 +283,8 @@ Public Class BrepTests
     Dim capEx = host.Place(Of SC.Component_CapHoles)()
     Dim bent = host.Place(Of SC.Component_CapPlanarHoles)()
     Dim tube As Brep = Brep.CreateFromSurface(New Cylinder(New Circle(Plane.WorldXY, 1), 2).ToNurbsSurface())
-    host.Feed(cap, 0, tube)
+    Dim rectangle As New PolylineCurve({New Point3d(0, 0, 0), New Point3d(2, 0, 0), New Point3d(2, 1, 0), New Point3d(0, 1, 0), New Point3d(0, 0, 0)})
+    host.Feed(cap, 0, tube, Surface.CreateExtrusion(rectangle, New Vector3d(0, 0, 3)).ToBrep())
     host.Feed(capEx, 0, Brep.JoinBreps(Faces(Cube(), 1), 0.01)(0))
     ' the bottom and one side of the cube: their open outline is not planar
     host.Feed(bent, 0, Brep.JoinBreps(Faces(Cube(), 1, 3, 4, 5), 0.01)(0))
@@ -292,6 +293,10 @@ Public Class BrepTests
     Assert.True(can.IsSolid)
     Assert.Equal(3, can.Faces.Count)
     Assert.Equal(2 * Math.PI, VolumeMassProperties.Compute(can).Volume, 3)
+    ' the extruded rectangle is split at its corners: four sides and two caps around 2 x 1 x 3
+    Dim block As Brep = Host.Output(Of Brep)(cap, 0)(1)
+    Assert.Equal(6, block.Faces.Count)
+    Assert.Equal(6.0, VolumeMassProperties.Compute(block).Volume, 9)
     Assert.Equal(6, Host.Output(Of Brep)(capEx, 0)(0).Faces.Count)
     Assert.Equal(1, Host.Output(Of Integer)(capEx, 1)(0))
     Assert.True(Host.Output(Of Boolean)(capEx, 2)(0))
