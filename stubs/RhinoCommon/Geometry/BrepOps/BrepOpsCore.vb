@@ -4,9 +4,8 @@ Namespace Rhino.Geometry
     Private Sub New()
     End Sub
 
-    ''' <summary>UV divisions of curved faces for sections and curve hits, and for triangle-triangle work and booleans.</summary>
-    Friend Const FineDivisions As Integer = 48
-    Friend Const CoarseDivisions As Integer = 24
+    ''' <summary>UV divisions of curved faces for every operation here (about 1e-3 relative accuracy on curved shapes).</summary>
+    Friend Const Divisions As Integer = 48
 
     Friend NotInheritable Class TessTri
       Public P As Point3d()
@@ -275,7 +274,7 @@ Namespace Rhino.Geometry
         m_tol = Math.Max(tolerance, 1.0E-12)
       End Sub
       Private Function Key(cx As Long, cy As Long, cz As Long) As Long
-        Return (cx * 73856093L) Xor (cy * 19349663L) Xor (cz * 83492791L)
+        Return BspCsg.CellKey(cx, cy, cz)
       End Function
       Public Function Find(p As Point3d, pts As List(Of Point3d)) As Integer
         Dim cx As Long = CLng(Math.Floor(p.X / m_tol)), cy As Long = CLng(Math.Floor(p.Y / m_tol)), cz As Long = CLng(Math.Floor(p.Z / m_tol))
