@@ -283,7 +283,8 @@ Public Class BrepTests
     Dim capEx = host.Place(Of SC.Component_CapHoles)()
     Dim bent = host.Place(Of SC.Component_CapPlanarHoles)()
     Dim tube As Brep = Brep.CreateFromSurface(New Cylinder(New Circle(Plane.WorldXY, 1), 2).ToNurbsSurface())
-    host.Feed(cap, 0, tube)
+    Dim rectangle As New PolylineCurve({New Point3d(0, 0, 0), New Point3d(2, 0, 0), New Point3d(2, 1, 0), New Point3d(0, 1, 0), New Point3d(0, 0, 0)})
+    host.Feed(cap, 0, tube, Surface.CreateExtrusion(rectangle, New Vector3d(0, 0, 3)).ToBrep())
     host.Feed(capEx, 0, Brep.JoinBreps(Faces(Cube(), 1), 0.01)(0))
     ' the bottom and one side of the cube: their open outline is not planar
     host.Feed(bent, 0, Brep.JoinBreps(Faces(Cube(), 1, 3, 4, 5), 0.01)(0))
@@ -292,9 +293,47 @@ Public Class BrepTests
     Assert.True(can.IsSolid)
     Assert.Equal(3, can.Faces.Count)
     Assert.Equal(2 * Math.PI, VolumeMassProperties.Compute(can).Volume, 3)
+    ' the extruded rectangle is split at its corners: four sides and two caps around 2 x 1 x 3
+    Dim block As Brep = Host.Output(Of Brep)(cap, 0)(1)
+    Assert.Equal(6, block.Faces.Count)
+    Assert.Equal(6.0, VolumeMassProperties.Compute(block).Volume, 9)
     Assert.Equal(6, Host.Output(Of Brep)(capEx, 0)(0).Faces.Count)
     Assert.Equal(1, Host.Output(Of Integer)(capEx, 1)(0))
     Assert.True(Host.Output(Of Boolean)(capEx, 2)(0))
     Assert.Contains("Capping algorithm failed to return a result.", Errors(bent, GH_RuntimeMessageLevel.Error))
+  End Sub
+  <Fact>
+  Public Sub BrepTopologyAdjacency()
+    Dim host As New Host()
+    Dim c = host.Place(Of AC.Component_BRepTopology)()
+    host.Feed(c, 0, Cube())
+    host.Solve()
+    ' the cube's bottom meets the four sides (never the top) along four edges; each edge borders two faces
+    Dim ff = c.Params.Output(0).VolatileData
+    Assert.Equal(6, ff.PathCount)
+    Dim bottom = ff.get_Branch(0).Cast(Of Grasshopper.Kernel.Types.GH_Integer)().Select(Function(g) g.Value).OrderBy(Function(i) i)
+    Assert.Equal({2, 3, 4, 5}, bottom)
+    Assert.Equal(24, Host.Output(Of Integer)(c, 1).Count)
+    Dim ef = c.Params.Output(2).VolatileData
+    Assert.Equal(12, ef.PathCount)
+    Assert.All(Enumerable.Range(0, 12), Sub(i) Assert.Equal(2, ef.get_Branch(i).Count))
+  End Sub
+  <Fact>
+  Public Sub AreaMomentsAndProperties()
+    Dim host As New Host()
+    Dim moments = host.Place(Of AC.Component_AreaMoments)()
+    Dim area = host.Place(Of AC.Component_AreaProperties)()
+    host.Feed(moments, 0, New Circle(Plane.WorldXY, 1), Cube(), New LineCurve(New Point3d(0, 0, 0), New Point3d(1, 0, 0)))
+    host.Feed(area, 0, New Rectangle3d(Plane.WorldXY, 3, 2), Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3)))
+    host.Solve()
+    ' a unit disc: A = π, Ixx = Iyy = π/4, Izz = π/2; the cube's shell as in the obsolete test
+    Dim a = Host.Output(Of Double)(moments, 0)
+    Assert.Equal(Math.PI, a(0), 3)
+    Assert.Equal(6.0, a(1), 9)
+    Near(New Vector3d(Math.PI / 4, Math.PI / 4, Math.PI / 2), Host.Output(Of Vector3d)(moments, 2)(0), 0.001)
+    Near(New Point3d(0.5, 0.5, 0.5), Host.Output(Of Point3d)(moments, 1)(1))
+    Assert.Contains("Curve must be closed for Area calculation", Errors(moments, GH_RuntimeMessageLevel.Error))
+    Assert.Equal({6.0, 22.0}, Host.Output(Of Double)(area, 0).Select(Function(v) Math.Round(v, 9)))
+    Near(New Point3d(1.5, 1, 0), Host.Output(Of Point3d)(area, 1)(0))
   End Sub
 End Class
