@@ -16,10 +16,6 @@ Namespace Rhino.Geometry
       Return BrepOpsCore.Pieces(BspCsg.Intersection(a, b), tolerance).ToArray()
     End Function
 
-    Public Shared Function CreateBooleanIntersection(firstBrep As Brep, secondBrep As Brep, tolerance As Double) As Brep()
-      Return CreateBooleanIntersection({firstBrep}, {secondBrep}, tolerance)
-    End Function
-
     ''' <summary>Each Brep of the first set less all of the second set; a Brep the cutters miss comes back whole.</summary>
     Public Shared Function CreateBooleanDifference(firstSet As IEnumerable(Of Brep), secondSet As IEnumerable(Of Brep), tolerance As Double) As Brep()
       Dim b As List(Of Point3d()) = UnionOf(secondSet)

@@ -32,14 +32,6 @@ Namespace Rhino.Geometry
       Return r
     End Function
 
-    Friend Shared Function Polygons(breps As IEnumerable(Of Brep), divisions As Integer) As List(Of Point3d())
-      Dim r As New List(Of Point3d())
-      For Each b As Brep In breps
-        If b IsNot Nothing Then r.AddRange(Polygons(b, divisions))
-      Next
-      Return r
-    End Function
-
     ''' <summary>One Brep per connected piece of the polygons.</summary>
     Friend Shared Function Pieces(polys As List(Of Point3d()), tolerance As Double) As List(Of Brep)
       Dim r As New List(Of Brep)

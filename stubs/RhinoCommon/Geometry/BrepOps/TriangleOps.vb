@@ -1,4 +1,4 @@
-' Stand-in for RhinoCommon (host of Surface Components): intersections on triangle lists (plane sections, triangle-triangle, polyline-triangle) and chaining of segments into polylines.
+' Stand-in for RhinoCommon (host of Surface Components): intersections on triangle lists (triangle-plane, triangle-triangle, segment-triangle, point-triangle) and chaining of segments into polylines.
 Namespace Rhino.Geometry
   Friend NotInheritable Class TriangleOps
     Private Sub New()
@@ -42,21 +42,6 @@ Namespace Rhino.Geometry
       If zeros = 2 AndAlso Not (pos AndAlso neg) Then Return pts
       Return pts
     End Function
-
-    ''' <summary>Segments (pairs of points) where triangles cross the plane, and isolated touch points.</summary>
-    Friend Shared Sub PlaneSection(tris As IEnumerable(Of Point3d()), plane As Plane, eps As Double, segments As List(Of Line), touches As List(Of Point3d))
-      Dim n As Vector3d = plane.Normal
-      n.Unitize()
-      Dim w As Double = n * New Vector3d(plane.Origin)
-      For Each t As Point3d() In tris
-        Dim pts As List(Of Point3d) = CutByPlane(t, n, w, eps)
-        If pts.Count >= 2 Then
-          If pts(0).DistanceTo(pts(1)) > 0 Then segments.Add(New Line(pts(0), pts(1)))
-        ElseIf pts.Count = 1 Then
-          touches.Add(pts(0))
-        End If
-      Next
-    End Sub
 
     ''' <summary>Segments where triangles of A cross triangles of B. Coplanar pairs are skipped.</summary>
     Friend Shared Sub TriTri(a As IList(Of Point3d()), b As IList(Of Point3d()), eps As Double, segments As List(Of Line), touches As List(Of Point3d))
