@@ -1,9 +1,9 @@
 ' Stand-in for RhinoCommon (host of Surface Components): area and volume mass properties, integrated exactly over
 ' flat triangles: a Brep's faces tessellated (BrepTessellation.FaceTriangles) at two densities and extrapolated
 ' (Richardson), a planar closed curve's fine polygon, a mesh's faces. The errors given are the change from the finer
-' tessellation to the extrapolated value (zero on affine faces), or from a polygon half as fine. The overload over a list
-' of curves is in Curves/AreaMassProperties.Curves.vb. The tolerance and the
-' flags of the Compute overloads are accepted; every moment is always computed.
+' tessellation to the extrapolated value (zero on affine faces and on meshes), or from a curve's polygon half as fine.
+' The overload over a list of curves is in Curves/AreaMassProperties.Curves.vb. The tolerance and the flags of the
+' Compute overloads are accepted; every moment is always computed.
 Imports System.Collections.Generic
 
 Namespace Rhino.Geometry
