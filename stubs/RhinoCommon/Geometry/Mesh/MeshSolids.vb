@@ -2,9 +2,20 @@
 ' Results are welded meshes, one per connected piece; the tolerance, coplanar splitting, log, cancellation and progress arguments are accepted and ignored.
 Namespace Rhino.Geometry
   Partial Public Class Mesh
-    ''' <summary>Each face as a polygon of its corners.</summary>
+    ''' <summary>Each face as a polygon of its corners; a quad whose corners are not in one plane as its two triangles.</summary>
     Friend Function ToPolygons() As List(Of Point3d())
-      Return F.Select(Function(f0) Corners(f0).Select(Function(c) V(c)).ToArray()).ToList()
+      Dim result As New List(Of Point3d())
+      For i As Integer = 0 To F.Count - 1
+        Dim f0 As MeshFace = F(i)
+        Dim n As Vector3d = Vector3d.CrossProduct(V(f0.B) - V(f0.A), V(f0.C) - V(f0.A))
+        If f0.IsQuad AndAlso Math.Abs((V(f0.D) - V(f0.A)) * n) > 0.000000001 * n.Length * V(f0.D).DistanceTo(V(f0.A)) Then
+          result.Add({V(f0.A), V(f0.B), V(f0.C)})
+          result.Add({V(f0.A), V(f0.C), V(f0.D)})
+        Else
+          result.Add(Corners(f0).Select(Function(c) V(c)).ToArray())
+        End If
+      Next
+      Return result
     End Function
 
     Private Shared Function Polygons(meshes As IEnumerable(Of Mesh)) As List(Of Point3d())
