@@ -3,6 +3,7 @@ Imports Rhino.Geometry
 Imports Xunit
 Imports AC = SurfaceComponents.AnalysisComponents
 Imports SC = SurfaceComponents.SurfaceComponents
+Imports SO = SurfaceComponents.SolidComponents
 
 ''' <summary>Boxes, Brep anatomy, mass properties and queries, each checked against values worked out by hand.</summary>
 Public Class BrepTests
@@ -166,11 +167,12 @@ Public Class BrepTests
     Assert.Equal(results(0), results(1))
     Dim h As New Host()
     Dim many = h.Place(Of AC.Component_BrepVolumeInclusionMultiple)()
-    h.Feed(many, 0, Cube(), Cube(3))
+    h.Feed(many, 0, Cube(), Cube(3), Cube().Faces(0).DuplicateFace(False))
     h.Feed(many, 1, New Point3d(3.5, 0.2, 0.9), New Point3d(2, 0.5, 0.5))
     h.Solve()
     Assert.Equal({True, False}, Host.Output(Of Boolean)(many, 0))
-    Assert.Equal(1, Host.Output(Of Integer)(many, 1)(0))
+    Assert.Equal({1, -1}, Host.Output(Of Integer)(many, 1))
+    Assert.Contains("Only closed Breps are supported", Errors(many, GH_RuntimeMessageLevel.Warning))
   End Sub
 
   <Fact>
@@ -229,5 +231,109 @@ Public Class BrepTests
     Near(New Point3d(1, 1, 1), pts(2))
     Assert.Equal({New Vector3d(0, 0, 1), New Vector3d(1, 0, 0), Vector3d.Zero}, Host.Output(Of Vector3d)(c, 1))
     Assert.Equal({2.0, 2.0, Math.Round(Math.Sqrt(3), 12)}, Host.Output(Of Double)(c, 2).Select(Function(d) Math.Round(d, 12)))
+  End Sub
+
+  <Fact>
+  Public Sub Collisions()
+    Dim host As New Host()
+    Dim one = host.Place(Of AC.Component_CollisionOneToMany)()
+    Dim many = host.Place(Of AC.Component_CollisionManyToMany)()
+    Dim odd = host.Place(Of AC.Component_CollisionOneToMany)()
+    Dim small As Brep = Brep.CreateFromBox(Block(New Interval(0.2, 0.4), New Interval(0.2, 0.4), New Interval(0.2, 0.4)))
+    host.Feed(one, 0, Cube(), New Point3d(10, 10, 10))
+    host.Feed(one, 1, New Point3d(3, 3, 3), small)
+    host.Feed(many, 0, Cube(), Cube(0.5), Cube(5))
+    host.Feed(odd, 0, Plane.WorldXY)
+    host.Feed(odd, 1, Cube())
+    host.Solve()
+    ' the cube holds the small box; the far point touches nothing
+    Assert.Equal({True, False}, Host.Output(Of Boolean)(one, 0))
+    Assert.Equal({1, -1}, Host.Output(Of Integer)(one, 1))
+    Assert.Equal({True, True, False}, Host.Output(Of Boolean)(many, 0))
+    Assert.Equal({1, 0, -1}, Host.Output(Of Integer)(many, 1))
+    Assert.Contains("Collider is of an unhandled type [Plane]", Errors(odd, GH_RuntimeMessageLevel.Warning))
+    Assert.Equal({False}, Host.Output(Of Boolean)(odd, 0))
+  End Sub
+
+  <Fact>
+  Public Sub VolumeMomentsAndProperties()
+    Dim host As New Host()
+    Dim moments = host.Place(Of AC.Component_VolumeMoments)()
+    Dim volume = host.Place(Of AC.Component_VolumeProperties)()
+    Dim ball As Brep = Brep.CreateFromSurface(New Sphere(New Plane(New Point3d(1, 2, 3), Vector3d.ZAxis), 1).ToNurbsSurface())
+    host.Feed(moments, 0, Cube(), ball, New Point3d(1, 1, 1))
+    host.Feed(volume, 0, Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3)))
+    host.Solve()
+    ' a unit sphere: V = 4π/3, I = 2/5 V r²
+    Dim v = Host.Output(Of Double)(moments, 0)
+    Assert.Equal(1.0, v(0), 9)
+    Assert.Equal(4 * Math.PI / 3, v(1), 3)
+    Near(New Point3d(1, 2, 3), Host.Output(Of Point3d)(moments, 1)(1), 0.001)
+    Dim i As Double = 0.4 * 4 * Math.PI / 3
+    Near(New Vector3d(i, i, i), Host.Output(Of Vector3d)(moments, 2)(1), 0.002)
+    Assert.Contains("Volume properties could not be solved on Point.", Errors(moments, GH_RuntimeMessageLevel.Error))
+    Assert.Equal(6.0, Host.Output(Of Double)(volume, 0)(0), 9)
+    Near(New Point3d(0.5, 1, 1.5), Host.Output(Of Point3d)(volume, 1)(0))
+  End Sub
+
+  <Fact>
+  Public Sub CapHoles()
+    Dim host As New Host()
+    Dim cap = host.Place(Of SC.Component_CapPlanarHoles)()
+    Dim capEx = host.Place(Of SC.Component_CapHoles)()
+    Dim bent = host.Place(Of SC.Component_CapPlanarHoles)()
+    Dim tube As Brep = Brep.CreateFromSurface(New Cylinder(New Circle(Plane.WorldXY, 1), 2).ToNurbsSurface())
+    Dim rectangle As New PolylineCurve({New Point3d(0, 0, 0), New Point3d(2, 0, 0), New Point3d(2, 1, 0), New Point3d(0, 1, 0), New Point3d(0, 0, 0)})
+    host.Feed(cap, 0, tube, Surface.CreateExtrusion(rectangle, New Vector3d(0, 0, 3)).ToBrep())
+    host.Feed(capEx, 0, Brep.JoinBreps(Faces(Cube(), 1), 0.01)(0))
+    ' the bottom and one side of the cube: their open outline is not planar
+    host.Feed(bent, 0, Brep.JoinBreps(Faces(Cube(), 1, 3, 4, 5), 0.01)(0))
+    host.Solve()
+    Dim can As Brep = Host.Output(Of Brep)(cap, 0)(0)
+    Assert.True(can.IsSolid)
+    Assert.Equal(3, can.Faces.Count)
+    Assert.Equal(2 * Math.PI, VolumeMassProperties.Compute(can).Volume, 3)
+    ' the extruded rectangle is split at its corners: four sides and two caps around 2 x 1 x 3
+    Dim block As Brep = Host.Output(Of Brep)(cap, 0)(1)
+    Assert.Equal(6, block.Faces.Count)
+    Assert.Equal(6.0, VolumeMassProperties.Compute(block).Volume, 9)
+    Assert.Equal(6, Host.Output(Of Brep)(capEx, 0)(0).Faces.Count)
+    Assert.Equal(1, Host.Output(Of Integer)(capEx, 1)(0))
+    Assert.True(Host.Output(Of Boolean)(capEx, 2)(0))
+    Assert.Contains("Capping algorithm failed to return a result.", Errors(bent, GH_RuntimeMessageLevel.Error))
+  End Sub
+  <Fact>
+  Public Sub BrepTopologyAdjacency()
+    Dim host As New Host()
+    Dim c = host.Place(Of AC.Component_BRepTopology)()
+    host.Feed(c, 0, Cube())
+    host.Solve()
+    ' the cube's bottom meets the four sides (never the top) along four edges; each edge borders two faces
+    Dim ff = c.Params.Output(0).VolatileData
+    Assert.Equal(6, ff.PathCount)
+    Dim bottom = ff.get_Branch(0).Cast(Of Grasshopper.Kernel.Types.GH_Integer)().Select(Function(g) g.Value).OrderBy(Function(i) i)
+    Assert.Equal({2, 3, 4, 5}, bottom)
+    Assert.Equal(24, Host.Output(Of Integer)(c, 1).Count)
+    Dim ef = c.Params.Output(2).VolatileData
+    Assert.Equal(12, ef.PathCount)
+    Assert.All(Enumerable.Range(0, 12), Sub(i) Assert.Equal(2, ef.get_Branch(i).Count))
+  End Sub
+  <Fact>
+  Public Sub AreaMomentsAndProperties()
+    Dim host As New Host()
+    Dim moments = host.Place(Of AC.Component_AreaMoments)()
+    Dim area = host.Place(Of AC.Component_AreaProperties)()
+    host.Feed(moments, 0, New Circle(Plane.WorldXY, 1), Cube(), New LineCurve(New Point3d(0, 0, 0), New Point3d(1, 0, 0)))
+    host.Feed(area, 0, New Rectangle3d(Plane.WorldXY, 3, 2), Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3)))
+    host.Solve()
+    ' a unit disc: A = π, Ixx = Iyy = π/4, Izz = π/2; the cube's shell as in the obsolete test
+    Dim a = Host.Output(Of Double)(moments, 0)
+    Assert.Equal(Math.PI, a(0), 3)
+    Assert.Equal(6.0, a(1), 9)
+    Near(New Vector3d(Math.PI / 4, Math.PI / 4, Math.PI / 2), Host.Output(Of Vector3d)(moments, 2)(0), 0.001)
+    Near(New Point3d(0.5, 0.5, 0.5), Host.Output(Of Point3d)(moments, 1)(1))
+    Assert.Contains("Curve must be closed for Area calculation", Errors(moments, GH_RuntimeMessageLevel.Error))
+    Assert.Equal({6.0, 22.0}, Host.Output(Of Double)(area, 0).Select(Function(v) Math.Round(v, 9)))
+    Near(New Point3d(1.5, 1, 0), Host.Output(Of Point3d)(area, 1)(0))
   End Sub
 End Class

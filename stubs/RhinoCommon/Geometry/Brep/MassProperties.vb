@@ -7,13 +7,6 @@
 Imports System.Collections.Generic
 
 Namespace Rhino.Geometry
-  Partial Public Class Surface
-    ''' <summary>A Brep of one face on the whole surface.</summary>
-    Public Function ToBrep() As Brep
-      Return Brep.CreateFromSurface(Me)
-    End Function
-  End Class
-
   ''' <summary>Sums the mass, first moments and second moments (xx, yy, zz, xy, yz, zx) of triangles or tetrahedra.</summary>
   Friend Class MassSums
     Public Mass As Double
@@ -57,7 +50,12 @@ Namespace Rhino.Geometry
     ''' <summary>The Brep's sums extrapolated from two tessellations, and the finer of them (to measure the error by).</summary>
     Public Shared Sub OfBrep(brep As Brep, solid As Boolean, ByRef best As MassSums, ByRef fine As MassSums)
       fine = OfBrep(brep, solid, 64)
-      best = Extrapolate(fine, OfBrep(brep, solid, 32))
+      Dim flat As Boolean = True
+      For Each f As BrepFace In brep.Faces
+        flat = flat AndAlso BrepTessellation.IsAffine(f.UnderlyingSurface())
+      Next
+      ' affine faces are tessellated exactly at any density
+      best = If(flat, fine, Extrapolate(fine, OfBrep(brep, solid, 32)))
     End Sub
 
     Public Sub Merge(other As MassSums)

@@ -4,9 +4,8 @@ Namespace Rhino.Geometry
     Private Sub New()
     End Sub
 
-    ''' <summary>UV divisions of curved faces for sections and curve hits, and for triangle-triangle work and booleans.</summary>
-    Friend Const FineDivisions As Integer = 48
-    Friend Const CoarseDivisions As Integer = 24
+    ''' <summary>UV divisions of curved faces for every operation here (about 1e-3 relative accuracy on curved shapes).</summary>
+    Friend Const Divisions As Integer = 48
 
     Friend NotInheritable Class TessTri
       Public P As Point3d()
@@ -56,6 +55,27 @@ Namespace Rhino.Geometry
     ''' neighbours merged into one face (outer loop and holes), and edges shared by the two faces they border.
     ''' </summary>
     Friend Shared Function FromPolygons(polys As List(Of Point3d())) As Brep
+      Return Build(Weld(polys))
+    End Function
+
+    ''' <summary>Polygons as loops of merged vertex indices, T-junctions mended; Source is each loop's polygon index.</summary>
+    Friend NotInheritable Class Welded
+      Public Verts As New List(Of Point3d)
+      Public Loops As New List(Of List(Of Integer))
+      Public Normals As New List(Of Vector3d)
+      Public Source As New List(Of Integer)
+      Public Tol As Double
+      Public Grid As PointGrid
+      Public Function Vid(p As Point3d) As Integer
+        Dim j As Integer = Grid.Find(p, Verts)
+        If j >= 0 Then Return j
+        Verts.Add(p)
+        Grid.Add(p, Verts.Count - 1)
+        Return Verts.Count - 1
+      End Function
+    End Class
+
+    Friend Shared Function Weld(polys As List(Of Point3d())) As Welded
       ' Merge vertices.
       Dim scale As Double = 1.0
       For Each p As Point3d() In polys
@@ -63,36 +83,14 @@ Namespace Rhino.Geometry
           scale = Math.Max(scale, Math.Max(Math.Abs(q.X), Math.Max(Math.Abs(q.Y), Math.Abs(q.Z))))
         Next
       Next
-      Dim tol As Double = 0.000001 * scale
-      Dim verts As New List(Of Point3d)
-      Dim cells As New Dictionary(Of String, List(Of Integer))
-      Dim vid As Func(Of Point3d, Integer) =
-        Function(p As Point3d)
-          Dim cx As Long = CLng(Math.Floor(p.X / tol)), cy As Long = CLng(Math.Floor(p.Y / tol)), cz As Long = CLng(Math.Floor(p.Z / tol))
-          For dx As Integer = -1 To 1
-            For dy As Integer = -1 To 1
-              For dz As Integer = -1 To 1
-                Dim l As List(Of Integer) = Nothing
-                If cells.TryGetValue((cx + dx) & "," & (cy + dy) & "," & (cz + dz), l) Then
-                  For Each j As Integer In l
-                    If verts(j).DistanceTo(p) <= tol Then Return j
-                  Next
-                End If
-              Next
-            Next
-          Next
-          verts.Add(p)
-          Dim k As String = cx & "," & cy & "," & cz
-          If Not cells.ContainsKey(k) Then cells(k) = New List(Of Integer)
-          cells(k).Add(verts.Count - 1)
-          Return verts.Count - 1
-        End Function
-      Dim loops As New List(Of List(Of Integer))
-      Dim normals As New List(Of Vector3d)
-      For Each p As Point3d() In polys
+      Dim w As New Welded With {.Tol = 0.000001 * scale}
+      w.Grid = New PointGrid(w.Tol)
+      Dim tol As Double = w.Tol, verts As List(Of Point3d) = w.Verts, loops As List(Of List(Of Integer)) = w.Loops
+      For pi As Integer = 0 To polys.Count - 1
+        Dim p As Point3d() = polys(pi)
         Dim l As New List(Of Integer)
         For Each q As Point3d In p
-          Dim i As Integer = vid(q)
+          Dim i As Integer = w.Vid(q)
           If l.Count = 0 OrElse l(l.Count - 1) <> i Then l.Add(i)
         Next
         While l.Count > 1 AndAlso l(0) = l(l.Count - 1)
@@ -102,9 +100,12 @@ Namespace Rhino.Geometry
         Dim n As Vector3d = BrepCurveSampling.NewellNormal(p)
         If n.Length <= tol * tol Then Continue For
         n.Unitize()
-        loops.Add(l) : normals.Add(n)
+        loops.Add(l) : w.Normals.Add(n) : w.Source.Add(pi)
       Next
-      ' Mend T-junctions: put on each side every vertex lying inside it.
+      ' Mend T-junctions: put on each side every vertex lying inside it (vertices found by x through a sorted index).
+      Dim order As Integer() = Enumerable.Range(0, verts.Count).ToArray()
+      Dim xs As Double() = verts.Select(Function(v) v.X).ToArray()
+      Array.Sort(xs, order)
       For li As Integer = 0 To loops.Count - 1
         Dim l As List(Of Integer) = loops(li)
         Dim mended As New List(Of Integer)
@@ -116,9 +117,16 @@ Namespace Rhino.Geometry
           Dim inner As New List(Of KeyValuePair(Of Double, Integer))
           Dim lo As New Point3d(Math.Min(a.X, b.X) - tol, Math.Min(a.Y, b.Y) - tol, Math.Min(a.Z, b.Z) - tol)
           Dim hi As New Point3d(Math.Max(a.X, b.X) + tol, Math.Max(a.Y, b.Y) + tol, Math.Max(a.Z, b.Z) + tol)
-          For vi As Integer = 0 To verts.Count - 1
+          Dim first As Integer = Array.BinarySearch(xs, lo.X)
+          If first < 0 Then first = Not first
+          While first > 0 AndAlso xs(first - 1) >= lo.X
+            first -= 1
+          End While
+          For oi As Integer = first To xs.Length - 1
+            If xs(oi) > hi.X Then Exit For
+            Dim vi As Integer = order(oi)
             Dim v As Point3d = verts(vi)
-            If v.X < lo.X OrElse v.X > hi.X OrElse v.Y < lo.Y OrElse v.Y > hi.Y OrElse v.Z < lo.Z OrElse v.Z > hi.Z Then Continue For
+            If v.Y < lo.Y OrElse v.Y > hi.Y OrElse v.Z < lo.Z OrElse v.Z > hi.Z Then Continue For
             If vi = l(k) OrElse vi = l((k + 1) Mod l.Count) Then Continue For
             Dim s As Double = ((v - a) * d) / len2
             If s <= 0 OrElse s >= 1 Then Continue For
@@ -131,6 +139,12 @@ Namespace Rhino.Geometry
         Next
         loops(li) = mended
       Next
+      Return w
+    End Function
+
+    Private Shared Function Build(wd As Welded) As Brep
+      Dim tol As Double = wd.Tol, verts As List(Of Point3d) = wd.Verts, loops As List(Of List(Of Integer)) = wd.Loops, normals As List(Of Vector3d) = wd.Normals
+      Dim vid As Func(Of Point3d, Integer) = AddressOf wd.Vid
       ' Group coplanar polygons joined by a shared side.
       Dim parent(loops.Count - 1) As Integer
       For i As Integer = 0 To loops.Count - 1 : parent(i) = i : Next
@@ -234,9 +248,57 @@ Namespace Rhino.Geometry
         End If
       Next
       brep.Edges.Items.RemoveAll(Function(e) removed.Contains(e))
-      brep.RebuildVertices(Math.Max(tol, 0.0000001))
+      ' Vertices at the merged points the edges end on.
+      Dim vertexOf As New Dictionary(Of Integer, BrepVertex)
+      For Each e As BrepEdge In brep.Edges
+        For Each atStart As Boolean In {True, False}
+          Dim i As Integer = vid(If(atStart, e.PointAtStart, e.PointAtEnd))
+          Dim v As BrepVertex = Nothing
+          If Not vertexOf.TryGetValue(i, v) Then
+            v = New BrepVertex(brep, verts(i))
+            brep.Vertices.Items.Add(v)
+            vertexOf(i) = v
+          End If
+          If atStart Then e.StartVertex = v Else e.EndVertex = v
+          If Not v.EdgeList.Contains(e) Then v.EdgeList.Add(e)
+        Next
+      Next
       Return brep
     End Function
+
+    ''' <summary>Points hashed in cells of the tolerance, so a point within tolerance of one already added is found.</summary>
+    Friend NotInheritable Class PointGrid
+      Private ReadOnly m_tol As Double
+      Private ReadOnly m_cells As New Dictionary(Of Long, List(Of Integer))
+      Public Sub New(tolerance As Double)
+        m_tol = Math.Max(tolerance, 1.0E-12)
+      End Sub
+      Private Function Key(cx As Long, cy As Long, cz As Long) As Long
+        Return BspCsg.CellKey(cx, cy, cz)
+      End Function
+      Public Function Find(p As Point3d, pts As List(Of Point3d)) As Integer
+        Dim cx As Long = CLng(Math.Floor(p.X / m_tol)), cy As Long = CLng(Math.Floor(p.Y / m_tol)), cz As Long = CLng(Math.Floor(p.Z / m_tol))
+        For dx As Long = -1 To 1
+          For dy As Long = -1 To 1
+            For dz As Long = -1 To 1
+              Dim l As List(Of Integer) = Nothing
+              If m_cells.TryGetValue(Key(cx + dx, cy + dy, cz + dz), l) Then
+                For Each j As Integer In l
+                  If pts(j).DistanceTo(p) <= m_tol Then Return j
+                Next
+              End If
+            Next
+          Next
+        Next
+        Return -1
+      End Function
+      Public Sub Add(p As Point3d, index As Integer)
+        Dim k As Long = Key(CLng(Math.Floor(p.X / m_tol)), CLng(Math.Floor(p.Y / m_tol)), CLng(Math.Floor(p.Z / m_tol)))
+        Dim l As List(Of Integer) = Nothing
+        If Not m_cells.TryGetValue(k, l) Then l = New List(Of Integer) : m_cells(k) = l
+        l.Add(index)
+      End Sub
+    End Class
 
     Private Shared Function SideKey(a As Integer, b As Integer) As Long
       Return CLng(a) * 1000000000L + b

@@ -92,7 +92,8 @@ Namespace Rhino.Geometry
                                                  End While
                                                  Return i
                                                End Function
-      Dim cells As New Dictionary(Of String, List(Of Integer))
+      Dim cells As New Dictionary(Of Long, List(Of Integer))
+      Dim pts As New List(Of Point3d), owners As New List(Of Integer)
       Dim tol As Double = Math.Max(tolerance, 1.0E-9)
       For i As Integer = 0 To polys.Count - 1
         For Each p As Point3d In polys(i)
@@ -101,18 +102,19 @@ Namespace Rhino.Geometry
             For dy As Integer = -1 To 1
               For dz As Integer = -1 To 1
                 Dim lst As List(Of Integer) = Nothing
-                If cells.TryGetValue((cx + dx) & "," & (cy + dy) & "," & (cz + dz), lst) Then
+                If cells.TryGetValue(CellKey(cx + dx, cy + dy, cz + dz), lst) Then
                   For Each j As Integer In lst
-                    parent(find(i)) = find(j)
+                    If owners(j) <> i AndAlso pts(j).DistanceTo(p) <= tol Then parent(find(i)) = find(owners(j))
                   Next
                 End If
               Next
             Next
           Next
-          Dim key As String = cx & "," & cy & "," & cz
+          Dim key As Long = CellKey(cx, cy, cz)
           Dim own As List(Of Integer) = Nothing
           If Not cells.TryGetValue(key, own) Then own = New List(Of Integer) : cells(key) = own
-          If own.Count = 0 OrElse own(own.Count - 1) <> i Then own.Add(i)
+          own.Add(pts.Count)
+          pts.Add(p) : owners.Add(i)
         Next
       Next
       Dim groups As New Dictionary(Of Integer, List(Of Point3d()))
@@ -124,6 +126,11 @@ Namespace Rhino.Geometry
         g.Add(polys(i))
       Next
       Return result
+    End Function
+
+    ''' <summary>A hash of a grid cell (21 bits an axis, so far cells may share it; callers check distances).</summary>
+    Friend Shared Function CellKey(cx As Long, cy As Long, cz As Long) As Long
+      Return ((cx And &H1FFFFFL) << 42) Or ((cy And &H1FFFFFL) << 21) Or (cz And &H1FFFFFL)
     End Function
 
     ''' <summary>Signed volume enclosed by closed polygons (divergence theorem).</summary>

@@ -61,15 +61,50 @@ Namespace Rhino.Geometry
     ''' <summary>Segments where triangles of A cross triangles of B. Coplanar pairs are skipped.</summary>
     Friend Shared Sub TriTri(a As IList(Of Point3d()), b As IList(Of Point3d()), eps As Double, segments As List(Of Line), touches As List(Of Point3d))
       Dim boxesB As New List(Of BoundingBox)
+      Dim all As BoundingBox = BoundingBox.Empty
       For Each tb As Point3d() In b
-        Dim bb As New BoundingBox(tb) : bb.Inflate(eps) : boxesB.Add(bb)
+        Dim bb As New BoundingBox(tb) : bb.Inflate(eps) : boxesB.Add(bb) : all.Union(bb)
       Next
+      If b.Count = 0 Then Return
+      ' Triangles of B binned in a grid of about one triangle per cell.
+      Dim n As Integer = Math.Max(1, CInt(Math.Ceiling(Math.Pow(b.Count, 1 / 3.0))))
+      Dim size As Vector3d = all.Max - all.Min
+      Dim cell As Func(Of Double, Double, Double, Integer) = Function(v, lo, len) If(len <= 1.0E-12, 0, CInt(Math.Max(0.0, Math.Min(n - 1.0, Math.Floor((v - lo) / len * n)))))
+      Dim bins As New Dictionary(Of Integer, List(Of Integer))
+      For k As Integer = 0 To b.Count - 1
+        Dim bb As BoundingBox = boxesB(k)
+        For ix As Integer = cell(bb.Min.X, all.Min.X, size.X) To cell(bb.Max.X, all.Min.X, size.X)
+          For iy As Integer = cell(bb.Min.Y, all.Min.Y, size.Y) To cell(bb.Max.Y, all.Min.Y, size.Y)
+            For iz As Integer = cell(bb.Min.Z, all.Min.Z, size.Z) To cell(bb.Max.Z, all.Min.Z, size.Z)
+              Dim key As Integer = (ix * n + iy) * n + iz
+              If Not bins.ContainsKey(key) Then bins(key) = New List(Of Integer)
+              bins(key).Add(k)
+            Next
+          Next
+        Next
+      Next
+      Dim stamp(b.Count - 1) As Integer
+      Dim round As Integer = 0
       For Each ta As Point3d() In a
         Dim ba As New BoundingBox(ta)
         ba.Inflate(eps)
+        If ba.Min.X > all.Max.X OrElse ba.Max.X < all.Min.X OrElse ba.Min.Y > all.Max.Y OrElse ba.Max.Y < all.Min.Y OrElse ba.Min.Z > all.Max.Z OrElse ba.Max.Z < all.Min.Z Then Continue For
         Dim na As Vector3d = Normal(ta)
         Dim wa As Double = na * New Vector3d(ta(0))
-        For k As Integer = 0 To b.Count - 1
+        round += 1
+        Dim candidates As New List(Of Integer)
+        For ix As Integer = cell(ba.Min.X, all.Min.X, size.X) To cell(ba.Max.X, all.Min.X, size.X)
+          For iy As Integer = cell(ba.Min.Y, all.Min.Y, size.Y) To cell(ba.Max.Y, all.Min.Y, size.Y)
+            For iz As Integer = cell(ba.Min.Z, all.Min.Z, size.Z) To cell(ba.Max.Z, all.Min.Z, size.Z)
+              Dim l As List(Of Integer) = Nothing
+              If Not bins.TryGetValue((ix * n + iy) * n + iz, l) Then Continue For
+              For Each k As Integer In l
+                If stamp(k) <> round Then stamp(k) = round : candidates.Add(k)
+              Next
+            Next
+          Next
+        Next
+        For Each k As Integer In candidates
           Dim bb As BoundingBox = boxesB(k)
           If bb.Min.X > ba.Max.X OrElse bb.Max.X < ba.Min.X OrElse bb.Min.Y > ba.Max.Y OrElse bb.Max.Y < ba.Min.Y OrElse bb.Min.Z > ba.Max.Z OrElse bb.Max.Z < ba.Min.Z Then Continue For
           Dim tb As Point3d() = b(k)
@@ -104,6 +139,41 @@ Namespace Rhino.Geometry
         Next
       Next
     End Sub
+
+    ''' <summary>Distance from a point to the nearest of the triangles.</summary>
+    Friend Shared Function DistanceTo(p As Point3d, tris As IEnumerable(Of Point3d())) As Double
+      Dim best As Double = Double.MaxValue
+      For Each t As Point3d() In tris
+        Dim lo As Double = Math.Max(Math.Max(Math.Min(t(0).X, Math.Min(t(1).X, t(2).X)) - p.X, p.X - Math.Max(t(0).X, Math.Max(t(1).X, t(2).X))), 0)
+        lo = Math.Max(lo, Math.Max(Math.Min(t(0).Y, Math.Min(t(1).Y, t(2).Y)) - p.Y, p.Y - Math.Max(t(0).Y, Math.Max(t(1).Y, t(2).Y))))
+        lo = Math.Max(lo, Math.Max(Math.Min(t(0).Z, Math.Min(t(1).Z, t(2).Z)) - p.Z, p.Z - Math.Max(t(0).Z, Math.Max(t(1).Z, t(2).Z))))
+        If lo >= best Then Continue For
+        best = Math.Min(best, p.DistanceTo(ClosestOnTriangle(p, t)))
+      Next
+      Return best
+    End Function
+
+    ''' <summary>The point of the triangle nearest p (by its Voronoi regions).</summary>
+    Friend Shared Function ClosestOnTriangle(p As Point3d, t As Point3d()) As Point3d
+      Dim a As Point3d = t(0), b As Point3d = t(1), c As Point3d = t(2)
+      Dim ab As Vector3d = b - a, ac As Vector3d = c - a, ap As Vector3d = p - a
+      Dim d1 As Double = ab * ap, d2 As Double = ac * ap
+      If d1 <= 0 AndAlso d2 <= 0 Then Return a
+      Dim bp As Vector3d = p - b
+      Dim d3 As Double = ab * bp, d4 As Double = ac * bp
+      If d3 >= 0 AndAlso d4 <= d3 Then Return b
+      Dim vc As Double = d1 * d4 - d3 * d2
+      If vc <= 0 AndAlso d1 >= 0 AndAlso d3 <= 0 Then Return a + (d1 / (d1 - d3)) * ab
+      Dim cp As Vector3d = p - c
+      Dim d5 As Double = ab * cp, d6 As Double = ac * cp
+      If d6 >= 0 AndAlso d5 <= d6 Then Return c
+      Dim vb As Double = d5 * d2 - d1 * d6
+      If vb <= 0 AndAlso d2 >= 0 AndAlso d6 <= 0 Then Return a + (d2 / (d2 - d6)) * ac
+      Dim va As Double = d3 * d6 - d5 * d4
+      If va <= 0 AndAlso (d4 - d3) >= 0 AndAlso (d5 - d6) >= 0 Then Return b + ((d4 - d3) / ((d4 - d3) + (d5 - d6))) * (c - b)
+      Dim den As Double = 1 / (va + vb + vc)
+      Return a + (vb * den) * ab + (vc * den) * ac
+    End Function
 
     ''' <summary>Where the segment p-q passes through the triangle: the fraction along p-q, or NaN.</summary>
     Friend Shared Function SegmentHit(p As Point3d, q As Point3d, t As Point3d(), eps As Double) As Double
@@ -147,27 +217,13 @@ Namespace Rhino.Geometry
     ''' <summary>Joins segments whose ends meet (within tolerance) into polylines; closed loops repeat their first point at the end.</summary>
     Friend Shared Function Chain(segments As IEnumerable(Of Line), tolerance As Double) As List(Of List(Of Point3d))
       Dim pts As New List(Of Point3d)
-      Dim cells As New Dictionary(Of String, List(Of Integer))
-      Dim tol As Double = Math.Max(tolerance, 1.0E-9)
+      Dim grid As New BrepOpsCore.PointGrid(Math.Max(tolerance, 1.0E-9))
       Dim index As Func(Of Point3d, Integer) =
         Function(p As Point3d)
-          Dim cx As Long = CLng(Math.Floor(p.X / tol)), cy As Long = CLng(Math.Floor(p.Y / tol)), cz As Long = CLng(Math.Floor(p.Z / tol))
-          For dx As Integer = -1 To 1
-            For dy As Integer = -1 To 1
-              For dz As Integer = -1 To 1
-                Dim lst As List(Of Integer) = Nothing
-                If cells.TryGetValue((cx + dx) & "," & (cy + dy) & "," & (cz + dz), lst) Then
-                  For Each j As Integer In lst
-                    If pts(j).DistanceTo(p) <= tol Then Return j
-                  Next
-                End If
-              Next
-            Next
-          Next
+          Dim j As Integer = grid.Find(p, pts)
+          If j >= 0 Then Return j
           pts.Add(p)
-          Dim key As String = cx & "," & cy & "," & cz
-          If Not cells.ContainsKey(key) Then cells(key) = New List(Of Integer)
-          cells(key).Add(pts.Count - 1)
+          grid.Add(p, pts.Count - 1)
           Return pts.Count - 1
         End Function
       Dim adj As New Dictionary(Of Integer, List(Of Integer))
