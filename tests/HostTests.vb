@@ -428,6 +428,35 @@ Public Class HostTests
     Assert.InRange(DirectCast(centroids.VolatileData.AllData(True).Single().ScriptVariable(), Point3d).DistanceTo(New Point3d(1, 1.5, 2)), 0, 0.01)
   End Sub
 
+  ''' <summary>The old Area, Area Moments and Volume Moments components become the mass-properties ones with the wires their upgraders name, and solve.</summary>
+  <Fact>
+  Public Sub AreaAndMomentsUpgradersSwapInMassPropertiesComponents()
+    Dim host As New Host()
+    Dim square As New PlaneSurface(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3))
+    Dim oldArea = host.Place(Of Component_AreaProperties_OBSOLETE)()
+    Dim geometry = host.Feed(oldArea, 0, square)
+    Dim areas = Recipient(host, oldArea.Params.Output(0))
+    Dim oldAreaMoments = host.Place(Of Component_AreaMoments_OBSOLETE)()
+    host.Feed(oldAreaMoments, 0, square)
+    Dim centroids = Recipient(host, oldAreaMoments.Params.Output(1))
+    Dim gyrations = Recipient(host, oldAreaMoments.Params.Output(6))
+    Dim oldVolumeMoments = host.Place(Of Component_VolumeMoments_OBSOLETE)()
+    host.Feed(oldVolumeMoments, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    Dim volumes = Recipient(host, oldVolumeMoments.Params.Output(0))
+    Dim upgraded = Upgrade(host)
+    Dim area = Assert.IsType(Of Component_AreaProperties)(upgraded(0))
+    Dim areaMoments = Assert.IsType(Of Component_AreaMoments)(upgraded(1))
+    Dim volumeMoments = Assert.IsType(Of Component_VolumeMoments)(upgraded(2))
+    Assert.Same(geometry, area.Params.Input(0).Sources.Single())
+    Assert.Same(area.Params.Output(0), areas.Sources.Single())
+    Assert.Same(areaMoments.Params.Output(1), centroids.Sources.Single())
+    Assert.Same(areaMoments.Params.Output(4), gyrations.Sources.Single())
+    Assert.Same(volumeMoments.Params.Output(0), volumes.Sources.Single())
+    Assert.Equal(6.0, CDbl(areas.VolatileData.AllData(True).Single().ScriptVariable()), 2)
+    Assert.InRange(DirectCast(centroids.VolatileData.AllData(True).Single().ScriptVariable(), Point3d).DistanceTo(New Point3d(1, 1.5, 0)), 0, 0.01)
+    Assert.Equal(24.0, CDbl(volumes.VolatileData.AllData(True).Single().ScriptVariable()), 2)
+  End Sub
+
   ''' <summary>The host inserts an output as the zoomable interface does: asks, creates, registers, maintains, solves.</summary>
   Private Shared Function InsertOutput(component As GH_Component, index As Integer) As IGH_Param
     Dim variable = DirectCast(component, IGH_VariableParameterComponent)

@@ -74,6 +74,9 @@ Namespace Grasshopper.Kernel
           Return New GH_Curve(DirectCast(data, Curve))
         Case TypeOf data Is Brep
           Return New GH_Brep(DirectCast(data, Brep))
+        Case TypeOf data Is Surface
+          Dim srf As New GH_Surface()
+          Return If(srf.CastFrom(data), srf, Nothing)
         Case TypeOf data Is Mesh
           Return New GH_Mesh(DirectCast(data, Mesh))
       End Select
