@@ -412,27 +412,12 @@ Public Class HostTests
     Next
   End Sub
 
-  ''' <summary>The old Volume component becomes the variable mass-properties one, with its source and both recipients, and solves a 2 x 3 x 4 box.</summary>
+  ''' <summary>The four old mass-properties components (Area, Area Moments, Volume, Volume Moments) become the variable ones with the wires their upgraders name, and solve a 2 x 3 square and a 2 x 3 x 4 box.</summary>
   <Fact>
-  Public Sub VolumeUpgraderSwapsInMassPropertiesComponent()
-    Dim host As New Host()
-    Dim old = host.Place(Of Component_VolumeProperties_OBSOLETE)()
-    Dim geometry = host.Feed(old, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
-    Dim volumes = Recipient(host, old.Params.Output(0))
-    Dim centroids = Recipient(host, old.Params.Output(1))
-    Dim volume = Assert.IsType(Of Component_VolumeProperties)(Upgrade(host).Single())
-    Assert.Same(geometry, volume.Params.Input(0).Sources.Single())
-    Assert.Same(volume.Params.Output(0), volumes.Sources.Single())
-    Assert.Same(volume.Params.Output(1), centroids.Sources.Single())
-    Assert.Equal(24.0, CDbl(volumes.VolatileData.AllData(True).Single().ScriptVariable()), 2)
-    Assert.InRange(DirectCast(centroids.VolatileData.AllData(True).Single().ScriptVariable(), Point3d).DistanceTo(New Point3d(1, 1.5, 2)), 0, 0.01)
-  End Sub
-
-  ''' <summary>The old Area, Area Moments and Volume Moments components become the mass-properties ones with the wires their upgraders name, and solve.</summary>
-  <Fact>
-  Public Sub AreaAndMomentsUpgradersSwapInMassPropertiesComponents()
+  Public Sub MassPropertiesUpgradersSwapInVariableComponents()
     Dim host As New Host()
     Dim square As New PlaneSurface(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3))
+    Dim block = Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4)))
     Dim oldArea = host.Place(Of Component_AreaProperties_OBSOLETE)()
     Dim geometry = host.Feed(oldArea, 0, square)
     Dim areas = Recipient(host, oldArea.Params.Output(0))
@@ -441,12 +426,18 @@ Public Class HostTests
     Dim centroids = Recipient(host, oldAreaMoments.Params.Output(1))
     Dim gyrations = Recipient(host, oldAreaMoments.Params.Output(6))
     Dim oldVolumeMoments = host.Place(Of Component_VolumeMoments_OBSOLETE)()
-    host.Feed(oldVolumeMoments, 0, Brep.CreateFromBox(New Box(Plane.WorldXY, New Interval(0, 2), New Interval(0, 3), New Interval(0, 4))))
+    host.Feed(oldVolumeMoments, 0, block)
     Dim volumes = Recipient(host, oldVolumeMoments.Params.Output(0))
+    Dim oldVolume = host.Place(Of Component_VolumeProperties_OBSOLETE)()
+    Dim solid = host.Feed(oldVolume, 0, block)
+    Dim volumeCentroids = Recipient(host, oldVolume.Params.Output(1))
     Dim upgraded = Upgrade(host)
     Dim area = Assert.IsType(Of Component_AreaProperties)(upgraded(0))
     Dim areaMoments = Assert.IsType(Of Component_AreaMoments)(upgraded(1))
     Dim volumeMoments = Assert.IsType(Of Component_VolumeMoments)(upgraded(2))
+    Dim volume = Assert.IsType(Of Component_VolumeProperties)(upgraded(3))
+    Assert.Same(solid, volume.Params.Input(0).Sources.Single())
+    Assert.Same(volume.Params.Output(1), volumeCentroids.Sources.Single())
     Assert.Same(geometry, area.Params.Input(0).Sources.Single())
     Assert.Same(area.Params.Output(0), areas.Sources.Single())
     Assert.Same(areaMoments.Params.Output(1), centroids.Sources.Single())
@@ -455,6 +446,7 @@ Public Class HostTests
     Assert.Equal(6.0, CDbl(areas.VolatileData.AllData(True).Single().ScriptVariable()), 2)
     Assert.InRange(DirectCast(centroids.VolatileData.AllData(True).Single().ScriptVariable(), Point3d).DistanceTo(New Point3d(1, 1.5, 0)), 0, 0.01)
     Assert.Equal(24.0, CDbl(volumes.VolatileData.AllData(True).Single().ScriptVariable()), 2)
+    Assert.InRange(DirectCast(volumeCentroids.VolatileData.AllData(True).Single().ScriptVariable(), Point3d).DistanceTo(New Point3d(1, 1.5, 2)), 0, 0.01)
   End Sub
 
   ''' <summary>The host inserts an output as the zoomable interface does: asks, creates, registers, maintains, solves.</summary>
