@@ -336,4 +336,15 @@ Public Class BrepTests
     Assert.Equal({6.0, 22.0}, Host.Output(Of Double)(area, 0).Select(Function(v) Math.Round(v, 9)))
     Near(New Point3d(1.5, 1, 0), Host.Output(Of Point3d)(area, 1)(0))
   End Sub
+
+  <Fact>
+  Public Sub ShapeInBrep()
+    Dim host As New Host()
+    Dim c = host.Place(Of AC.Component_IsShapeInBrep)()
+    host.Feed(c, 0, Cube())
+    host.Feed(c, 1, New Point3d(0.5, 0.5, 0.5), New Point3d(3, 3, 3), New LineCurve(New Point3d(0.5, 0.5, 0.5), New Point3d(0.5, 0.5, 4)), Cube(0.25).Faces(1).DuplicateFace(False), Brep.CreateFromBox(Block(New Interval(0.2, 0.4), New Interval(0.2, 0.4), New Interval(0.2, 0.4))))
+    host.Solve()
+    ' inside, outside, a line leaving through the top, a face crossing the side, a small box within
+    Assert.Equal({0, 2, 1, 1, 0}, Host.Output(Of Integer)(c, 0))
+  End Sub
 End Class

@@ -248,7 +248,25 @@ Public Class SurfaceTests
     host.Solve()
     Assert.True(Host.Output(Of Point3d)(c, 0).Single().DistanceTo(Pt(1, 1, 1)) < 0.000000001)
     Assert.Equal(2.0, Host.Output(Of Double)(c, 1).Single(), 9)
+    Near(16 * Math.PI, Area(Host.Output(Of Brep)(c, 2).Single()))
     Assert.Contains("Sphere could not be fitted to points", Errors(c))
+  End Sub
+
+  ''' <summary>Cones of radius 1, height 2 and radius 2, height 1 on the world XY plane: sides of area π√5 and 2π√5, the tip at the plane.</summary>
+  <Fact>
+  Public Sub ConeObsoleteStandsOnItsBaseWithTheTipAtTheHeight()
+    Dim host As New Host()
+    Dim c = host.Place(Of Prim.Component_Cone_OBSOLETE)()
+    host.Feed(c, 0, Plane.WorldXY)
+    host.Feed(c, 1, 1.0, 2.0)
+    host.Feed(c, 2, 2.0, 1.0)
+    host.Solve()
+    Dim cones = Host.Output(Of Brep)(c, 0)
+    Near(Math.PI * Math.Sqrt(5), Area(cones(0)))
+    Near(2 * Math.PI * Math.Sqrt(5), Area(cones(1)))
+    Dim box As BoundingBox = cones(0).GetBoundingBox(True)
+    Assert.Equal(0.0, box.Min.Z, 6)
+    Assert.Equal(2.0, box.Max.Z, 6)
   End Sub
 
   ''' <summary>The world box round a line from (0,0,0) to (2,3,4) and a point at (-1,0,0): volumes 24 and 0.</summary>

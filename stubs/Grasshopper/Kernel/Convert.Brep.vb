@@ -42,7 +42,7 @@ Namespace Grasshopper.Kernel
       Return ToBrep(data, value, GH_Conversion.Secondary)
     End Function
 
-    ''' <summary>What a surface goo takes: a Brep of one face (a surface, a face, a one-face Brep, or a box side is not one).</summary>
+    ''' <summary>What a surface goo takes: a Brep of one face (a surface, a face, a one-face Brep, a sphere, cone or cylinder's surface; a box is not one).</summary>
     Friend Shared Function ToSurfaceBrep(data As Object, ByRef value As Brep) As Boolean
       data = Unwrap(data)
       Dim b As Brep = TryCast(data, Brep)
@@ -51,6 +51,14 @@ Namespace Grasshopper.Kernel
         value = b.DuplicateBrep()
         Return True
       End If
+      Select Case True
+        Case TypeOf data Is Sphere
+          data = DirectCast(data, Sphere).ToNurbsSurface()
+        Case TypeOf data Is Cone
+          data = DirectCast(data, Cone).ToRevSurface()
+        Case TypeOf data Is Cylinder
+          data = DirectCast(data, Cylinder).ToNurbsSurface()
+      End Select
       If TypeOf data Is Surface Then
         value = Brep.CreateFromSurface(DirectCast(data, Surface))
         Return value IsNot Nothing

@@ -161,7 +161,7 @@ Namespace Grasshopper.Kernel.Types
     Friend Function ToNumber(source As Object, ByRef value As Double) As Boolean
       If TypeOf source Is IGH_Goo Then source = DirectCast(source, IGH_Goo).ScriptVariable()
       Select Case True
-        Case TypeOf source Is Double, TypeOf source Is Single, TypeOf source Is Integer, TypeOf source Is Long, TypeOf source Is Short, TypeOf source Is Decimal
+        Case TypeOf source Is Double, TypeOf source Is Single, TypeOf source Is Integer, TypeOf source Is Long, TypeOf source Is Short, TypeOf source Is Decimal, TypeOf source Is [Enum]
           value = Convert.ToDouble(source)
           Return True
         Case TypeOf source Is Boolean
