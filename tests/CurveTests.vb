@@ -155,4 +155,58 @@ Public Class CurveTests
     Assert.Equal(8 - Math.PI / 4, areas(1), 0.001)
     Assert.Equal(8.0, areas(2), 0.001)
   End Sub
+
+  ''' <summary>A 4x4 square in the XZ plane cut every 1.5 from z = 0.5: three sections (z = 0.5, 2, 3.5), each crossing both upright sides.</summary>
+  <Fact>
+  Public Sub CurveContourCutsEachSideOnEveryPlane()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveContour1)()
+    host.Feed(component, 0, UprightSquare())
+    host.Feed(component, 1, New Point3d(0, 0, 0.5))
+    host.Feed(component, 3, 1.5)
+    host.Solve()
+    Dim tree = component.Params.Output(0).VolatileData
+    Assert.Equal(3, tree.PathCount)
+    Dim pts = Host.Output(Of Point3d)(component, 0)
+    Assert.Equal({0.5, 0.5, 2, 2, 3.5, 3.5}, pts.Select(Function(p) Math.Round(p.Z, 6)))
+    Assert.Equal({4.0, 0.0}, pts.Take(2).Select(Function(p) Math.Round(p.X, 6)))
+    Assert.Equal({1.125, 3.875, 1.5, 3.5, 1.875, 3.125}, Host.Output(Of Double)(component, 1).Select(Function(t) Math.Round(t, 6)))
+  End Sub
+
+  <Fact>
+  Public Sub CurveContourRejectsZeroDistance()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveContour1)()
+    host.Feed(component, 0, UprightSquare())
+    host.Feed(component, 3, 0.0)
+    host.Solve()
+    Assert.Equal({"Contour distance must be larger than the document absolute tolerance"}, component.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+  End Sub
+
+  ''' <summary>Offsets 0.5, 5 and 2 above the XY plane: each section lands on the branch of its offset's index; the plane at 5 misses.</summary>
+  <Fact>
+  Public Sub ContourExKeepsOffsetIndexAsBranch()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveContour2)()
+    host.Feed(component, 0, UprightSquare())
+    host.Feed(component, 2, 0.5, 5.0, 2.0)
+    host.Solve()
+    Dim tree = component.Params.Output(0).VolatileData
+    Assert.Equal({"{0;0}", "{0;2}"}, tree.Paths.Select(Function(p) p.ToString()))
+    Dim pts = Host.Output(Of Point3d)(component, 0)
+    Assert.Equal({0.5, 0.5, 2, 2}, pts.Select(Function(p) Math.Round(p.Z, 6)))
+  End Sub
+
+  <Fact>
+  Public Sub ContourExNeedsOffsetsOrDistances()
+    Dim host As New Host()
+    Dim component = host.Place(Of SolidComponents.Component_CurveContour2)()
+    host.Feed(component, 0, UprightSquare())
+    host.Solve()
+    Assert.Equal({"You either have to specify Distances or Offsets"}, component.RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+  End Sub
+
+  Private Shared Function UprightSquare() As Curve
+    Return New PolylineCurve({New Point3d(0, 0, 0), New Point3d(4, 0, 0), New Point3d(4, 0, 4), New Point3d(0, 0, 4), New Point3d(0, 0, 0)})
+  End Function
 End Class
