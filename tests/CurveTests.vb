@@ -192,7 +192,7 @@ Public Class CurveTests
     host.Feed(component, 2, 0.5, 5.0, 2.0)
     host.Solve()
     Dim tree = component.Params.Output(0).VolatileData
-    Assert.Equal({"{0;0}", "{0;2}"}, tree.Paths.Select(Function(p) p.ToString()))
+    Assert.Equal({"{0;0}", "{0;1}", "{0;2}"}, tree.Paths.Select(Function(p) p.ToString()))
     Dim pts = Host.Output(Of Point3d)(component, 0)
     Assert.Equal({0.5, 0.5, 2, 2}, pts.Select(Function(p) Math.Round(p.Z, 6)))
   End Sub

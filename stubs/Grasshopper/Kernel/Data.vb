@@ -70,6 +70,8 @@ Namespace Grasshopper.Kernel.Data
     Function get_Branch(path As GH_Path) As IList
     Function AllData(skipNulls As Boolean) As IGH_StructureEnumerator
     Sub Clear()
+    ''' <summary>Makes the branch at a path, empty, when it is missing.</summary>
+    Sub EnsureBranch(path As GH_Path)
   End Interface
 
   Friend Class GH_StructureEnumerator
@@ -139,6 +141,10 @@ Namespace Grasshopper.Kernel.Data
       _branches.Add(branch)
       Return branch
     End Function
+
+    Private Sub EnsureBranch(path As GH_Path) Implements IGH_Structure.EnsureBranch
+      EnsurePath(path)
+    End Sub
 
     Public Sub Append(data As T)
       Append(data, New GH_Path(0))

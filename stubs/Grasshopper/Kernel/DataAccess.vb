@@ -167,6 +167,7 @@ Namespace Grasshopper.Kernel
     Public Function SetDataList(index As Integer, data As IEnumerable) As Boolean Implements IGH_DataAccess.SetDataList
       Dim param As IGH_Param = _component.Params.Output(index)
       If data Is Nothing Then Return False
+      param.VolatileData.EnsureBranch(_path)
       For Each item As Object In data
         param.AddVolatileData(_path, item)
       Next
@@ -177,6 +178,7 @@ Namespace Grasshopper.Kernel
       Dim param As IGH_Param = _component.Params.Output(index)
       If tree Is Nothing Then Return False
       For i As Integer = 0 To tree.PathCount - 1
+        param.VolatileData.EnsureBranch(tree.Paths(i))
         For Each item As Object In tree.get_Branch(i)
           param.AddVolatileData(tree.Paths(i), item)
         Next
