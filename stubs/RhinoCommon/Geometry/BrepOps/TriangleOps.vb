@@ -133,31 +133,9 @@ Namespace Rhino.Geometry
         lo = Math.Max(lo, Math.Max(Math.Min(t(0).Y, Math.Min(t(1).Y, t(2).Y)) - p.Y, p.Y - Math.Max(t(0).Y, Math.Max(t(1).Y, t(2).Y))))
         lo = Math.Max(lo, Math.Max(Math.Min(t(0).Z, Math.Min(t(1).Z, t(2).Z)) - p.Z, p.Z - Math.Max(t(0).Z, Math.Max(t(1).Z, t(2).Z))))
         If lo >= best Then Continue For
-        best = Math.Min(best, p.DistanceTo(ClosestOnTriangle(p, t)))
+        best = Math.Min(best, p.DistanceTo(BrepGeometry.ClosestOnTriangle(p, t(0), t(1), t(2), Nothing)))
       Next
       Return best
-    End Function
-
-    ''' <summary>The point of the triangle nearest p (by its Voronoi regions).</summary>
-    Friend Shared Function ClosestOnTriangle(p As Point3d, t As Point3d()) As Point3d
-      Dim a As Point3d = t(0), b As Point3d = t(1), c As Point3d = t(2)
-      Dim ab As Vector3d = b - a, ac As Vector3d = c - a, ap As Vector3d = p - a
-      Dim d1 As Double = ab * ap, d2 As Double = ac * ap
-      If d1 <= 0 AndAlso d2 <= 0 Then Return a
-      Dim bp As Vector3d = p - b
-      Dim d3 As Double = ab * bp, d4 As Double = ac * bp
-      If d3 >= 0 AndAlso d4 <= d3 Then Return b
-      Dim vc As Double = d1 * d4 - d3 * d2
-      If vc <= 0 AndAlso d1 >= 0 AndAlso d3 <= 0 Then Return a + (d1 / (d1 - d3)) * ab
-      Dim cp As Vector3d = p - c
-      Dim d5 As Double = ab * cp, d6 As Double = ac * cp
-      If d6 >= 0 AndAlso d5 <= d6 Then Return c
-      Dim vb As Double = d5 * d2 - d1 * d6
-      If vb <= 0 AndAlso d2 >= 0 AndAlso d6 <= 0 Then Return a + (d2 / (d2 - d6)) * ac
-      Dim va As Double = d3 * d6 - d5 * d4
-      If va <= 0 AndAlso (d4 - d3) >= 0 AndAlso (d5 - d6) >= 0 Then Return b + ((d4 - d3) / ((d4 - d3) + (d5 - d6))) * (c - b)
-      Dim den As Double = 1 / (va + vb + vc)
-      Return a + (vb * den) * ab + (vc * den) * ac
     End Function
 
     ''' <summary>Where the segment p-q passes through the triangle: the fraction along p-q, or NaN.</summary>

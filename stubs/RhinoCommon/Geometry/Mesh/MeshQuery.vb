@@ -1,41 +1,9 @@
-' Stand-in for RhinoCommon (host of Surface Components): mesh queries: closest point, evaluation at a mesh parameter, point inclusion, and the triangle arithmetic they share.
+' Stand-in for RhinoCommon (host of Surface Components): mesh queries: closest point, evaluation at a mesh parameter, point inclusion, and the ray-triangle arithmetic they share.
 ' Quads are taken as the two triangles A-B-C and A-C-D.
 Imports System.Drawing
 
 Namespace Rhino.Geometry
   Partial Public Class Mesh
-    ''' <summary>The closest point of the triangle a-b-c and its barycentric weights.</summary>
-    Friend Shared Function ClosestOnTriangle(p As Point3d, a As Point3d, b As Point3d, c As Point3d, ByRef w As Double()) As Point3d
-      Dim ab As Vector3d = b - a, ac As Vector3d = c - a, ap As Vector3d = p - a
-      Dim d1 As Double = ab * ap, d2 As Double = ac * ap
-      If d1 <= 0 AndAlso d2 <= 0 Then w = {1, 0, 0} : Return a
-      Dim bp As Vector3d = p - b
-      Dim d3 As Double = ab * bp, d4 As Double = ac * bp
-      If d3 >= 0 AndAlso d4 <= d3 Then w = {0, 1, 0} : Return b
-      Dim vc As Double = d1 * d4 - d3 * d2
-      If vc <= 0 AndAlso d1 >= 0 AndAlso d3 <= 0 Then
-        Dim t As Double = d1 / (d1 - d3)
-        w = {1 - t, t, 0} : Return a + ab * t
-      End If
-      Dim cp As Vector3d = p - c
-      Dim d5 As Double = ab * cp, d6 As Double = ac * cp
-      If d6 >= 0 AndAlso d5 <= d6 Then w = {0, 0, 1} : Return c
-      Dim vb As Double = d5 * d2 - d1 * d6
-      If vb <= 0 AndAlso d2 >= 0 AndAlso d6 <= 0 Then
-        Dim t As Double = d2 / (d2 - d6)
-        w = {1 - t, 0, t} : Return a + ac * t
-      End If
-      Dim va As Double = d3 * d6 - d5 * d4
-      If va <= 0 AndAlso (d4 - d3) >= 0 AndAlso (d5 - d6) >= 0 Then
-        Dim t As Double = (d4 - d3) / ((d4 - d3) + (d5 - d6))
-        w = {0, 1 - t, t} : Return b + (c - b) * t
-      End If
-      Dim denom As Double = 1.0 / (va + vb + vc)
-      Dim s As Double = vb * denom, u As Double = vc * denom
-      w = {1 - s - u, s, u}
-      Return a + ab * s + ac * u
-    End Function
-
     ''' <summary>The ray parameter where origin + t·dir crosses triangle a-b-c, or NaN.</summary>
     Friend Shared Function RayTriangle(origin As Point3d, dir As Vector3d, a As Point3d, b As Point3d, c As Point3d) As Double
       Dim e1 As Vector3d = b - a, e2 As Vector3d = c - a
@@ -68,7 +36,7 @@ Namespace Rhino.Geometry
       For i As Integer = 0 To F.Count - 1
         For Each slots As Integer() In Triangles(i)
           Dim w As Double() = Nothing
-          Dim q As Point3d = ClosestOnTriangle(testPoint, V(Corner(F(i), slots(0))), V(Corner(F(i), slots(1))), V(Corner(F(i), slots(2))), w)
+          Dim q As Point3d = BrepGeometry.ClosestOnTriangle(testPoint, V(Corner(F(i), slots(0))), V(Corner(F(i), slots(1))), V(Corner(F(i), slots(2))), w)
           Dim d As Double = q.DistanceTo(testPoint)
           If d < bestD Then
             bestD = d
