@@ -1,6 +1,6 @@
 ' Stand-in for RhinoCommon (host of Surface Components): area and volume mass properties, integrated exactly over
 ' flat triangles: a Brep's faces tessellated (BrepTessellation.FaceTriangles) at two densities and extrapolated
-' (Richardson), a planar closed curve's fine polygon, a mesh's faces. The errors given are the change from the finer
+' (Richardson), planar closed curves' fine polygons (added up over a curve list), a mesh's faces. The errors given are the change from the finer
 ' tessellation to the extrapolated value (zero on affine faces and on meshes), or from a curve's polygon half as fine.
 ' The overload over a list of curves is in Curves/AreaMassProperties.Curves.vb. The tolerance and the flags of the
 ' Compute overloads are accepted; every moment is always computed.
@@ -34,6 +34,14 @@ Namespace Rhino.Geometry
       Next
       S(0) += m / d * (q(0) + sx * sx) : S(1) += m / d * (q(1) + sy * sy) : S(2) += m / d * (q(2) + sz * sz)
       S(3) += m / d * (q(3) + sx * sy) : S(4) += m / d * (q(4) + sy * sz) : S(5) += m / d * (q(5) + sz * sx)
+    End Sub
+
+    Public Sub Add(other As MassSums)
+      Mass += other.Mass
+      First += other.First
+      For i As Integer = 0 To 5
+        S(i) += other.S(i)
+      Next
     End Sub
 
     ''' <summary>Richardson's step for an error going with the square of the size: (4 fine - coarse) / 3.</summary>
@@ -106,10 +114,6 @@ Namespace Rhino.Geometry
   ''' <summary>What area and volume properties share: the moments from the sums, and their errors from a coarser run.</summary>
   Public MustInherit Class MassPropertiesBase
     Friend m_fine, m_coarse As MassSums
-
-    Friend Sub New()
-      Me.New(New MassSums(), New MassSums())
-    End Sub
 
     Friend Sub New(fine As MassSums, coarse As MassSums)
       m_fine = fine : m_coarse = coarse
@@ -245,14 +249,33 @@ Namespace Rhino.Geometry
   Partial Public Class AreaMassProperties
     Inherits MassPropertiesBase
 
-    Friend Sub New()
-    End Sub
-
-    ''' <summary>Area, centroid and their errors go to the plain properties (shared with the curve-region overload).</summary>
     Friend Sub New(fine As MassSums, coarse As MassSums)
       MyBase.New(fine, coarse)
-      Area = Mass : AreaError = MassError : Centroid = SumsCentroid : CentroidError = SumsCentroidError
     End Sub
+
+    Public ReadOnly Property Area As Double
+      Get
+        Return Mass
+      End Get
+    End Property
+
+    Public ReadOnly Property AreaError As Double
+      Get
+        Return MassError
+      End Get
+    End Property
+
+    Public ReadOnly Property Centroid As Point3d
+      Get
+        Return SumsCentroid
+      End Get
+    End Property
+
+    Public ReadOnly Property CentroidError As Vector3d
+      Get
+        Return SumsCentroidError
+      End Get
+    End Property
 
     Public Shared Function Compute(brep As Brep) As AreaMassProperties
       If brep Is Nothing Then Return Nothing
@@ -293,6 +316,18 @@ Namespace Rhino.Geometry
 
     Public Shared Function Compute(closedPlanarCurve As Curve) As AreaMassProperties
       Return Compute(closedPlanarCurve, Brep.DefaultTolerance)
+    End Function
+
+    ''' <summary>The regions inside closed planar curves, added up; Nothing unless every curve is closed and planar. The moment flags are accepted and ignored.</summary>
+    Public Shared Function Compute(curves As IEnumerable(Of Curve), area As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As AreaMassProperties
+      Dim fine As New MassSums(), coarse As New MassSums()
+      For Each crv As Curve In curves
+        Dim one As AreaMassProperties = Compute(crv)
+        If one Is Nothing Then Return Nothing
+        fine.Add(one.m_fine)
+        coarse.Add(one.m_coarse)
+      Next
+      Return New AreaMassProperties(fine, coarse)
     End Function
 
   End Class
