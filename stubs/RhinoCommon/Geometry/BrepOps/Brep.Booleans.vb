@@ -54,14 +54,7 @@ Namespace Rhino.Geometry
       Next
       Dim w As BrepOpsCore.Welded = BrepOpsCore.Weld(all)
       Dim holder As New Dictionary(Of Long, Integer)
-      Dim parent(pieces.Count - 1) As Integer
-      For k As Integer = 0 To pieces.Count - 1 : parent(k) = k : Next
-      Dim find As Func(Of Integer, Integer) = Function(i)
-                                                 While parent(i) <> i
-                                                   i = parent(i)
-                                                 End While
-                                                 Return i
-                                               End Function
+      Dim sets As New DisjointSets(pieces.Count)
       For li As Integer = 0 To w.Loops.Count - 1
         Dim k As Integer = pieceOf(w.Source(li))
         Dim l As List(Of Integer) = w.Loops(li)
@@ -70,15 +63,15 @@ Namespace Rhino.Geometry
           Dim key As Long = CLng(Math.Min(a, b)) * 1000000000L + Math.Max(a, b)
           Dim other As Integer
           If Not holder.TryGetValue(key, other) Then holder(key) = k : Continue For
-          If find(other) = find(k) Then Continue For
+          If sets.Find(other) = sets.Find(k) Then Continue For
           Dim m As Point3d = 0.5 * (w.Verts(a) + w.Verts(b))
-          If TriangleOps.DistanceTo(m, cut) > tol Then parent(find(other)) = find(k)
+          If TriangleOps.DistanceTo(m, cut) > tol Then sets.Union(other, k)
         Next
       Next
       Dim groups As New Dictionary(Of Integer, List(Of Point3d()))
       Dim order As New List(Of Integer)
       For k As Integer = 0 To pieces.Count - 1
-        Dim r As Integer = find(k)
+        Dim r As Integer = sets.Find(k)
         If Not groups.ContainsKey(r) Then groups(r) = New List(Of Point3d()) : order.Add(r)
         groups(r).AddRange(pieces(k))
       Next

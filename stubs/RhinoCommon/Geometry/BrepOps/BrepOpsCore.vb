@@ -138,14 +138,7 @@ Namespace Rhino.Geometry
       Dim tol As Double = wd.Tol, verts As List(Of Point3d) = wd.Verts, loops As List(Of List(Of Integer)) = wd.Loops, normals As List(Of Vector3d) = wd.Normals
       Dim vid As Func(Of Point3d, Integer) = AddressOf wd.Vid
       ' Group coplanar polygons joined by a shared side.
-      Dim parent(loops.Count - 1) As Integer
-      For i As Integer = 0 To loops.Count - 1 : parent(i) = i : Next
-      Dim find As Func(Of Integer, Integer) = Function(i)
-                                                 While parent(i) <> i
-                                                   parent(i) = parent(parent(i)) : i = parent(i)
-                                                 End While
-                                                 Return i
-                                               End Function
+      Dim sets As New DisjointSets(loops.Count)
       Dim sides As New Dictionary(Of Long, List(Of Integer))
       For li As Integer = 0 To loops.Count - 1
         Dim l As List(Of Integer) = loops(li)
@@ -163,14 +156,14 @@ Namespace Rhino.Geometry
           If Not sides.TryGetValue(SideKey(l((k + 1) Mod l.Count), l(k)), others) Then Continue For
           For Each o As Integer In others
             If normals(o) * normals(li) > 1 - 0.000000001 AndAlso Math.Abs(normals(li) * New Vector3d(verts(loops(o)(0))) - w) <= tol Then
-              parent(find(o)) = find(li)
+              sets.Union(o, li)
             End If
           Next
         Next
       Next
       Dim groups As New Dictionary(Of Integer, List(Of Integer))
       For li As Integer = 0 To loops.Count - 1
-        Dim r As Integer = find(li)
+        Dim r As Integer = sets.Find(li)
         If Not groups.ContainsKey(r) Then groups(r) = New List(Of Integer)
         groups(r).Add(li)
       Next

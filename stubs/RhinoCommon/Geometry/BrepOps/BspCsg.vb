@@ -84,14 +84,7 @@ Namespace Rhino.Geometry
 
     ''' <summary>Groups polygons into pieces that share vertices (within tolerance).</summary>
     Friend Shared Function Components(polys As IList(Of Point3d()), tolerance As Double) As List(Of List(Of Point3d()))
-      Dim parent(polys.Count - 1) As Integer
-      For i As Integer = 0 To polys.Count - 1 : parent(i) = i : Next
-      Dim find As Func(Of Integer, Integer) = Function(i)
-                                                 While parent(i) <> i
-                                                   parent(i) = parent(parent(i)) : i = parent(i)
-                                                 End While
-                                                 Return i
-                                               End Function
+      Dim sets As New DisjointSets(polys.Count)
       Dim cells As New Dictionary(Of Long, List(Of Integer))
       Dim pts As New List(Of Point3d), owners As New List(Of Integer)
       Dim tol As Double = Math.Max(tolerance, 1.0E-9)
@@ -104,7 +97,7 @@ Namespace Rhino.Geometry
                 Dim lst As List(Of Integer) = Nothing
                 If cells.TryGetValue(CellKey(cx + dx, cy + dy, cz + dz), lst) Then
                   For Each j As Integer In lst
-                    If owners(j) <> i AndAlso pts(j).DistanceTo(p) <= tol Then parent(find(i)) = find(owners(j))
+                    If owners(j) <> i AndAlso pts(j).DistanceTo(p) <= tol Then sets.Union(i, owners(j))
                   Next
                 End If
               Next
@@ -120,7 +113,7 @@ Namespace Rhino.Geometry
       Dim groups As New Dictionary(Of Integer, List(Of Point3d()))
       Dim result As New List(Of List(Of Point3d()))
       For i As Integer = 0 To polys.Count - 1
-        Dim r As Integer = find(i)
+        Dim r As Integer = sets.Find(i)
         Dim g As List(Of Point3d()) = Nothing
         If Not groups.TryGetValue(r, g) Then g = New List(Of Point3d()) : groups(r) = g : result.Add(g)
         g.Add(polys(i))

@@ -310,21 +310,15 @@ Namespace Rhino.Geometry
     ''' <summary>Moves each group of vertices lying within distance of one another (but not all at one spot) to the group's average; returns how many vertices moved.</summary>
     Public Function Align(distance As Double, whichVertices As IEnumerable(Of Boolean)) As Integer
       Dim use As Boolean() = If(whichVertices Is Nothing, Enumerable.Repeat(True, m.V.Count).ToArray(), whichVertices.ToArray())
-      Dim parent As Integer() = Enumerable.Range(0, m.V.Count).ToArray()
-      Dim root As Func(Of Integer, Integer) = Function(i)
-                                                While parent(i) <> i
-                                                  i = parent(i)
-                                                End While
-                                                Return i
-                                              End Function
+      Dim sets As New DisjointSets(m.V.Count)
       For i As Integer = 0 To m.V.Count - 1
         If Not use(i) Then Continue For
         For j As Integer = i + 1 To m.V.Count - 1
-          If use(j) AndAlso m.V(i).DistanceTo(m.V(j)) <= distance Then parent(root(j)) = root(i)
+          If use(j) AndAlso m.V(i).DistanceTo(m.V(j)) <= distance Then sets.Union(j, i)
         Next
       Next
       Dim moved As Integer = 0
-      For Each grp In Enumerable.Range(0, m.V.Count).GroupBy(Function(i) root(i))
+      For Each grp In Enumerable.Range(0, m.V.Count).GroupBy(Function(i) sets.Find(i))
         Dim sum As New Vector3d(0, 0, 0)
         For Each i As Integer In grp
           sum += New Vector3d(m.V(i))

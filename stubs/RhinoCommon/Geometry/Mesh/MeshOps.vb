@@ -90,13 +90,7 @@ Namespace Rhino.Geometry
           cs.Add({i, k, c(k)})
         Next
       Next
-      Dim parent As Integer() = Enumerable.Range(0, cs.Count).ToArray()
-      Dim root As Func(Of Integer, Integer) = Function(x)
-                                                While parent(x) <> x
-                                                  x = parent(x)
-                                                End While
-                                                Return x
-                                              End Function
+      Dim sets As New DisjointSets(cs.Count)
       Dim normals As Vector3d() = Enumerable.Range(0, F.Count).Select(Function(i) FaceNormal(i)).ToArray()
       Dim byTv = Enumerable.Range(0, cs.Count).GroupBy(Function(x) tv(cs(x)(2)))
       Dim groups As New List(Of List(Of Integer()))
@@ -107,11 +101,11 @@ Namespace Rhino.Geometry
             Dim fa As Integer = cs(items(p))(0), fb As Integer = cs(items(q))(0)
             If SharesEdgeAt(fa, fb, grp.Key, tv) Then
               Dim ang As Double = Math.Acos(Math.Max(-1.0, Math.Min(1.0, normals(fa) * normals(fb))))
-              If ang <= angle + 1.0E-9 Then parent(root(items(q))) = root(items(p))
+              If ang <= angle + 1.0E-9 Then sets.Union(items(q), items(p))
             End If
           Next
         Next
-        For Each sub0 In items.GroupBy(Function(x) root(x))
+        For Each sub0 In items.GroupBy(Function(x) sets.Find(x))
           groups.Add(sub0.Select(Function(x) cs(x)).ToList())
         Next
       Next
@@ -196,21 +190,14 @@ Namespace Rhino.Geometry
     Public Function SplitDisjointPieces() As Mesh()
       Dim count As Integer
       Dim tv As Integer() = TopologyVertexMap(count)
-      Dim parent As Integer() = Enumerable.Range(0, count).ToArray()
-      Dim root As Func(Of Integer, Integer) = Function(x)
-                                                While parent(x) <> x
-                                                  x = parent(x)
-                                                End While
-                                                Return x
-                                              End Function
+      Dim sets As New DisjointSets(count)
       For Each f0 As MeshFace In F
         For Each c As Integer In Corners(f0)
-          Dim a As Integer = root(tv(f0.A)), b As Integer = root(tv(c))
-          If a <> b Then parent(b) = a
+          sets.Union(tv(c), tv(f0.A))
         Next
       Next
       Dim pieces As New List(Of Mesh)
-      For Each grp In Enumerable.Range(0, F.Count).GroupBy(Function(i) root(tv(F(i).A)))
+      For Each grp In Enumerable.Range(0, F.Count).GroupBy(Function(i) sets.Find(tv(F(i).A)))
         pieces.Add(SubMesh(grp))
       Next
       Return pieces.ToArray()
