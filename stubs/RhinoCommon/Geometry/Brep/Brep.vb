@@ -769,12 +769,15 @@ Namespace Rhino.Geometry
       Return New BrepTraceCurve(Nothing, poly)
     End Function
 
-    ''' <summary>The loop in 3D: the surface traced along the loop's polygon.</summary>
+    ''' <summary>The loop in 3D: its edges' own curves in the loop's order, each turned the way its trim runs.</summary>
     Public Function To3dCurve() As Curve
-      Dim poly As List(Of Point2d) = Polygon()
-      poly.Add(poly(0))
-      Dim srf As Surface = m_face.UnderlyingSurface().DuplicateSurface()
-      Return New BrepTraceCurve(srf, poly)
+      Dim pc As New PolyCurve()
+      For Each t As BrepTrim In m_trims
+        If t.m_edge Is Nothing Then Continue For
+        Dim c As Curve = t.m_edge.EdgeCurve.DuplicateCurve()
+        pc.Append(If(t.IsReversed, Curve.Reversed(c), c))
+      Next
+      Return If(pc.SegmentCount = 1, pc.SegmentCurve(0), pc)
     End Function
   End Class
 

@@ -419,7 +419,7 @@ Namespace Rhino.Geometry
     End Function
 
     ''' <summary>The curve reversed in place, or its NURBS form reversed where it cannot reverse itself.</summary>
-    Private Shared Function Reversed(c As Curve) As Curve
+    Friend Shared Function Reversed(c As Curve) As Curve
       If c.Reverse() Then Return c
       Dim n As NurbsCurve = c.ToNurbsCurve()
       n.Reverse()

@@ -79,8 +79,8 @@ Namespace Rhino.Geometry
       Return flipped
     End Function
 
-    ''' <summary>Groups the corners around each topology vertex: two faces that share an edge there fall in one group when their normals differ by at most the angle.</summary>
-    Private Function CornerGroups(angle As Double) As List(Of List(Of Integer()))
+    ''' <summary>Groups the corners around each topology vertex: two faces that share an edge there fall in one group when their normals differ by at most the angle (below it when below is set).</summary>
+    Private Function CornerGroups(angle As Double, Optional below As Boolean = False) As List(Of List(Of Integer()))
       Dim count As Integer
       Dim tv As Integer() = TopologyVertexMap(count)
       Dim cs As New List(Of Integer())
@@ -101,7 +101,7 @@ Namespace Rhino.Geometry
             Dim fa As Integer = cs(items(p))(0), fb As Integer = cs(items(q))(0)
             If SharesEdgeAt(fa, fb, grp.Key, tv) Then
               Dim ang As Double = Math.Acos(Math.Max(-1.0, Math.Min(1.0, normals(fa) * normals(fb))))
-              If ang <= angle + 1.0E-9 Then sets.Union(items(q), items(p))
+              If If(below, ang < angle - 1.0E-9, ang <= angle + 1.0E-9) Then sets.Union(items(q), items(p))
             End If
           Next
         Next
@@ -165,13 +165,16 @@ Namespace Rhino.Geometry
       Rebuild(CornerGroups(angleToleranceRadians), True)
     End Sub
 
-    ''' <summary>Splits the vertices along edges whose faces meet at more than angleToleranceRadians.</summary>
+    ''' <summary>Splits the vertices along edges whose faces meet at angleToleranceRadians or more.</summary>
     Public Function Unweld(angleToleranceRadians As Double, modifyNormals As Boolean) As Boolean
-      Rebuild(CornerGroups(angleToleranceRadians), modifyNormals)
+      Rebuild(CornerGroups(angleToleranceRadians, True), modifyNormals)
       Return True
     End Function
 
-    ''' <summary>Moves the ends of naked edges onto naked vertices within distance; returns True when any moved.</summary>
+    ''' <summary>
+    ''' Moves each naked topology vertex onto the nearest naked one within distance that shares no face with it (and was
+    ''' not moved itself); a vertex moved onto stays. Returns True when any moved.
+    ''' </summary>
     Public Function HealNakedEdges(distance As Double) As Boolean
       Dim count As Integer
       Dim tv As Integer() = TopologyVertexMap(count)
@@ -182,8 +185,32 @@ Namespace Rhino.Geometry
           naked(tv(t.EdgeEnd(e, 0))) = True : naked(tv(t.EdgeEnd(e, 1))) = True
         End If
       Next
-      Dim use As Boolean() = tv.Select(Function(x) naked(x)).ToArray()
-      Return Vertices.Align(distance, use) > 0
+      Dim at(count - 1) As Point3d, mates(count - 1) As HashSet(Of Integer)
+      For i As Integer = 0 To V.Count - 1
+        at(tv(i)) = V(i)
+      Next
+      For Each f0 As MeshFace In F
+        For Each c As Integer In Corners(f0)
+          If mates(tv(c)) Is Nothing Then mates(tv(c)) = New HashSet(Of Integer)
+          mates(tv(c)).UnionWith(Corners(f0).Select(Function(x) tv(x)))
+        Next
+      Next
+      Dim moved(count - 1) As Boolean, kept(count - 1) As Boolean
+      For a As Integer = 0 To count - 1
+        If Not naked(a) OrElse kept(a) Then Continue For
+        Dim best As Integer = -1
+        For b As Integer = 0 To count - 1
+          If Not naked(b) OrElse moved(b) OrElse mates(a).Contains(b) OrElse at(a).DistanceTo(at(b)) > distance Then Continue For
+          If best < 0 OrElse at(a).DistanceTo(at(b)) < at(a).DistanceTo(at(best)) Then best = b
+        Next
+        If best < 0 Then Continue For
+        at(a) = at(best) : moved(a) = True : kept(best) = True
+      Next
+      For i As Integer = 0 To V.Count - 1
+        If moved(tv(i)) Then V(i) = at(tv(i))
+      Next
+      Touch()
+      Return moved.Contains(True)
     End Function
 
     ''' <summary>The pieces joined by shared topology edges or vertices.</summary>

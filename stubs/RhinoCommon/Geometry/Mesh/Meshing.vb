@@ -72,15 +72,19 @@ Namespace Rhino.Geometry
       Return m
     End Function
 
-    ''' <summary>One mesh per face of the Brep, its triangles wound as the face's normal points, vertex normals from the triangles.</summary>
+    ''' <summary>
+    ''' One mesh per face of the Brep, its triangles wound as the face's normal points, vertex normals from the triangles.
+    ''' Every curved face is cut by one division count, the least that meets MaximumEdgeLength on all of them, and a
+    ''' vertex within a rounding distance of an earlier one takes its place, so faces that share an edge share its vertices.
+    ''' </summary>
     Public Shared Function CreateFromBrep(brep As Brep, meshingParameters As MeshingParameters) As Mesh()
       If brep Is Nothing Then Return Nothing
       Dim mp As MeshingParameters = If(meshingParameters, New MeshingParameters())
       Dim n As Integer = Math.Max(1, CInt(Math.Ceiling(Math.Sqrt(Math.Max(1, mp.GridMinCount)))))
       If mp.GridMaxCount > 0 Then n = Math.Max(1, Math.Min(n, CInt(Math.Floor(Math.Sqrt(mp.GridMaxCount)))))
-      Dim result As New List(Of Mesh)
+      Dim divisions As Integer = n
       For Each face As BrepFace In brep.Faces
-        Dim divisions As Integer = n
+        If mp.MaximumEdgeLength <= 0 Then Exit For
         Dim m As Mesh = FaceMesh(face, divisions)
         While mp.MaximumEdgeLength > 0 AndAlso divisions < 256
           Dim longest As Double = Enumerable.Range(0, m.TopologyEdges.Count).Select(Function(e) m.TopologyEdges.EdgeLine(e).Length).DefaultIfEmpty(0).Max()
@@ -90,8 +94,19 @@ Namespace Rhino.Geometry
           If finer.Faces.Count = m.Faces.Count Then Exit While
           m = finer : divisions = more
         End While
-        If m.Faces.Count > 0 Then result.Add(m)
       Next
+      Dim result As List(Of Mesh) = brep.Faces.Select(Function(f) FaceMesh(f, divisions)).Where(Function(m) m.Faces.Count > 0).ToList()
+      Dim tol As Double = RhinoMath.SqrtEpsilon * (1 + brep.GetBoundingBox(False).Diagonal.Length)
+      Dim all = result.SelectMany(Function(m) Enumerable.Range(0, m.V.Count).Select(Function(i) (m, i))).OrderBy(Function(x) x.m.V(x.i).X).ToList()
+      For k As Integer = 0 To all.Count - 1
+        Dim p As Point3d = all(k).m.V(all(k).i)
+        For j As Integer = k - 1 To 0 Step -1
+          Dim q As Point3d = all(j).m.V(all(j).i)
+          If p.X - q.X > 2 * tol Then Exit For
+          If p.DistanceTo(q) <= tol Then all(k).m.V(all(k).i) = q : Exit For
+        Next
+      Next
+      result.ForEach(Sub(m) m.Touch())
       Return result.ToArray()
     End Function
 
