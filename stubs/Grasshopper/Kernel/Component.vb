@@ -232,7 +232,11 @@ Namespace Grasshopper.Kernel
 
     Friend Overridable Sub RunIterations(access As GH_DataAccess)
       While access.NextIteration()
-        SolveInstance(access)
+        Try
+          SolveInstance(access)
+        Catch ex As Exception
+          AddRuntimeMessage(GH_RuntimeMessageLevel.Error, ex.Message)
+        End Try
       End While
     End Sub
 

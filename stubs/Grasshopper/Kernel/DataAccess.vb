@@ -17,7 +17,8 @@ Namespace Grasshopper.Kernel
   ''' <summary>
   ''' Branches are matched by index (the last branch of a shorter input repeats), items within a branch
   ''' longest-list (the last item of a shorter list repeats). List inputs get the whole branch, tree
-  ''' inputs the whole tree. Outputs land under the path of the branch being solved.
+  ''' inputs the whole tree. Outputs land under the path of the branch being solved; when the branch gives
+  ''' more than one iteration, list-access outputs land under that path with the iteration's index in the branch appended.
   ''' </summary>
   Public Class GH_DataAccess
     Implements IGH_DataAccess
@@ -160,16 +161,22 @@ Namespace Grasshopper.Kernel
       Return True
     End Function
 
+    ''' <summary>Where output index puts this iteration's data.</summary>
+    Private Function OutputPath(index As Integer) As GH_Path
+      Return If(_itemCount > 1 AndAlso _component.Params.Output(index).Access = GH_ParamAccess.list, _path.AppendElement(_item), _path)
+    End Function
+
     Public Function SetData(index As Integer, data As Object) As Boolean Implements IGH_DataAccess.SetData
-      Return _component.Params.Output(index).AddVolatileData(_path, data)
+      Return _component.Params.Output(index).AddVolatileData(OutputPath(index), data)
     End Function
 
     Public Function SetDataList(index As Integer, data As IEnumerable) As Boolean Implements IGH_DataAccess.SetDataList
       Dim param As IGH_Param = _component.Params.Output(index)
       If data Is Nothing Then Return False
-      param.VolatileData.EnsureBranch(_path)
+      Dim path As GH_Path = OutputPath(index)
+      param.VolatileData.EnsureBranch(path)
       For Each item As Object In data
-        param.AddVolatileData(_path, item)
+        param.AddVolatileData(path, item)
       Next
       Return True
     End Function

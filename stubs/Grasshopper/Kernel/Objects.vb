@@ -152,13 +152,17 @@ Namespace Grasshopper.Kernel
       End Get
     End Property
 
+    ''' <summary>The object's document; a parameter registered on a component reaches its owner's.</summary>
     Public Function OnPingDocument() As GH_Document Implements IGH_DocumentObject.OnPingDocument
+      Dim param As IGH_Param = TryCast(Me, IGH_Param)
+      If _document Is Nothing AndAlso param IsNot Nothing AndAlso param.Owner IsNot Nothing Then Return param.Owner.OnPingDocument()
       Return _document
     End Function
 
     ''' <summary>Marks the object expired; with recompute, its document solves again.</summary>
     Public Overridable Sub ExpireSolution(recompute As Boolean) Implements IGH_DocumentObject.ExpireSolution
-      If recompute AndAlso _document IsNot Nothing Then _document.NewSolution(False)
+      Dim document As GH_Document = OnPingDocument()
+      If recompute AndAlso document IsNot Nothing Then document.NewSolution(False)
     End Sub
 
     ''' <summary>Records this object's present state in its document's undo records, under the given name.</summary>

@@ -771,6 +771,14 @@ Namespace Grasshopper.Kernel.Types
     Public Overrides Function ToString() As String
       Return String.Format(Globalization.CultureInfo.InvariantCulture, "Box (V:{0})", m_value.Volume)
     End Function
+    ''' <summary>Where a Brep is asked for, the Brep of the box.</summary>
+    Public Overrides Function CastTo(Of Q)(ByRef target As Q) As Boolean
+      If GetType(Q) Is GetType(Brep) AndAlso m_value.IsValid Then
+        target = DirectCast(CObj(Brep.CreateFromBox(m_value)), Q)
+        Return True
+      End If
+      Return MyBase.CastTo(target)
+    End Function
     ''' <summary>Also takes a bounding box as a world-aligned box.</summary>
     Public Overrides Function CastFrom(source As Object) As Boolean
       If MyBase.CastFrom(source) Then Return True
