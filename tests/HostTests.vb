@@ -13,12 +13,12 @@ Imports Xunit
 
 ''' <summary>The host's features run through the plug-in's own classes: upgrades, variable outputs, saved state, menus, previews, init codes, loft options.</summary>
 Public Class HostTests
-  Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
+  Friend Shared Function Find(Of T As Control)(parent As Control, name As String) As T
     Return DirectCast(parent.Controls.Find(name, True)(0), T)
   End Function
 
   ''' <summary>A key pressed in a control, as Windows Forms raises it.</summary>
-  Private Shared Sub PressKey(target As Control, key As Keys)
+  Friend Shared Sub PressKey(target As Control, key As Keys)
     GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(target, New Object() {New KeyEventArgs(key)})
   End Sub
 

@@ -8,15 +8,6 @@ Imports Xunit
 
 ''' <summary>The host's solve rules seen through the plug-in's components: errors, list outputs per iteration, input-parameter menus, boxes as Breps.</summary>
 Public Class SolveRulesTests
-  Private Shared Function Find(Of T As Control)(parent As Control, name As String) As T
-    Return DirectCast(parent.Controls.Find(name, True)(0), T)
-  End Function
-
-  ''' <summary>A key pressed in a control, as Windows Forms raises it.</summary>
-  Private Shared Sub PressKey(target As Control, key As Keys)
-    GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(target, New Object() {New KeyEventArgs(key)})
-  End Sub
-
   Private Shared Function Paths(param As IGH_Param) As String()
     Return param.VolatileData.Paths.Select(Function(p) p.ToString()).ToArray()
   End Function
@@ -69,9 +60,9 @@ Public Class SolveRulesTests
     Using menu As New ContextMenuStrip()
       DirectCast(loft.Params.Input(1), Param_LoftOptions).AppendMenuItems(menu)
       Dim ui = DirectCast(DirectCast(DirectCast(menu.Items(0), ToolStripMenuItem).DropDown.Items(0), ToolStripControlHost).Control, LoftOptionsUI)
-      Find(Of ComboBox)(ui, "cmbType").SelectedIndex = 4
-      Find(Of CheckBox)(ui, "chkClosed").Checked = True
-      PressKey(Find(Of NumericUpDown)(ui, "numFit"), Keys.Enter)
+      HostTests.Find(Of ComboBox)(ui, "cmbType").SelectedIndex = 4
+      HostTests.Find(Of CheckBox)(ui, "chkClosed").Checked = True
+      HostTests.PressKey(HostTests.Find(Of NumericUpDown)(ui, "numFit"), Keys.Enter)
     End Using
     Dim area = AreaMassProperties.Compute(Host.Output(Of Brep)(loft, 0).Single()).Area
     Assert.InRange(area, 0.98 * 10 * (2 * Math.Sqrt(50) + 10), 1.02 * 10 * (2 * Math.Sqrt(50) + 10))
