@@ -33,7 +33,7 @@ Namespace Rhino.Geometry
     End Property
 
     Public Overrides Function PointAt(t As Double) As Point3d
-      Return m_line.PointAt(m_domain.NormalizedParameterAt(t))
+      Return If(m_domain.Length = 0, m_line.From, m_line.PointAt(m_domain.NormalizedParameterAt(t)))
     End Function
 
     Friend Overrides Function SampleParameters() As List(Of Double)

@@ -1,7 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): the Brep makers built from surfaces: loft, sweeps along one and two
 ' rails, pipes, patch, edge surface, corner points and the quad sphere. Each builds a spline surface through samples of its
 ' input (see SurfaceMaking) and hands it to Brep.CreateFromSurface. Ignored: loft rebuild counts and refit tolerances (Loose and Tight
-' loft as Normal, Developable as Straight), sweep
+' loft as Normal, Developable as Straight), sweep start and end points (the sweep spans the whole rail) and closed flags,
 ' frame types, blends, miter types, rebuild and refit settings (frames are rotation-minimizing, sections mitered at rail
 ' corners), pipe blending and rail fitting
 ' (radii between the given parameters are interpolated linearly), patch spans, trimming, spacing, flexibility and fixed edges

@@ -67,8 +67,7 @@ Namespace Rhino.Geometry
                                Return pp
                              End Function).ToArray())
       Next
-      Dim grid As Point3d(,) = SurfaceMaking.GridOf(rows)
-      Return NurbsSurface.Interpolate(grid, s.Select(Function(x) profile.Domain.ParameterAt(x)).ToArray(), t.Select(Function(x) rail.Domain.ParameterAt(x)).ToArray(), 3, 3)
+      Return SurfaceMaking.ThroughRows(rows, s, bu, profile.Domain, t.Select(Function(x) rail.Domain.ParameterAt(x)).ToArray(), 3, bv)
     End Function
 
     ''' <summary>

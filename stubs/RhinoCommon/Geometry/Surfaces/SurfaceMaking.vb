@@ -9,11 +9,13 @@ Namespace Rhino.Geometry
       Return c.PointAt(c.Domain.ParameterAt(s))
     End Function
 
-    ''' <summary>Unit tangent at normalized s by central differences.</summary>
+    ''' <summary>Unit tangent at normalized s: the mean of the unit chords to either side (at a kink, the bisector).</summary>
     Function TangentAt(c As Curve, s As Double) As Vector3d
       Const h As Double = 0.0001
-      Dim a As Double = Math.Max(0.0, s - h), b As Double = Math.Min(1.0, s + h)
-      Dim t As Vector3d = At(c, b) - At(c, a)
+      Dim p As Point3d = At(c, s)
+      Dim a As Vector3d = p - At(c, Math.Max(0.0, s - h)), b As Vector3d = At(c, Math.Min(1.0, s + h)) - p
+      a.Unitize() : b.Unitize()
+      Dim t As Vector3d = a + b
       t.Unitize()
       Return t
     End Function
@@ -176,12 +178,15 @@ Namespace Rhino.Geometry
 
     ''' <summary>
     ''' Miters rows of sections carried along a rail at its corners (stations s, corner indices breaks): the row at a corner
-    ''' is stretched along the bend by 1 / cos(half the bend) so it lies on the bisecting plane, and points of the
-    ''' neighbouring rows that pass that plane are moved back onto it along the rail tangent.
+    ''' is stretched along the bend by 1 / cos(half the bend) so it lies on the bisecting plane, and between corners each
+    ''' column of the rows is sampled again, evenly from plane to plane (running on straight past its last row where it
+    ''' must reach further), so that the spline through the rows keeps to the sections' path.
     ''' </summary>
     Sub MiterRows(rows As IList(Of Point3d()), rail As Curve, s As Double(), breaks As List(Of Integer))
       Const h As Double = 0.0001
       If breaks Is Nothing Then Return
+      Dim orig As Point3d()() = rows.Select(Function(r) r.ToArray()).ToArray()
+      Dim planes As New Dictionary(Of Integer, Plane)
       For Each kb As Integer In breaks
         Dim k As Point3d = At(rail, s(kb))
         Dim tin As Vector3d = k - At(rail, s(kb) - h), tout As Vector3d = At(rail, s(kb) + h) - k
@@ -190,18 +195,50 @@ Namespace Rhino.Geometry
         If Not d.Unitize() OrElse Not bis.Unitize() Then Continue For
         Dim stretch As Double = 1 / (bis * tin) - 1
         rows(kb) = rows(kb).Select(Function(p) p + stretch * ((p - k) * d) * d).ToArray()
-        Dim lo As Integer = breaks.Where(Function(b) b < kb).DefaultIfEmpty(0).Max(), hi As Integer = breaks.Where(Function(b) b > kb).DefaultIfEmpty(s.Length - 1).Min()
-        For i As Integer = lo To hi
-          If i = kb Then Continue For
-          Dim t As Vector3d = TangentAt(rail, s(i)), before As Boolean = i < kb
-          rows(i) = rows(i).Select(Function(p)
-                                     Dim side As Double = (p - k) * bis
-                                     If (before AndAlso side <= 0) OrElse (Not before AndAlso side >= 0) OrElse Math.Abs(t * bis) < 0.000001 Then Return p
-                                     Return p - (side / (t * bis)) * t
-                                   End Function).ToArray()
+        planes(kb) = New Plane(k, bis)
+      Next
+      Dim c As List(Of Integer) = Cuts(breaks, s.Length)
+      For a As Integer = 0 To c.Count - 2
+        Dim lo As Integer = c(a), hi As Integer = c(a + 1), mid As Double = (lo + hi) / 2
+        Dim n0 As Integer = If(planes.ContainsKey(lo), lo + 1, lo), n1 As Integer = If(planes.ContainsKey(hi), hi - 1, hi)
+        If n1 <= n0 OrElse Not (planes.ContainsKey(lo) OrElse planes.ContainsKey(hi)) Then Continue For
+        For j As Integer = 0 To orig(lo).Length - 1
+          Dim col As Integer = j, x0 As Double = lo, x1 As Double = hi
+          Dim side = Function(pl As Plane, x As Double) (ColumnAt(orig, col, n0, n1, x) - pl.Origin) * pl.ZAxis
+          If planes.ContainsKey(lo) Then x0 = Crossing(Function(x) side(planes(lo), x), lo - (hi - lo), mid, lo)
+          If planes.ContainsKey(hi) Then x1 = Crossing(Function(x) side(planes(hi), x), mid, hi + (hi - lo), hi)
+          For i As Integer = lo To hi
+            If Not planes.ContainsKey(i) Then rows(i)(j) = ColumnAt(orig, j, n0, n1, x0 + (i - lo) * (x1 - x0) / (hi - lo))
+          Next
         Next
       Next
     End Sub
+
+    ''' <summary>Column j of rows n0..n1 at the fractional row index x: the cubic through the four nearest rows, straight on past the ends.</summary>
+    Private Function ColumnAt(rows As Point3d()(), j As Integer, n0 As Integer, n1 As Integer, x As Double) As Point3d
+      If x < n0 Then Return rows(n0)(j) + (x - n0) * (rows(n0 + 1)(j) - rows(n0)(j))
+      If x > n1 Then Return rows(n1)(j) + (x - n1) * (rows(n1)(j) - rows(n1 - 1)(j))
+      Dim a As Integer = Math.Max(n0, Math.Min(n1 - 3, CInt(Math.Floor(x)) - 1)), b As Integer = Math.Min(n1, a + 3)
+      Dim p As Point3d = Point3d.Origin
+      For i As Integer = a To b
+        Dim w As Double = 1
+        For m As Integer = a To b
+          If m <> i Then w *= (x - m) / (i - m)
+        Next
+        p += w * (rows(i)(j) - Point3d.Origin)
+      Next
+      Return p
+    End Function
+
+    ''' <summary>Where f, rising with x, crosses zero between a and b (by bisection); dflt when it does not.</summary>
+    Private Function Crossing(f As Func(Of Double, Double), a As Double, b As Double, dflt As Double) As Double
+      If f(a) > 0 OrElse f(b) < 0 Then Return dflt
+      For k As Integer = 1 To 60
+        Dim m As Double = (a + b) / 2
+        If f(m) < 0 Then a = m Else b = m
+      Next
+      Return (a + b) / 2
+    End Function
 
     ''' <summary>Rotation-minimizing frames (X axis, Y axis) at the points with the given unit tangents.</summary>
     Function Frames(pts As Point3d(), tangents As Vector3d()) As Plane()
