@@ -1,6 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): boundary representations. A Brep holds faces (a surface
 ' each, with trim loops kept as polygons of Point2d in the face's UV space), edges (a 3D curve each, with the trims
-' that use it), vertices, loops and trims. Edges are matched by sampling within the given tolerance (default 0.01).
+' that use it), vertices, loops and trims. Edges are matched by sampling within the given tolerance (default 0.01): a
+' naked edge is first split where a naked edge running along part of it ends, and an edge may gather more than two trims.
 Imports System.Collections
 Imports System.Collections.Generic
 
@@ -278,8 +279,9 @@ Namespace Rhino.Geometry
       Return AddFace(surface, New List(Of List(Of TrimSpec)) From {lp}, reversed)
     End Function
 
-    ''' <summary>Merges naked edges that run along each other within tolerance, then rebuilds the vertices.</summary>
+    ''' <summary>Merges naked edges that run along each other within tolerance (three or more into one non-manifold edge), then rebuilds the vertices.</summary>
     Friend Sub MatchEdges(tolerance As Double)
+      SplitAtEdgeEnds(tolerance)
       ' each naked edge's ends and box, to pass over pairs that cannot match
       Dim ends As New Dictionary(Of BrepEdge, Point3d())
       Dim boxes As New Dictionary(Of BrepEdge, BoundingBox)
@@ -293,7 +295,7 @@ Namespace Rhino.Geometry
       Dim i As Integer = 0
       While i < m_edges.Count
         Dim a As BrepEdge = m_edges(i)
-        If a.TrimList.Count = 1 Then
+        If ends.ContainsKey(a) Then
           For j As Integer = m_edges.Count - 1 To i + 1 Step -1
             Dim b As BrepEdge = m_edges(j)
             If b.TrimList.Count <> 1 OrElse Not MayMatch(ends(a), ends(b), boxes(a), boxes(b), tolerance) Then Continue For
@@ -305,7 +307,6 @@ Namespace Rhino.Geometry
               a.TrimList.Add(t)
             Next
             m_edges.Items.RemoveAt(j)
-            Exit For
           Next
         End If
         i += 1
@@ -319,6 +320,86 @@ Namespace Rhino.Geometry
       If closedA OrElse closedB Then Return closedA = closedB
       Return (ea(0).DistanceTo(eb(0)) <= tolerance AndAlso ea(1).DistanceTo(eb(1)) <= tolerance) OrElse
              (ea(0).DistanceTo(eb(1)) <= tolerance AndAlso ea(1).DistanceTo(eb(0)) <= tolerance)
+    End Function
+
+    ''' <summary>Splits each naked edge where a naked edge that runs along part of it ends, so the pieces can match.</summary>
+    Private Sub SplitAtEdgeEnds(tolerance As Double)
+      Const N As Integer = 256
+      Dim naked As List(Of BrepEdge) = m_edges.Items.FindAll(Function(e) e.TrimList.Count = 1)
+      Dim fine As New Dictionary(Of BrepEdge, List(Of Point3d)), boxes As New Dictionary(Of BrepEdge, BoundingBox)
+      For Each e As BrepEdge In naked
+        fine(e) = BrepCurveSampling.Sample(e, N)
+        Dim bb As New BoundingBox(fine(e))
+        bb.Inflate(tolerance)
+        boxes(e) = bb
+      Next
+      For Each a As BrepEdge In naked
+        Dim pa As List(Of Point3d) = fine(a), at As New List(Of Point3d)
+        For Each b As BrepEdge In naked
+          Dim pb As List(Of Point3d) = fine(b)
+          If b Is a OrElse pb(0).DistanceTo(pb(N)) <= tolerance OrElse Not boxes(a).Contains(pb(0)) OrElse Not boxes(a).Contains(pb(N)) Then Continue For
+          Dim along As Boolean = True
+          For k As Integer = 0 To N Step 16
+            If BrepCurveSampling.DistanceToPolyline(pb(k), pa) > tolerance Then along = False : Exit For
+          Next
+          If Not along Then Continue For
+          For Each p As Point3d In {pb(0), pb(N)}
+            If p.DistanceTo(pa(0)) > tolerance AndAlso p.DistanceTo(pa(N)) > tolerance AndAlso Not at.Exists(Function(q) q.DistanceTo(p) <= tolerance) Then at.Add(p)
+          Next
+        Next
+        If at.Count > 0 Then SplitEdge(a, at)
+      Next
+    End Sub
+
+    ''' <summary>Replaces a naked edge and its trim by pieces that end at the given points, each edge the surface traced along its trim.</summary>
+    Private Sub SplitEdge(e As BrepEdge, at As List(Of Point3d))
+      Dim t As BrepTrim = e.TrimList(0)
+      Dim srf As Surface = t.Face.UnderlyingSurface()
+      ' where along the trim's polyline each point falls: segment index plus fraction
+      Dim places As New List(Of Double)
+      For Each p As Point3d In at
+        Dim best As Double = 0, bestD As Double = Double.MaxValue
+        For k As Integer = 0 To t.m_uv.Count - 2
+          Dim lo As Double = 0, hi As Double = 1
+          For it As Integer = 1 To 60
+            Dim m1 As Double = lo + (hi - lo) / 3, m2 As Double = hi - (hi - lo) / 3
+            If TrimPoint(srf, t.m_uv, k + m1).DistanceTo(p) < TrimPoint(srf, t.m_uv, k + m2).DistanceTo(p) Then hi = m2 Else lo = m1
+          Next
+          Dim d As Double = TrimPoint(srf, t.m_uv, k + lo).DistanceTo(p)
+          If d < bestD Then bestD = d : best = k + lo
+        Next
+        places.Add(best)
+      Next
+      places.Sort()
+      places.Add(t.m_uv.Count - 1)
+      Dim lp As BrepLoop = t.m_loop
+      Dim index As Integer = lp.m_trims.IndexOf(t)
+      lp.m_trims.RemoveAt(index) : m_trims.Items.Remove(t) : m_edges.Items.Remove(e)
+      Dim from As Double = 0
+      For Each place As Double In places
+        Dim uv As New List(Of Point2d) From {TrimUV(t.m_uv, from)}
+        For k As Integer = CInt(Math.Floor(from)) + 1 To CInt(Math.Ceiling(place)) - 1
+          uv.Add(t.m_uv(k))
+        Next
+        uv.Add(TrimUV(t.m_uv, place))
+        from = place
+        Dim piece As New BrepTrim(lp, uv)
+        lp.m_trims.Insert(index, piece) : index += 1
+        m_trims.Items.Add(piece)
+        Dim pe As New BrepEdge(Me, New BrepTraceCurve(srf.DuplicateSurface(), uv))
+        pe.TrimList.Add(piece) : piece.m_edge = pe
+        m_edges.Items.Add(pe)
+      Next
+    End Sub
+
+    Private Shared Function TrimUV(uv As List(Of Point2d), place As Double) As Point2d
+      Dim k As Integer = CInt(Math.Min(Math.Floor(place), uv.Count - 2)), f As Double = place - k
+      Return New Point2d(uv(k).X + f * (uv(k + 1).X - uv(k).X), uv(k).Y + f * (uv(k + 1).Y - uv(k).Y))
+    End Function
+
+    Private Shared Function TrimPoint(srf As Surface, uv As List(Of Point2d), place As Double) As Point3d
+      Dim p As Point2d = TrimUV(uv, place)
+      Return srf.PointAt(p.X, p.Y)
     End Function
 
     ''' <summary>Vertices at the edges' end points, merged within tolerance.</summary>

@@ -222,8 +222,8 @@ Namespace Rhino.Geometry
 
   Partial Public Class BrepFaceList
     ''' <summary>
-    ''' Splits untrimmed faces where the surface's normal turns by more than the angle between neighbouring samples of a
-    ''' 64-step iso grid (a crease); trimmed faces are kept whole. True when the faces are crease-free afterwards.
+    ''' Splits untrimmed faces at the creases of their iso curves (BrepGeometry.Creases); trimmed faces are kept whole,
+    ''' their edges split where the pieces' edges end so they join again. True when the faces are crease-free afterwards.
     ''' </summary>
     Public Function SplitKinkyFaces(kinkTolerance As Double) As Boolean
       Return SplitKinkyFaces(kinkTolerance, True)
@@ -443,57 +443,72 @@ Namespace Rhino.Geometry
       Return loops
     End Function
 
-    ''' <summary>The plane of a face on an affine surface, its normal turned with the face's orientation.</summary>
+    ''' <summary>The plane of a planar face (its tessellation flat to a tiny fraction of its size), its normal turned with the face's orientation.</summary>
     Friend Function TryGetOrientedPlane(f As BrepFace, ByRef plane As Plane) As Boolean
-      Dim srf As Surface = f.UnderlyingSurface()
-      If Not BrepTessellation.IsAffine(srf) Then Return False
-      Dim u As Interval = srf.Domain(0), v As Interval = srf.Domain(1)
-      Dim o As Point3d = srf.PointAt(u.T0, v.T0)
-      Dim x As Vector3d = srf.PointAt(u.T1, v.T0) - o, y As Vector3d = srf.PointAt(u.T0, v.T1) - o
-      If f.OrientationIsReversed Then y = -y
-      plane = New Plane(o, x, y)
+      Dim t As FaceTessellation = BrepTessellation.FaceTriangles(f, 4)
+      Dim n As New Vector3d(0, 0, 0)
+      For Each tri As Integer() In t.Triangles
+        n += Vector3d.CrossProduct(t.Points(tri(1)) - t.Points(tri(0)), t.Points(tri(2)) - t.Points(tri(0)))
+      Next
+      If Not n.Unitize() Then Return False
+      plane = New Plane(t.Points(0), n)
+      Dim size As Double = New BoundingBox(t.Points).Diagonal.Length
+      For Each p As Point3d In t.Points
+        If Math.Abs(plane.DistanceTo(p)) > 0.000000001 * (size + 1) Then Return False
+      Next
       Return plane.IsValid
     End Function
 
-    ''' <summary>Parameters of the domain's ends and of the creases of the surface along direction dir.</summary>
+    ''' <summary>
+    ''' Parameters of the domain's ends and of the creases of the surface along direction dir: on five iso curves, a
+    ''' span of a 64-step grid whose tangents turn by more than angle is halved until the turn stays in one tiny span
+    ''' (a crease) or falls under angle (a smooth bend). Chords too short to have a direction (poles, collapsed edges)
+    ''' are passed over.
+    ''' </summary>
     Friend Function Creases(f As BrepFace, dir As Integer, angle As Double) As List(Of Double)
       Const N As Integer = 64
       Dim srf As Surface = f.UnderlyingSurface()
-      Dim d As Interval = srf.Domain(dir), other As Interval = srf.Domain(1 - dir)
+      Dim d As Interval = srf.Domain(dir)
       Dim cuts As New List(Of Double) From {d.T0}
       If Not BrepTessellation.IsAffine(srf) Then
-        For i As Integer = 1 To N - 1
-          Dim t As Double = d.ParameterAt(i / N), h As Double = d.Length / N / 2
-          Dim worst As Double = 0
-          For j As Integer = 0 To 4
-            Dim o As Double = other.ParameterAt(j / 4.0)
-            Dim before As Vector3d = Chord(srf, dir, t - h, t, o), after As Vector3d = Chord(srf, dir, t, t + h, o)
-            If before.Unitize() AndAlso after.Unitize() Then worst = Math.Max(worst, Math.Acos(Math.Max(-1, Math.Min(1, before * after))))
-          Next
-          Dim smooth As Double = 0
-          For Each t2 As Double In {t - h, t + h}
-            Dim b2 As Vector3d = Chord(srf, dir, t2 - h, t2, other.Mid), a2 As Vector3d = Chord(srf, dir, t2, t2 + h, other.Mid)
-            If b2.Unitize() AndAlso a2.Unitize() Then smooth = Math.Max(smooth, Math.Acos(Math.Max(-1, Math.Min(1, b2 * a2))))
-          Next
-          If worst <= angle OrElse worst <= 3 * smooth Then Continue For
-          Dim kink As Double = Sharpest(srf, dir, t - h, t + h, other.Mid)
-          If kink - cuts(cuts.Count - 1) > 0.001 * h Then cuts.Add(kink)
+        For i As Integer = 0 To N - 1
+          Dim a As Double = d.ParameterAt(i / N), b As Double = d.ParameterAt((i + 1) / N)
+          If i > 0 AndAlso Turn(srf, dir, a, a) > angle Then AddCut(cuts, a, d)
+          Kinks(srf, dir, a, b, angle, cuts)
         Next
       End If
+      If cuts.Count > 1 AndAlso d.T1 - cuts(cuts.Count - 1) < 0.00001 * d.Length Then cuts.RemoveAt(cuts.Count - 1)
       cuts.Add(d.T1)
       Return cuts
     End Function
 
-    ''' <summary>Where in (t0, t1) the iso curve at o turns most sharply, to 1/64 of the span.</summary>
-    Private Function Sharpest(srf As Surface, dir As Integer, t0 As Double, t1 As Double, o As Double) As Double
-      Dim d As Double = (t1 - t0) / 64, best As Double = (t0 + t1) / 2, most As Double = -1
-      For k As Integer = 1 To 63
-        Dim t As Double = t0 + k * d
-        Dim a As Vector3d = Chord(srf, dir, t - d, t, o), b As Vector3d = Chord(srf, dir, t, t + d, o)
-        If Not a.Unitize() OrElse Not b.Unitize() Then Continue For
-        If 1 - a * b > most Then most = 1 - a * b : best = t
+    Private Sub Kinks(srf As Surface, dir As Integer, a As Double, b As Double, angle As Double, cuts As List(Of Double))
+      If Turn(srf, dir, a, b) <= angle Then Return
+      Dim m As Double = (a + b) / 2
+      If b - a < 0.000001 * srf.Domain(dir).Length Then AddCut(cuts, m, srf.Domain(dir)) : Return
+      Kinks(srf, dir, a, m, angle, cuts)
+      If Turn(srf, dir, m, m) > angle Then AddCut(cuts, m, srf.Domain(dir))
+      Kinks(srf, dir, m, b, angle, cuts)
+    End Sub
+
+    ''' <summary>Adds a cut unless it falls within a tiny span of the last one.</summary>
+    Private Sub AddCut(cuts As List(Of Double), t As Double, d As Interval)
+      If t - cuts(cuts.Count - 1) > 0.00001 * d.Length Then cuts.Add(t)
+    End Sub
+
+    ''' <summary>The largest angle, over five iso curves, between the tangent leaving t0 and the one arriving at t1.</summary>
+    Private Function Turn(srf As Surface, dir As Integer, t0 As Double, t1 As Double) As Double
+      Dim e As Double = 0.00000001 * srf.Domain(dir).Length, other As Interval = srf.Domain(1 - dir)
+      Dim mid As Point3d = srf.PointAt(srf.Domain(0).Mid, srf.Domain(1).Mid)
+      Dim tiny As Double = 0.000000000001 * (mid.DistanceTo(srf.PointAt(srf.Domain(0).T0, srf.Domain(1).T0)) + mid.DistanceTo(srf.PointAt(srf.Domain(0).T1, srf.Domain(1).T1)))
+      Dim worst As Double = 0
+      For j As Integer = 0 To 4
+        Dim o As Double = other.ParameterAt(j / 4.0)
+        Dim before As Vector3d = Chord(srf, dir, t1 - e, t1, o), after As Vector3d = Chord(srf, dir, t0, t0 + e, o)
+        If before.Length <= tiny OrElse after.Length <= tiny OrElse Not before.Unitize() OrElse Not after.Unitize() Then Continue For
+        worst = Math.Max(worst, Math.Acos(Math.Max(-1, Math.Min(1, before * after))))
       Next
-      Return best
+      Return worst
     End Function
 
     Private Function Chord(srf As Surface, dir As Integer, t0 As Double, t1 As Double, o As Double) As Vector3d

@@ -83,13 +83,21 @@ Namespace Rhino.Geometry
       End Set
     End Property
 
-    ''' <summary>A polyline when the points are in 3D or the surface is affine.</summary>
+    ''' <summary>A polyline when the points are in 3D, the surface is affine, or each segment traces a straight line on it.</summary>
     Public Overrides Function TryGetPolyline(ByRef polyline As Polyline) As Boolean
-      If m_srf IsNot Nothing AndAlso Not BrepTessellation.IsAffine(m_srf) Then Return False
-      polyline = New Polyline()
+      Dim pl As New Polyline()
       For Each p As Point3d In m_pts
-        polyline.Add(If(m_srf Is Nothing, p, m_srf.PointAt(p.X, p.Y)))
+        pl.Add(If(m_srf Is Nothing, p, m_srf.PointAt(p.X, p.Y)))
       Next
+      If m_srf IsNot Nothing AndAlso Not BrepTessellation.IsAffine(m_srf) Then
+        For i As Integer = 0 To pl.Count - 2
+          For k As Integer = 1 To 7
+            Dim q As Point3d = PointAt(m_domain.ParameterAt((i + k / 8.0) / (pl.Count - 1)))
+            If q.DistanceTo(BrepCurveSampling.ClosestOnSegment(q, pl(i), pl(i + 1))) > 0.000000001 * (pl(i).DistanceTo(pl(i + 1)) + 1) Then Return False
+          Next
+        Next
+      End If
+      polyline = pl
       Return True
     End Function
 
