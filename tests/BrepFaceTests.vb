@@ -38,6 +38,8 @@ Public Class BrepFaceTests
     Dim cone = host.Place(Of SC.Component_ExtrudeToPoint)()
     host.Feed(cone, 0, New ArcCurve(New Circle(Plane.WorldXY, 1)))
     host.Feed(cone, 1, New Point3d(0, 0, 2))
+    Dim loft = host.Place(Of SC.Component_LoftSurface)()
+    host.Feed(loft, 0, Line(0, 0, 2, 0, 0, 2), New ArcCurve(New Circle(Plane.WorldXY, 1)))
     Dim ball = host.Place(Of SC.Component_RevSurface)()
     host.Feed(ball, 0, New ArcCurve(New Circle(New Plane(Point3d.Origin, -Vector3d.ZAxis, Vector3d.XAxis), 1), New Interval(0, Math.PI)))
     host.Feed(ball, 1, New Line(New Point3d(0, 0, -1), New Point3d(0, 0, 1)))
@@ -46,7 +48,7 @@ Public Class BrepFaceTests
     host.Feed(pyramid, 1, New Point3d(1, 1, 3))
     Dim m = Measure(host, pyramid, 0)
     host.Solve()
-    For Each c In {edge, cone, ball}
+    For Each c In {edge, cone, loft, ball}
       Assert.Equal(1, Host.Output(Of Brep)(c, 0).Single().Faces.Count)
     Next
     Assert.True(Host.Output(Of Brep)(pyramid, 0).Single().IsSolid)
