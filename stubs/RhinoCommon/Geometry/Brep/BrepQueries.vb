@@ -55,8 +55,7 @@ Namespace Rhino.Geometry
       bestUV = BrepGeometry.Refine(bestFace, testPoint, bestUV)
       pointOnBrep = bestFace.PointAt(bestUV.X, bestUV.Y)
       If maximumDistance > 0 AndAlso pointOnBrep.DistanceTo(testPoint) > maximumDistance Then Return False
-      normal = BrepGeometry.Normal(bestFace, bestUV.X, bestUV.Y)
-      If bestFace.OrientationIsReversed Then normal = -normal
+      normal = bestFace.NormalAt(bestUV.X, bestUV.Y)
       s = bestUV.X : t = bestUV.Y
       ci = New ComponentIndex(ComponentIndexType.BrepFace, bestFace.FaceIndex)
       ' on a vertex or an edge when it lies there (to a tiny fraction of the Brep's size)
@@ -339,51 +338,14 @@ Namespace Rhino.Geometry
       Return (e2 * qv) / det > 0
     End Function
 
-    Private Function Step_(d As Interval) As Double
-      Return Math.Max(Math.Abs(d.Length), 1.0E-300) * 0.000001
-    End Function
-
-    ''' <summary>The surface's partial derivatives at (u, v) by central differences.</summary>
-    Friend Sub Derivatives(srf As Surface, u As Double, v As Double, ByRef su As Vector3d, ByRef sv As Vector3d)
-      Dim hu As Double = Step_(srf.Domain(0)), hv As Double = Step_(srf.Domain(1))
-      su = (srf.PointAt(u + hu, v) - srf.PointAt(u - hu, v)) / (2 * hu)
-      sv = (srf.PointAt(u, v + hv) - srf.PointAt(u, v - hv)) / (2 * hv)
-    End Sub
-
-    ''' <summary>The unit normal Su × Sv of the face's surface (its orientation not applied).</summary>
-    Friend Function Normal(f As BrepFace, u As Double, v As Double) As Vector3d
-      Dim su, sv As Vector3d
-      Derivatives(f.UnderlyingSurface(), u, v, su, sv)
-      Dim n As Vector3d = Vector3d.CrossProduct(su, sv)
-      n.Unitize()
-      Return n
-    End Function
-
-    ''' <summary>Newton steps towards the foot of p on the surface, kept while they stay in the trimmed region and get closer.</summary>
+    ''' <summary>The foot of p on the face's surface by Newton steps from uv, kept when it lies in the trimmed region and no farther.</summary>
     Friend Function Refine(f As BrepFace, p As Point3d, uv As Point2d) As Point2d
       If BrepTessellation.IsAffine(f.UnderlyingSurface()) Then Return uv
-      For i As Integer = 1 To 6
-        Dim su, sv As Vector3d
-        Derivatives(f.UnderlyingSurface(), uv.X, uv.Y, su, sv)
-        Dim r As Vector3d = p - f.PointAt(uv.X, uv.Y)
-        Dim a As Double = su * su, b As Double = su * sv, c As Double = sv * sv
-        Dim det As Double = a * c - b * b
-        If Math.Abs(det) < 1.0E-300 Then Exit For
-        Dim du As Double = (c * (r * su) - b * (r * sv)) / det, dv As Double = (a * (r * sv) - b * (r * su)) / det
-        Dim nuv As New Point2d(uv.X + du, uv.Y + dv)
-        If Not InRegion(f, nuv) OrElse f.PointAt(nuv.X, nuv.Y).DistanceTo(p) > r.Length Then Exit For
-        uv = nuv
-      Next
-      Return uv
-    End Function
-
-    ''' <summary>Inside the outer loop and outside the holes.</summary>
-    Friend Function InRegion(f As BrepFace, uv As Point2d) As Boolean
-      For Each lp As BrepLoop In f.Loops
-        Dim inside As Boolean = BrepTessellation.Inside(lp.Polygon(), uv)
-        If inside <> (lp.LoopType = BrepLoopType.Outer) Then Return False
-      Next
-      Return True
+      Dim u As Double = uv.X, v As Double = uv.Y
+      f.UnderlyingSurface().Descend(p, u, v)
+      Dim nuv As New Point2d(u, v)
+      If f.IsPointOnFace(u, v) = PointFaceRelation.Exterior OrElse f.PointAt(u, v).DistanceTo(p) > f.PointAt(uv.X, uv.Y).DistanceTo(p) Then Return uv
+      Return nuv
     End Function
 
     ''' <summary>The stretches of the iso line (u = c for dir 0, v = c for dir 1) inside the face's trims.</summary>

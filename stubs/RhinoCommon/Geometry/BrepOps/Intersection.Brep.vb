@@ -1,6 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): Brep intersections (Brep | Plane, Brep | Curve, Brep | Brep, Surface | Surface) on the faces' tessellation.
 ' Plane sections and curve hits are refined onto the true surfaces by Newton steps; Brep | Brep curves stay on the tessellation.
-' A plane or Brep lying along a face gives that face's outline (where the faces around it meet it); a curve running in a face gives an overlap curve.
+' A plane or Brep lying along a face gives that face's outline (where the faces around it meet it); a curve running in a face gives an overlap curve
+' (on a curved face, where the curve's samples lie within tolerance of the true surface).
 Namespace Rhino.Geometry.Intersect
   Partial Public Class Intersection
 
@@ -66,16 +67,29 @@ Namespace Rhino.Geometry.Intersect
       Dim tris As List(Of BrepOpsCore.TessTri) = BrepOpsCore.Tessellate(brep, BrepOpsCore.Divisions)
       Dim hits As New List(Of KeyValuePair(Of Double, Point3d))
       Dim overlaps As New List(Of Interval)
+      ' Curved faces' triangles only stand near the surface: there the curve overlaps where its samples lie on the true
+      ' surface, the stretch's ends found by bisection.
+      Dim curved As List(Of BrepFace) = brep.Faces.Where(Function(f) Not BrepTessellation.IsAffine(f.UnderlyingSurface())).ToList()
+      Dim onCurved As Func(Of Double, Boolean) = Function(t) OnFaces(curved, curve.PointAt(t), tol)
+      Dim lies As Boolean() = ts.Select(onCurved).ToArray()
+      For i As Integer = 0 To count - 1
+        If Not (lies(i) OrElse lies(i + 1)) Then Continue For
+        Dim a As Double = ts(i), b As Double = ts(i + 1)
+        If Not lies(i) Then a = Curve.Bisect(onCurved, b, a)
+        If Not lies(i + 1) Then b = Curve.Bisect(onCurved, a, b)
+        overlaps.Add(New Interval(a, b))
+      Next
       For i As Integer = 0 To count - 1
         Dim sb As New BoundingBox({cp(i), cp(i + 1)})
         sb.Inflate(tol)
         For Each tri As BrepOpsCore.TessTri In tris
           Dim t As Point3d() = tri.P
+          Dim exact As Boolean = Not curved.Contains(tri.Face)
           If Math.Max(t(0).X, Math.Max(t(1).X, t(2).X)) < sb.Min.X OrElse Math.Min(t(0).X, Math.Min(t(1).X, t(2).X)) > sb.Max.X Then Continue For
           If Math.Max(t(0).Y, Math.Max(t(1).Y, t(2).Y)) < sb.Min.Y OrElse Math.Min(t(0).Y, Math.Min(t(1).Y, t(2).Y)) > sb.Max.Y Then Continue For
           If Math.Max(t(0).Z, Math.Max(t(1).Z, t(2).Z)) < sb.Min.Z OrElse Math.Min(t(0).Z, Math.Min(t(1).Z, t(2).Z)) > sb.Max.Z Then Continue For
           Dim s0, s1 As Double
-          If TriangleOps.SegmentOverlap(cp(i), cp(i + 1), t, 0.1 * tol, s0, s1) Then
+          If exact AndAlso TriangleOps.SegmentOverlap(cp(i), cp(i + 1), t, 0.1 * tol, s0, s1) Then
             overlaps.Add(New Interval(ts(i) + s0 * (ts(i + 1) - ts(i)), ts(i) + s1 * (ts(i + 1) - ts(i))))
             Continue For
           End If
@@ -113,6 +127,15 @@ Namespace Rhino.Geometry.Intersect
       overlapCurves = ToCurves(chains)
       intersectionPoints = TriangleOps.Distinct(pts, tol, chains)
       Return True
+    End Function
+
+    ''' <summary>Whether p lies within tol of one of the faces, at a foot inside its trims.</summary>
+    Private Shared Function OnFaces(faces As List(Of BrepFace), p As Point3d, tol As Double) As Boolean
+      For Each f As BrepFace In faces
+        Dim u, v As Double
+        If f.ClosestPoint(p, u, v) AndAlso f.PointAt(u, v).DistanceTo(p) <= tol AndAlso f.IsPointOnFace(u, v) <> PointFaceRelation.Exterior Then Return True
+      Next
+      Return False
     End Function
 
     Private Shared Function ToCurves(chains As List(Of List(Of Point3d))) As Curve()

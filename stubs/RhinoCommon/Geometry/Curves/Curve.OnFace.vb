@@ -1,5 +1,5 @@
 ' Stand-in for RhinoCommon (host of Surface Components): curves on Brep faces: Curve.PullToBrepFace and BrepFace.Split by curves.
-' Curves go to the face's UV space by closest points at their samples (at least 128). Split cuts the face's trim region with Clipper2 along each curve widened to a sliver of 1e-7 of the UV box's size, so piece edges sit within that of the curve. The tolerances are accepted and ignored.
+' Curves go to the face's UV space by closest points at their samples (at least 128), cut where they cross the seam of a closed surface. Split cuts the face's trim region with Clipper2 along each curve widened to a sliver of 1e-7 of the UV box's size, so piece edges sit within that of the curve. The tolerances are accepted and ignored.
 Imports Clipper2Lib
 
 Namespace Rhino.Geometry
@@ -28,6 +28,15 @@ Namespace Rhino.Geometry
       Return PullParameters().Select(Function(t) UVAt(face, t)).ToList()
     End Function
 
+    ''' <summary>The last parameter found, going from inside (where test holds) towards outside (where it fails), at which test holds: 51 halvings.</summary>
+    Friend Shared Function Bisect(test As Func(Of Double, Boolean), inside As Double, outside As Double) As Double
+      For k As Integer = 0 To 50
+        Dim m As Double = 0.5 * (inside + outside)
+        If test(m) Then inside = m Else outside = m
+      Next
+      Return inside
+    End Function
+
     ''' <summary>The curve pulled onto the face: the parts whose closest points fall inside the face's trims (ends found by bisection), traced on its surface.</summary>
     Public Function PullToBrepFace(face As BrepFace, tolerance As Double) As Curve()
       ' On the face: the closest point lies inside the trims, or on them with the curve there too.
@@ -36,14 +45,6 @@ Namespace Rhino.Geometry
           Dim q As Point2d = UVAt(face, t)
           Dim rel As PointFaceRelation = face.IsPointOnFace(q.X, q.Y)
           Return rel = PointFaceRelation.Interior OrElse (rel = PointFaceRelation.Boundary AndAlso PointAt(t).DistanceTo(face.PointAt(q.X, q.Y)) <= Math.Max(tolerance, 0.01))
-        End Function
-      Dim edge As Func(Of Double, Double, Double) =
-        Function(inside, outside)
-          For k As Integer = 0 To 50
-            Dim m As Double = 0.5 * (inside + outside)
-            If onFace(m) Then inside = m Else outside = m
-          Next
-          Return inside
         End Function
       Dim ts As List(Of Double) = PullParameters()
       Dim ins As List(Of Boolean) = ts.Select(onFace).ToList()
@@ -56,12 +57,14 @@ Namespace Rhino.Geometry
           j += 1
         End While
         Dim run As New List(Of Point2d)
-        If i > 0 Then run.Add(UVAt(face, edge(ts(i), ts(i - 1))))
+        If i > 0 Then run.Add(UVAt(face, Bisect(onFace, ts(i), ts(i - 1))))
         For k As Integer = i To j
           run.Add(UVAt(face, ts(k)))
         Next
-        If j < ts.Count - 1 Then run.Add(UVAt(face, edge(ts(j), ts(j + 1))))
-        If run.Count > 1 Then result.Add(New BrepTraceCurve(face.UnderlyingSurface().DuplicateSurface(), run))
+        If j < ts.Count - 1 Then run.Add(UVAt(face, Bisect(onFace, ts(j), ts(j + 1))))
+        For Each piece As List(Of Point2d) In face.SeamPieces(run)
+          result.Add(New BrepTraceCurve(face.UnderlyingSurface().DuplicateSurface(), piece))
+        Next
         i = j + 1
       End While
       Return result.ToArray()
@@ -82,15 +85,20 @@ Namespace Rhino.Geometry
       Dim cuts As New PathsD()
       For Each c As Curve In curves
         If c Is Nothing Then Continue For
-        Dim path As New PathD(c.PullToUV(Me).Select(toUnit))
-        If c.IsClosed Then
-          path.RemoveAt(path.Count - 1)
-        ElseIf path.Count > 1 Then
-          ' Open ends are carried 1e-4 further, so a curve ending on the trim still cuts through it.
-          path.Insert(0, Extend(path(1), path(0)))
-          path.Add(Extend(path(path.Count - 2), path(path.Count - 1)))
-        End If
-        cuts.AddRange(Clipper.InflatePaths(New PathsD From {path}, 5.0E-08, JoinType.Miter, If(c.IsClosed, EndType.Joined, EndType.Butt), 2.0, 8))
+        ' A curve across the seam of a closed direction cuts as open pieces.
+        Dim parts As List(Of List(Of Point2d)) = SeamPieces(c.PullToUV(Me))
+        Dim closed As Boolean = c.IsClosed AndAlso parts.Count = 1 AndAlso Math.Abs(parts(0)(0).X - parts(0).Last().X) + Math.Abs(parts(0)(0).Y - parts(0).Last().Y) <= 0.000000001 * size
+        For Each piece As List(Of Point2d) In parts
+          Dim path As New PathD(piece.Select(toUnit))
+          If closed Then
+            path.RemoveAt(path.Count - 1)
+          ElseIf path.Count > 1 Then
+            ' Open ends are carried 1e-4 further, so a curve ending on the trim still cuts through it.
+            path.Insert(0, Extend(path(1), path(0)))
+            path.Add(Extend(path(path.Count - 2), path(path.Count - 1)))
+          End If
+          cuts.AddRange(Clipper.InflatePaths(New PathsD From {path}, 5.0E-08, JoinType.Miter, If(closed, EndType.Joined, EndType.Butt), 2.0, 8))
+        Next
       Next
       If cuts.Count = 0 Then Return Nothing
       Dim pieces As PathsD = Clipper.Difference(region, cuts, FillRule.EvenOdd, 8)
@@ -113,6 +121,28 @@ Namespace Rhino.Geometry
         result.AddFace(UnderlyingSurface().DuplicateSurface(), specs, OrientationIsReversed)
       Next
       Return result
+    End Function
+
+    ''' <summary>A UV polyline cut where it jumps across the seam of a closed direction: each piece ends on the seam's one side and the next starts on the other; pieces shorter than 1e-9 of the domain are dropped.</summary>
+    Friend Function SeamPieces(uv As List(Of Point2d)) As List(Of List(Of Point2d))
+      Dim pu As Double = Period(0), pv As Double = Period(1)
+      Dim pieces As New List(Of List(Of Point2d)) From {New List(Of Point2d) From {uv(0)}}
+      For i As Integer = 1 To uv.Count - 1
+        Dim a As Point2d = uv(i - 1), b As Point2d = uv(i)
+        Dim su As Double = If(pu > 0 AndAlso Math.Abs(b.X - a.X) > 0.5 * pu, Math.Sign(a.X - b.X) * pu, 0.0)
+        Dim sv As Double = If(pv > 0 AndAlso Math.Abs(b.Y - a.Y) > 0.5 * pv, Math.Sign(a.Y - b.Y) * pv, 0.0)
+        If su <> 0 OrElse sv <> 0 Then
+          ' Where the segment from a to b's copy on a's side meets the domain's edge.
+          Dim e As New Point2d(b.X + su, b.Y + sv)
+          Dim f As Double = If(su <> 0, (If(su > 0, Domain(0).Max, Domain(0).Min) - a.X) / (e.X - a.X), (If(sv > 0, Domain(1).Max, Domain(1).Min) - a.Y) / (e.Y - a.Y))
+          Dim c As New Point2d(a.X + f * (e.X - a.X), a.Y + f * (e.Y - a.Y))
+          pieces.Last().Add(c)
+          pieces.Add(New List(Of Point2d) From {New Point2d(c.X - su, c.Y - sv)})
+        End If
+        pieces.Last().Add(b)
+      Next
+      Dim tiny As Double = 0.000000001 * (Math.Abs(Domain(0).Length) + Math.Abs(Domain(1).Length))
+      Return pieces.Where(Function(piece) piece.Exists(Function(q) Math.Abs(q.X - piece(0).X) + Math.Abs(q.Y - piece(0).Y) > tiny)).ToList()
     End Function
 
     Private Shared Function Extend(a As PointD, b As PointD) As PointD

@@ -1,4 +1,4 @@
-' Stand-in for RhinoCommon (host of Surface Components): surface evaluation and analysis on the base Surface, written from Domain and PointAt alone (derivatives by central differences, closest point by a grid search then Newton steps, planarity on a sampled grid). Tolerances passed to IsPlanar/TryGetPlane are honoured on the sampled grid only.
+' Stand-in for RhinoCommon (host of Surface Components): surface evaluation and analysis on the base Surface, written from Domain and PointAt alone (derivatives by central differences, one-sided at the domain's ends; closest point by a grid search then Newton steps that cross the seam of a closed direction; planarity on a sampled grid). Tolerances passed to IsPlanar/TryGetPlane are honoured on the sampled grid only.
 Namespace Rhino.Geometry
   Partial Public MustInherit Class Surface
     ''' <summary>Central-difference step for a direction: 1e-4 of the domain length.</summary>
@@ -7,31 +7,47 @@ Namespace Rhino.Geometry
       Return Math.Max(Math.Abs(d.Length) * 0.0001, 1.0E-09)
     End Function
 
-    ''' <summary>Moves a parameter inside the domain far enough for a central stencil of half-width h.</summary>
-    Private Function Inside(direction As Integer, t As Double, h As Double) As Double
+    ''' <summary>Offsets (in steps) and weights of the first and second derivative stencils at t: central, or one-sided (second order) within a step of an end.</summary>
+    Private Sub Stencil(direction As Integer, t As Double, h As Double, ByRef offsets As Double(), ByRef first As Double(), ByRef second As Double())
       Dim d As Interval = Domain(direction)
-      If d.Max - d.Min <= 2 * h Then Return d.Mid
-      Return Math.Min(Math.Max(t, d.Min + h), d.Max - h)
-    End Function
+      If t - h < d.Min Then
+        offsets = {0, 1, 2, 3} : first = {-1.5, 2, -0.5, 0} : second = {2, -5, 4, -1}
+      ElseIf t + h > d.Max Then
+        offsets = {0, -1, -2, -3} : first = {1.5, -2, 0.5, 0} : second = {2, -5, 4, -1}
+      Else
+        offsets = {-1, 0, 1} : first = {-0.5, 0, 0.5} : second = {1, -2, 1}
+      End If
+    End Sub
 
-    ''' <summary>Point, first derivatives (Su, Sv) and, for numberDerivatives 2 and more, second derivatives (Suu, Suv, Svv).</summary>
+    ''' <summary>Point, first derivatives (Su, Sv) and, for numberDerivatives 2 and more, second derivatives (Suu, Suv, Svv); beyond the domain, the derivatives are those at its nearest point.</summary>
     Public Function Evaluate(u As Double, v As Double, numberDerivatives As Integer, ByRef point As Point3d, ByRef derivatives As Vector3d()) As Boolean
       If Not (RhinoMath.IsValidDouble(u) AndAlso RhinoMath.IsValidDouble(v)) Then Return False
       point = PointAt(u, v)
       If Not point.IsValid Then Return False
       Dim hu As Double = StepOf(0), hv As Double = StepOf(1)
-      Dim cu As Double = Inside(0, u, hu), cv As Double = Inside(1, v, hv)
-      Dim pc As Point3d = PointAt(cu, cv)
-      Dim pu0 As Point3d = PointAt(cu - hu, cv), pu1 As Point3d = PointAt(cu + hu, cv)
-      Dim pv0 As Point3d = PointAt(cu, cv - hv), pv1 As Point3d = PointAt(cu, cv + hv)
-      Dim su As Vector3d = (pu1 - pu0) / (2 * hu), sv As Vector3d = (pv1 - pv0) / (2 * hv)
+      Dim cu As Double = RhinoMath.Clamp(u, Domain(0).Min, Domain(0).Max), cv As Double = RhinoMath.Clamp(v, Domain(1).Min, Domain(1).Max)
+      Dim pc As Point3d = If(cu = u AndAlso cv = v, point, PointAt(cu, cv))
+      Dim ou As Double() = Nothing, fu As Double() = Nothing, gu As Double() = Nothing, ov As Double() = Nothing, fv As Double() = Nothing, gv As Double() = Nothing
+      Stencil(0, cu, hu, ou, fu, gu) : Stencil(1, cv, hv, ov, fv, gv)
+      Dim at As Func(Of Double, Double, Vector3d) = Function(a, b) If(a = 0 AndAlso b = 0, Vector3d.Zero, PointAt(cu + a * hu, cv + b * hv) - pc)
+      Dim su, sv, suu, svv, suv As Vector3d
+      For i As Integer = 0 To ou.Length - 1
+        Dim q As Vector3d = at(ou(i), 0)
+        su += fu(i) / hu * q : suu += gu(i) / (hu * hu) * q
+      Next
+      For j As Integer = 0 To ov.Length - 1
+        Dim q As Vector3d = at(0, ov(j))
+        sv += fv(j) / hv * q : svv += gv(j) / (hv * hv) * q
+      Next
       If numberDerivatives < 2 Then
         derivatives = If(numberDerivatives < 1, New Vector3d() {}, New Vector3d() {su, sv})
         Return su.IsValid AndAlso sv.IsValid
       End If
-      Dim suu As Vector3d = ((pu1 - pc) + (pu0 - pc)) / (hu * hu)
-      Dim svv As Vector3d = ((pv1 - pc) + (pv0 - pc)) / (hv * hv)
-      Dim suv As Vector3d = ((PointAt(cu + hu, cv + hv) - PointAt(cu + hu, cv - hv)) - (PointAt(cu - hu, cv + hv) - PointAt(cu - hu, cv - hv))) / (4 * hu * hv)
+      For i As Integer = 0 To ou.Length - 1
+        For j As Integer = 0 To ov.Length - 1
+          If fu(i) <> 0 AndAlso fv(j) <> 0 Then suv += fu(i) * fv(j) / (hu * hv) * at(ou(i), ov(j))
+        Next
+      Next
       derivatives = New Vector3d() {su, sv, suu, suv, svv}
       Return su.IsValid AndAlso sv.IsValid
     End Function
@@ -120,7 +136,7 @@ Namespace Rhino.Geometry
       Return dir
     End Function
 
-    ''' <summary>Grid search (24 x 24) then Newton steps on |S(u,v) - P|^2, kept inside the domain.</summary>
+    ''' <summary>Grid search (24 x 24) then Newton steps (Descend).</summary>
     Public Function ClosestPoint(testPoint As Point3d, ByRef u As Double, ByRef v As Double) As Boolean
       If Not testPoint.IsValid Then Return False
       Dim du As Interval = Domain(0), dv As Interval = Domain(1)
@@ -134,6 +150,29 @@ Namespace Rhino.Geometry
         Next
       Next
       If best = Double.MaxValue Then Return False
+      Descend(testPoint, u, v)
+      Return True
+    End Function
+
+    ''' <summary>The domain's length in a direction where the surface closes on itself (its two edges meet at five points), else 0.</summary>
+    Friend Function Period(direction As Integer) As Double
+      Dim d As Interval = Domain(direction), o As Interval = Domain(1 - direction)
+      Dim at As Func(Of Double, Double, Point3d) = Function(t, s) If(direction = 0, PointAt(t, s), PointAt(s, t))
+      Dim gap As Double = 0, size As Double = 0
+      For k As Integer = 0 To 4
+        Dim s As Double = o.ParameterAt(k / 4)
+        gap = Math.Max(gap, at(d.Min, s).DistanceTo(at(d.Max, s)))
+        size = Math.Max(size, at(d.Min, s).DistanceTo(at(d.Mid, s)))
+      Next
+      Return If(size > 0 AndAlso gap <= 0.00000001 * size, d.Max - d.Min, 0.0)
+    End Function
+
+    ''' <summary>Newton steps on |S(u,v) - P|^2 from (u, v), halved until the distance does not grow; a step across the seam of a closed direction comes in from the other side, otherwise steps stop at the domain's edge.</summary>
+    Friend Sub Descend(testPoint As Point3d, ByRef u As Double, ByRef v As Double)
+      Dim du As Interval = Domain(0), dv As Interval = Domain(1)
+      Dim pu As Double = Period(0), pv As Double = Period(1)
+      Dim into As Func(Of Double, Interval, Double, Double) =
+        Function(t, d, p) If(p > 0, d.Min + ((t - d.Min) Mod p + p) Mod p, RhinoMath.Clamp(t, d.Min, d.Max))
       For iteration As Integer = 0 To 40
         Dim p As Point3d, d As Vector3d() = Nothing
         If Not Evaluate(u, v, 2, p, d) Then Exit For
@@ -150,9 +189,10 @@ Namespace Rhino.Geometry
         ' Halve the step until the distance does not grow.
         Dim now As Double = r.Length, moved As Boolean = False
         For halving As Integer = 0 To 20
-          Dim nu As Double = RhinoMath.Clamp(u + stepU, du.Min, du.Max), nv As Double = RhinoMath.Clamp(v + stepV, dv.Min, dv.Max)
+          Dim nu As Double = into(u + stepU, du, pu), nv As Double = into(v + stepV, dv, pv)
           If PointAt(nu, nv).DistanceTo(testPoint) <= now Then
-            moved = Math.Abs(nu - u) > 1.0E-14 * (1 + Math.Abs(du.Length)) OrElse Math.Abs(nv - v) > 1.0E-14 * (1 + Math.Abs(dv.Length))
+            moved = Math.Abs(stepU) > 1.0E-14 * (1 + Math.Abs(du.Length)) OrElse Math.Abs(stepV) > 1.0E-14 * (1 + Math.Abs(dv.Length))
+            moved = moved AndAlso (nu <> u OrElse nv <> v)
             u = nu : v = nv
             Exit For
           End If
@@ -160,8 +200,7 @@ Namespace Rhino.Geometry
         Next
         If Not moved Then Exit For
       Next
-      Return True
-    End Function
+    End Sub
 
     ''' <summary>Sample points on a (count+1)^2 grid over the domain.</summary>
     Friend Function SampleGrid(count As Integer) As List(Of Point3d)
