@@ -98,15 +98,23 @@ Public Class CurvedSurfaceTests
     Next
   End Sub
 
-  ''' <summary>Surface | Curve of a sphere of radius 5 and the circle z = 3 of radius 4 lying on it: one overlap of length 8 pi.</summary>
+  ''' <summary>Surface | Curve of a sphere of radius 5 and the circle z = 3 of radius 4 lying on it: one overlap of length 8 pi; and the line z = 4.99 over its top, close to the tessellation's cap: two hits, no overlap.</summary>
   <Fact>
-  Public Sub CurveLyingOnSphereOverlaps()
+  Public Sub CurvesOnAndAcrossSphere()
     Dim host As New Host()
     Dim c = host.Place(Of SC.Component_SurfaceCurveIntersect)()
     host.Feed(c, 0, Ball(5))
     host.Feed(c, 1, New Circle(New Plane(New Point3d(0, 0, 3), Vector3d.ZAxis), 4))
+    Dim cap = host.Place(Of SC.Component_SurfaceCurveIntersect)()
+    host.Feed(cap, 0, Ball(5))
+    host.Feed(cap, 1, New LineCurve(New Point3d(-6, 0, 4.99), New Point3d(6, 0, 4.99)))
     host.Solve()
     Dim overlap As Curve = Host.Output(Of Curve)(c, 0).Single()
     Assert.Equal(8 * Math.PI, overlap.GetLength(), 0.001 * 8 * Math.PI)
+    Assert.Empty(Host.Output(cap, 0))
+    Dim x As Double = Math.Sqrt(25 - 4.99 * 4.99), hits = Host.Output(Of Point3d)(cap, 1)
+    Assert.Equal(2, hits.Count)
+    Near(New Point3d(-x, 0, 4.99), hits(0))
+    Near(New Point3d(x, 0, 4.99), hits(1))
   End Sub
 End Class

@@ -1,5 +1,6 @@
 ' Stand-in for RhinoCommon (host of Surface Components): Brep intersections (Brep | Plane, Brep | Curve, Brep | Brep, Surface | Surface) on the faces' tessellation.
-' Plane sections and curve hits are refined onto the true surfaces by Newton steps; Brep | Brep curves stay on the tessellation.
+' Plane sections and curve hits are refined onto the true surfaces by Newton steps, on curved faces found from the curve's side of the surface;
+' Brep | Brep curves stay on the tessellation.
 ' A plane or Brep lying along a face gives that face's outline (where the faces around it meet it); a curve running in a face gives an overlap curve
 ' (on a curved face, where the curve's samples lie within tolerance of the true surface).
 Namespace Rhino.Geometry.Intersect
@@ -67,29 +68,39 @@ Namespace Rhino.Geometry.Intersect
       Dim tris As List(Of BrepOpsCore.TessTri) = BrepOpsCore.Tessellate(brep, BrepOpsCore.Divisions)
       Dim hits As New List(Of KeyValuePair(Of Double, Point3d))
       Dim overlaps As New List(Of Interval)
-      ' Curved faces' triangles only stand near the surface: there the curve overlaps where its samples lie on the true
-      ' surface, the stretch's ends found by bisection.
+      ' Curved faces' triangles only stand near the surface: there the curve's samples are measured against the true surface.
+      ' Where two in a row lie on it (as on a triangle, within a tenth of the tolerance) the curve overlaps it, the stretch's
+      ' ends found by bisection; elsewhere it hits it where the samples change side.
       Dim curved As List(Of BrepFace) = brep.Faces.Where(Function(f) Not BrepTessellation.IsAffine(f.UnderlyingSurface())).ToList()
-      Dim onCurved As Func(Of Double, Boolean) = Function(t) OnFaces(curved, curve.PointAt(t), tol)
-      Dim lies As Boolean() = ts.Select(onCurved).ToArray()
-      For i As Integer = 0 To count - 1
-        If Not (lies(i) OrElse lies(i + 1)) Then Continue For
-        Dim a As Double = ts(i), b As Double = ts(i + 1)
-        If Not lies(i) Then a = Curve.Bisect(onCurved, b, a)
-        If Not lies(i + 1) Then b = Curve.Bisect(onCurved, a, b)
-        overlaps.Add(New Interval(a, b))
+      For Each f As BrepFace In curved
+        Dim face As BrepFace = f
+        Dim sideAt As Func(Of Double, Double) = Function(t) Side(face, curve.PointAt(t))
+        Dim onFace As Func(Of Double, Boolean) = Function(t) Math.Abs(sideAt(t)) <= 0.1 * tol
+        Dim sides As Double() = ts.Select(sideAt).ToArray()
+        Dim ons As Boolean() = sides.Select(Function(d) Math.Abs(d) <= 0.1 * tol).ToArray()
+        For i As Integer = 0 To count - 1
+          Dim a As Double = ts(i), b As Double = ts(i + 1), i0 As Integer = i
+          If ons(i) AndAlso ons(i + 1) Then
+            If i > 0 AndAlso Not ons(i - 1) Then a = Curve.Bisect(onFace, a, ts(i - 1))
+            If i + 1 < count AndAlso Not ons(i + 2) Then b = Curve.Bisect(onFace, b, ts(i + 2))
+            overlaps.Add(New Interval(a, b))
+          ElseIf sides(i) * sides(i + 1) <= 0 Then
+            Dim tc As Double = Curve.Bisect(Function(t) sideAt(t) * sides(i0) > 0, a, b)
+            If Math.Abs(sideAt(tc)) <= tol Then hits.Add(New KeyValuePair(Of Double, Point3d)(tc, curve.PointAt(tc)))
+          End If
+        Next
       Next
       For i As Integer = 0 To count - 1
         Dim sb As New BoundingBox({cp(i), cp(i + 1)})
         sb.Inflate(tol)
         For Each tri As BrepOpsCore.TessTri In tris
+          If curved.Contains(tri.Face) Then Continue For
           Dim t As Point3d() = tri.P
-          Dim exact As Boolean = Not curved.Contains(tri.Face)
           If Math.Max(t(0).X, Math.Max(t(1).X, t(2).X)) < sb.Min.X OrElse Math.Min(t(0).X, Math.Min(t(1).X, t(2).X)) > sb.Max.X Then Continue For
           If Math.Max(t(0).Y, Math.Max(t(1).Y, t(2).Y)) < sb.Min.Y OrElse Math.Min(t(0).Y, Math.Min(t(1).Y, t(2).Y)) > sb.Max.Y Then Continue For
           If Math.Max(t(0).Z, Math.Max(t(1).Z, t(2).Z)) < sb.Min.Z OrElse Math.Min(t(0).Z, Math.Min(t(1).Z, t(2).Z)) > sb.Max.Z Then Continue For
           Dim s0, s1 As Double
-          If exact AndAlso TriangleOps.SegmentOverlap(cp(i), cp(i + 1), t, 0.1 * tol, s0, s1) Then
+          If TriangleOps.SegmentOverlap(cp(i), cp(i + 1), t, 0.1 * tol, s0, s1) Then
             overlaps.Add(New Interval(ts(i) + s0 * (ts(i + 1) - ts(i)), ts(i) + s1 * (ts(i + 1) - ts(i))))
             Continue For
           End If
@@ -129,13 +140,12 @@ Namespace Rhino.Geometry.Intersect
       Return True
     End Function
 
-    ''' <summary>Whether p lies within tol of one of the faces, at a foot inside its trims.</summary>
-    Private Shared Function OnFaces(faces As List(Of BrepFace), p As Point3d, tol As Double) As Boolean
-      For Each f As BrepFace In faces
-        Dim u, v As Double
-        If f.ClosestPoint(p, u, v) AndAlso f.PointAt(u, v).DistanceTo(p) <= tol AndAlso f.IsPointOnFace(u, v) <> PointFaceRelation.Exterior Then Return True
-      Next
-      Return False
+    ''' <summary>The distance from p to the face, signed by the side of its surface's normal; NaN where the foot falls outside the trims.</summary>
+    Private Shared Function Side(f As BrepFace, p As Point3d) As Double
+      Dim u, v As Double
+      If Not f.ClosestPoint(p, u, v) OrElse f.IsPointOnFace(u, v) = PointFaceRelation.Exterior Then Return Double.NaN
+      Dim r As Vector3d = p - f.PointAt(u, v)
+      Return If(r * f.UnderlyingSurface().NormalAt(u, v) < 0, -r.Length, r.Length)
     End Function
 
     Private Shared Function ToCurves(chains As List(Of List(Of Point3d))) As Curve()

@@ -136,21 +136,30 @@ Namespace Rhino.Geometry
       Return dir
     End Function
 
-    ''' <summary>Grid search (24 x 24) then Newton steps (Descend).</summary>
+    ''' <summary>Grid search (24 x 24), then Newton steps (Descend) from the nearest node and from the nearest one at another point (a pole's or a seam's nodes share one point); the nearer foot wins.</summary>
     Public Function ClosestPoint(testPoint As Point3d, ByRef u As Double, ByRef v As Double) As Boolean
       If Not testPoint.IsValid Then Return False
       Dim du As Interval = Domain(0), dv As Interval = Domain(1)
       Const N As Integer = 24
-      Dim best As Double = Double.MaxValue
+      Dim best As Double = Double.MaxValue, second As Double = Double.MaxValue, at As Point3d, u2, v2 As Double
       For i As Integer = 0 To N
         For j As Integer = 0 To N
           Dim uu As Double = du.ParameterAt(i / N), vv As Double = dv.ParameterAt(j / N)
-          Dim dd As Double = PointAt(uu, vv).DistanceTo(testPoint)
-          If dd < best Then best = dd : u = uu : v = vv
+          Dim q As Point3d = PointAt(uu, vv), dd As Double = q.DistanceTo(testPoint)
+          Dim apart As Boolean = q.DistanceTo(at) > 1.0E-12 * (1 + Math.Abs(q.X) + Math.Abs(q.Y) + Math.Abs(q.Z))
+          If dd < best Then
+            If apart Then second = best : u2 = u : v2 = v
+            best = dd : u = uu : v = vv : at = q
+          ElseIf dd < second AndAlso apart Then
+            second = dd : u2 = uu : v2 = vv
+          End If
         Next
       Next
       If best = Double.MaxValue Then Return False
       Descend(testPoint, u, v)
+      If second = Double.MaxValue Then Return True
+      Descend(testPoint, u2, v2)
+      If PointAt(u2, v2).DistanceTo(testPoint) < PointAt(u, v).DistanceTo(testPoint) Then u = u2 : v = v2
       Return True
     End Function
 
@@ -183,9 +192,15 @@ Namespace Rhino.Geometry
           ' Not convex here: Gauss-Newton instead.
           a = d(0) * d(0) : b = d(0) * d(1) : c = d(1) * d(1)
         End If
-        Dim det As Double = a * c - b * b
-        If Not (Math.Abs(det) > 1.0E-300) Then Exit For
-        Dim stepU As Double = -(c * gu - b * gv) / det, stepV As Double = -(a * gv - b * gu) / det
+        Dim det As Double = a * c - b * b, stepU As Double, stepV As Double
+        If Math.Abs(det) > 1.0E-12 * (a * a + c * c) Then
+          stepU = -(c * gu - b * gv) / det : stepV = -(a * gv - b * gu) / det
+        ElseIf a + c > 0 Then
+          ' At a degenerate point (a pole) only one direction moves the point: step along it.
+          If a > c Then stepU = -gu / a Else stepV = -gv / c
+        Else
+          Exit For
+        End If
         ' Halve the step until the distance does not grow.
         Dim now As Double = r.Length, moved As Boolean = False
         For halving As Integer = 0 To 20
