@@ -192,7 +192,7 @@ Namespace Rhino.Geometry
           ' Not convex here: Gauss-Newton instead.
           a = d(0) * d(0) : b = d(0) * d(1) : c = d(1) * d(1)
         End If
-        Dim det As Double = a * c - b * b, stepU As Double, stepV As Double
+        Dim det As Double = a * c - b * b, stepU As Double = 0, stepV As Double = 0
         If Math.Abs(det) > 1.0E-12 * (a * a + c * c) Then
           stepU = -(c * gu - b * gv) / det : stepV = -(a * gv - b * gu) / det
         ElseIf a + c > 0 Then
