@@ -72,10 +72,11 @@ Namespace AnalysisComponents
                         If geo.CastTo(plane) Then
                             rc = BrepPlane(brep, bbox, plane)
                         End If
-                    End If
-                    Dim pt As Point3d = Point3d.Unset
-                    If geo.CastTo(Of Point3d)(pt) Then
-                        rc = BrepPoint(brep, bbox, pt)
+                    Else
+                        Dim pt As Point3d = Point3d.Unset
+                        If geo.CastTo(Of Point3d)(pt) Then
+                            rc = BrepPoint(brep, bbox, pt)
+                        End If
                     End If
                 Case GH_ObjectType.Curve
                     Dim crv As Curve = Nothing

@@ -109,6 +109,7 @@ Public Class Component_MeshBlur
       nextColours = currColours
     Next
 
+    mesh = mesh.DuplicateMesh()
     For i As Integer = 0 To mesh.VertexColors.Count - 1
       mesh.VertexColors(i) = nextColours(i)
     Next

@@ -69,6 +69,7 @@ Public Class Component_MeshColourSpray
       Return
     End If
 
+    shdw = shdw.DuplicateMesh()
     If points.Count = 1 Then
       shdw.VertexColors.CreateMonotoneMesh(colours(0))
       access.SetData(0, shdw)

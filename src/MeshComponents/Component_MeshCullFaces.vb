@@ -65,6 +65,7 @@ Namespace MeshComponents
         End If
       Next
 
+      m = m.DuplicateMesh()
       ' All indices are collected first and removed in one call, so removal cannot shift indices
       ' that are still being tested.
       m.Faces.DeleteFaces(cull)
@@ -115,6 +116,7 @@ Namespace MeshComponents
       If Not DA.GetDataList(1, cull) Then Exit Sub
 
 
+      m = m.DuplicateMesh()
       m.Faces.DeleteFaces(cull)
       DA.SetData(0, m)
     End Sub

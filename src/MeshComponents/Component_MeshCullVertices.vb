@@ -56,6 +56,7 @@ Namespace MeshComponents
       If Not DA.GetData(2, shrink) Then Exit Sub
 
 
+      m = m.DuplicateMesh()
       ' Shrink is passed straight to Remove. Per its input description, when true, quads become
       ' triangles where possible.
       m.Vertices.Remove(cull, shrink)
@@ -124,6 +125,7 @@ Namespace MeshComponents
           cull.Add(i)
         End If
       Next
+      m = m.DuplicateMesh()
       ' All indices are gathered before a single Remove call, so they all refer to the input
       ' mesh's vertex order.
       m.Vertices.Remove(cull, shrink)

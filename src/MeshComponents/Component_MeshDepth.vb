@@ -93,6 +93,7 @@ Public Class Component_MeshDepth
         ' The ray starts 0.02 model units inside so it does not hit the faces at the vertex
         ' itself. The offset is added back: a hit 1.48 from the ray start gives a depth of 1.5.
         Dim tol As Double = 0.02
+        Dim valid As Boolean = True
         For i = 0 To m.Vertices.Count - 1
             Dim p As Point3d = m.Vertices.Point3dAt(i)
             Dim v As Vector3d = m.Normals(i) * -1.0F
@@ -100,15 +101,18 @@ Public Class Component_MeshDepth
             Dim t As Double = Intersection.MeshRay(m, r)
             ' A non-finite ray parameter takes the gradient's far end (DarkBlue).
             If Not RhinoMath.IsValidDouble(t) Then
+                valid = False
                 m.VertexColors.SetColor(i, gradient.ColourAt(Double.MaxValue))
             Else
                 Dim hitLocation As Point3d = r.PointAt(t)
                 Dim dist As Double = hitLocation.DistanceTo(r.Position) + tol
                 m.VertexColors.SetColor(i, gradient.ColourAt(dist))
+                If dist < min OrElse dist > max Then valid = False
             End If
         Next
 
         DA.SetData(0, m)
+        DA.SetData(1, valid)
     End Sub
 
     ''' <summary>

@@ -55,6 +55,7 @@ Namespace MeshComponents
       Dim A0 As Integer = mesh.Faces.Count
       ' Each merge replaces two triangles with one quad, so the face count drops by one per merge:
       ' 20 faces with 6 merges become 14, and N is 6.
+      mesh = mesh.DuplicateMesh()
       mesh.Faces.ConvertTrianglesToQuads(angle, ratio)
       Dim A1 As Integer = mesh.Faces.Count
       Dim N As Integer = A0 - A1

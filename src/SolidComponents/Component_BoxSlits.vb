@@ -100,6 +100,8 @@ Public Class Component_BoxSlits
           Dim breB As Brep = slabA.ToBrep(_width, cutA)
           If breA IsNot Nothing Then slabA.Cutters.Add(breA)
           If breB IsNot Nothing Then slabB.Cutters.Add(breB)
+          If breA IsNot Nothing Then slabA.CutterIndices.Add(j)
+          If breB IsNot Nothing Then slabB.CutterIndices.Add(i)
         End If
       Next
     Next
@@ -128,6 +130,7 @@ Public Class Component_BoxSlits
       ' Get slab
       Dim sla As Slab = slabs(i)
       If sla Is Nothing Then Continue For
+      slits.AppendRange(sla.CutterIndices.Select(Function(k) New GH_Integer(k)), t)
 
       ' Get shape
       Dim shape As Brep = sla.ToBrep(0.0, Plane.Unset)
@@ -212,6 +215,7 @@ Public Class Component_BoxSlits
     End Sub
 
     Public ReadOnly Cutters As New List(Of Brep)
+    Public ReadOnly CutterIndices As New List(Of Integer)
 
     Public ReadOnly Property Diagonal As Double
       Get

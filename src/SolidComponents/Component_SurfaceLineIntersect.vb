@@ -278,6 +278,9 @@ Namespace SolidComponents
             ' Reset first so that files without the key load with the default of False.
             m_first = False
             reader.TryGetBoolean("LimitToFirst", m_first)
+            For i As Integer = 0 To 3
+                Params.Output(i).Access = If(m_first, GH_ParamAccess.item, GH_ParamAccess.list)
+            Next
             UpdateMessage()
             Return MyBase.Read(reader)
         End Function

@@ -106,10 +106,12 @@ Namespace SurfaceComponents
       ' Try to close planar holes
       ' 2014 02 3 You always want to cap planar holes
       Dim pTest As Brep = Nothing
-      ' If planar capping fails, the original open Brep is kept and patching still runs.
+      ' If planar capping fails, a copy of the original open Brep is kept and patching still runs.
       pTest = pBrep.CapPlanarHoles(Me.DocumentTolerance)
       If (Not pTest Is Nothing) Then
         pBrep = pTest
+      Else
+        pBrep = pBrep.DuplicateBrep()
       End If
 
       ' Caps are counted from the face count, so 5 faces before and 7 after gives 2.

@@ -30,7 +30,8 @@ Namespace SurfaceComponents
       ' A null Brep gives no output.
       If (Not inputBrep Is Nothing) Then
         Dim nFaces0 As Integer = inputBrep.Faces.Count
-        ' The input Brep is modified in place, so both counts come from the same object; 12 before
+        inputBrep = inputBrep.DuplicateBrep()
+        ' The copy is modified in place, so both counts come from the same object; 12 before
         ' and 6 after means six faces were merged away.
         inputBrep.MergeCoplanarFaces(Me.DocumentTolerance())
         Dim nFaces1 As Integer = inputBrep.Faces.Count

@@ -59,9 +59,11 @@ Namespace SurfaceComponents
 
       ' The domain is shifted to start at 0 and keep its length, so [5, 15] becomes [0, 10].
       If rail1.Domain.Min <> 0 Then
+        rail1 = rail1.DuplicateCurve()
         rail1.Domain = New Rhino.Geometry.Interval(0, rail1.Domain.Length)
       End If
       If rail2.Domain.Min <> 0 Then
+        rail2 = rail2.DuplicateCurve()
         rail2.Domain = New Rhino.Geometry.Interval(0, rail2.Domain.Length)
       End If
 

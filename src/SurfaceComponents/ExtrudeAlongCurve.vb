@@ -297,8 +297,8 @@ Namespace SurfaceComponents
                     For Each edge As BrepEdge In brp.Edges
                         ' Only extrude naked edges
                         If (edge.Valence = EdgeAdjacency.Naked) Then
-                            ' A BrepEdge is passed as a curve. Extrude moves the rail itself, but
-                            ' each call recomputes the offset from the rail's current start.
+                            ' A BrepEdge is passed as a curve. Extrude moves a copy of the rail,
+                            ' so each call computes the offset from the rail's own start.
                             Dim res As Brep = Extrude(edge, rail)
                             If (res IsNot Nothing) Then
                                 parts.Add(res)
@@ -325,6 +325,7 @@ Namespace SurfaceComponents
         ''' </summary>
         Public Function Extrude(crv As Curve, rail As Curve) As Brep
             Dim diff As Vector3d = crv.PointAtStart - rail.PointAtStart
+            rail = rail.DuplicateCurve()
             rail.Translate(diff)
             Dim sumSurf As SumSurface = SumSurface.Create(crv, rail)
             If (sumSurf Is Nothing) Then
