@@ -53,9 +53,9 @@ Namespace MeshComponents
       If Not DA.GetData(2, ratio) Then Return
 
       Dim A0 As Integer = mesh.Faces.Count
+      mesh = mesh.DuplicateMesh()
       ' Each merge replaces two triangles with one quad, so the face count drops by one per merge:
       ' 20 faces with 6 merges become 14, and N is 6.
-      mesh = mesh.DuplicateMesh()
       mesh.Faces.ConvertTrianglesToQuads(angle, ratio)
       Dim A1 As Integer = mesh.Faces.Count
       Dim N As Integer = A0 - A1

@@ -43,9 +43,9 @@ Namespace MeshComponents
       If Not DA.GetData(0, mesh) Then Return
 
       Dim A0 As Integer = mesh.Faces.Count
+      mesh = mesh.DuplicateMesh()
       ' Each quad becomes two triangles, so the face count grows by one per quad: 10 faces with 4
       ' quads become 14, and N is 4.
-      mesh = mesh.DuplicateMesh()
       mesh.Faces.ConvertQuadsToTriangles()
       Dim A1 As Integer = mesh.Faces.Count
       Dim N As Integer = A1 - A0
