@@ -53,6 +53,7 @@ Namespace MeshComponents
       If Not DA.GetData(2, ratio) Then Return
 
       Dim A0 As Integer = mesh.Faces.Count
+      mesh = mesh.DuplicateMesh()
       ' Each merge replaces two triangles with one quad, so the face count drops by one per merge:
       ' 20 faces with 6 merges become 14, and N is 6.
       mesh.Faces.ConvertTrianglesToQuads(angle, ratio)
