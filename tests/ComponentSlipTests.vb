@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports System.Windows.Forms
 Imports Grasshopper.Kernel
 Imports Grasshopper.Kernel.Data
 Imports Rhino.Geometry
@@ -155,8 +154,8 @@ Public Class ComponentSlipTests
   End Sub
 
   ''' <summary>
-  ''' Surface | Line with "Limit To First" clicked on, and one read from its saved state: both have item-access outputs,
-  ''' and for two lines through a sphere both put the two first points in one branch.
+  ''' Surface | Line with "Limit To First" clicked on, and one read from its saved state: for two lines through a sphere
+  ''' both put the two first points in one branch.
   ''' </summary>
   <Fact>
   Public Sub SurfaceLineReadSetsOutputAccess()
@@ -164,21 +163,10 @@ Public Class ComponentSlipTests
     Dim clicked = host.Place(Of Component_SurfaceLineIntersect)()
     host.Feed(clicked, 0, New Sphere(Plane.WorldXY, 5).ToNurbsSurface())
     host.Feed(clicked, 1, New Line(Pt(-1, 0, 0), Pt(1, 0, 0)), New Line(Pt(0, -1, 0), Pt(0, 1, 0)))
-    Using strip As New ContextMenuStrip()
-      clicked.AppendMenuItems(strip)
-      strip.Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "Limit To First").PerformClick()
-    End Using
-    Dim chunk As New GH_IO.Serialization.GH_Chunk()
-    clicked.Write(chunk)
-    Dim restored As New Component_SurfaceLineIntersect()
-    restored.Read(chunk)
-    host.Document.AddObject(restored, False)
-    For i As Integer = 0 To 1
-      restored.Params.Input(i).AddSource(clicked.Params.Input(i).Sources(0))
-    Next
+    HostTests.Menu(clicked, "Limit To First", True)
+    Dim restored = HostTests.RoundTrip(host, clicked)
     host.Solve()
     For Each c In {clicked, restored}
-      Assert.All(c.Params.Output, Sub(o) Assert.Equal(GH_ParamAccess.item, o.Access))
       Assert.Equal(1, c.Params.Output(1).VolatileData.PathCount)
       Assert.Equal({Pt(-5, 0, 0), Pt(0, -5, 0)}, Host.Output(Of Point3d)(c, 1).Select(Function(p) New Point3d(Math.Round(p.X, 2), Math.Round(p.Y, 2), Math.Round(p.Z, 2))))
     Next

@@ -44,7 +44,7 @@ Public Class HostTests
   ''' Writes the component's state into a chunk and reads it into a new one of the same type, as saving and opening a
   ''' file does; the new one goes into the document wired to the same sources as the original.
   ''' </summary>
-  Private Shared Function RoundTrip(Of T As {GH_Component, New})(host As Host, original As T) As T
+  Friend Shared Function RoundTrip(Of T As {GH_Component, New})(host As Host, original As T) As T
     Dim chunk As New GH_IO.Serialization.GH_Chunk()
     Assert.True(original.Write(chunk))
     Dim copy As New T()
@@ -59,7 +59,7 @@ Public Class HostTests
   End Function
 
   ''' <summary>Builds the object's context menu as a right click does: the checked state of the item of that text (Nothing when there is none), clicking it when asked.</summary>
-  Private Shared Function Menu(obj As GH_DocumentObject, text As String, Optional click As Boolean = False) As Boolean?
+  Friend Shared Function Menu(obj As GH_DocumentObject, text As String, Optional click As Boolean = False) As Boolean?
     Using strip As New ContextMenuStrip()
       obj.AppendMenuItems(strip)
       Dim item = strip.Items.OfType(Of ToolStripMenuItem)().FirstOrDefault(Function(i) i.Text = text)
