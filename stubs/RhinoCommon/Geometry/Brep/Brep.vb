@@ -324,20 +324,22 @@ Namespace Rhino.Geometry
     ''' <summary>Vertices at the edges' end points, merged within tolerance.</summary>
     Friend Sub RebuildVertices(tolerance As Double)
       m_vertices.Items.Clear()
+      Dim grid As New BrepOpsCore.PointGrid(tolerance), pts As New List(Of Point3d)
       For Each e As BrepEdge In m_edges
-        e.StartVertex = VertexAt(e.PointAtStart, tolerance)
-        e.EndVertex = VertexAt(e.PointAtEnd, tolerance)
+        e.StartVertex = VertexAt(e.PointAtStart, grid, pts)
+        e.EndVertex = VertexAt(e.PointAtEnd, grid, pts)
         e.StartVertex.EdgeList.Add(e)
         If e.EndVertex IsNot e.StartVertex Then e.EndVertex.EdgeList.Add(e)
       Next
     End Sub
 
-    Private Function VertexAt(p As Point3d, tolerance As Double) As BrepVertex
-      For Each v As BrepVertex In m_vertices
-        If v.Location.DistanceTo(p) <= tolerance Then Return v
-      Next
+    ''' <summary>The vertex within tolerance of p (found through the grid of the vertices' points), else a new one.</summary>
+    Private Function VertexAt(p As Point3d, grid As BrepOpsCore.PointGrid, pts As List(Of Point3d)) As BrepVertex
+      Dim j As Integer = grid.Find(p, pts)
+      If j >= 0 Then Return m_vertices(j)
       Dim nv As New BrepVertex(Me, p)
       m_vertices.Items.Add(nv)
+      pts.Add(p) : grid.Add(p, pts.Count - 1)
       Return nv
     End Function
 

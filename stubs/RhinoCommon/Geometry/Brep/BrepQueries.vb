@@ -461,6 +461,8 @@ Namespace Rhino.Geometry
       Dim srf As Surface = f.UnderlyingSurface()
       Dim d As Interval = srf.Domain(dir), other As Interval = srf.Domain(1 - dir)
       Dim cuts As New List(Of Double) From {d.T0}
+      ' Chords shorter than this run along a collapsed side (a sphere's pole): their direction is noise, not a crease.
+      Dim tiny As Double = 0.000000001 * srf.GetBoundingBox(False).Diagonal.Length
       If Not BrepTessellation.IsAffine(srf) Then
         For i As Integer = 1 To N - 1
           Dim t As Double = d.ParameterAt(i / N), h As Double = d.Length / N / 2
@@ -468,7 +470,7 @@ Namespace Rhino.Geometry
           For j As Integer = 0 To 4
             Dim o As Double = other.ParameterAt(j / 4.0)
             Dim before As Vector3d = Chord(srf, dir, t - h, t, o), after As Vector3d = Chord(srf, dir, t, t + h, o)
-            If before.Unitize() AndAlso after.Unitize() Then worst = Math.Max(worst, Math.Acos(Math.Max(-1, Math.Min(1, before * after))))
+            If before.Length > tiny AndAlso after.Length > tiny AndAlso before.Unitize() AndAlso after.Unitize() Then worst = Math.Max(worst, Math.Acos(Math.Max(-1, Math.Min(1, before * after))))
           Next
           Dim smooth As Double = 0
           For Each t2 As Double In {t - h, t + h}

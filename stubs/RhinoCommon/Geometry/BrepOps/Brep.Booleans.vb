@@ -1,6 +1,6 @@
 ' Stand-in for RhinoCommon (host of Surface Components): solid booleans and splits of Breps by BSP-tree CSG on the faces' tessellation; results are Breps of planar faces.
 ' The tolerance tells disjoint pieces apart and finds where Split cuts lie on the cutter; in the booleans an open cutter acts as the half-spaces of its
-' faces' planes, so it is taken to reach past the Brep it cuts. Curved faces are faceted (48 UV divisions).
+' faces' planes, so it is taken to reach past the Brep it cuts. Curved faces are faceted (128 UV divisions).
 Namespace Rhino.Geometry
   Partial Public Class Brep
 

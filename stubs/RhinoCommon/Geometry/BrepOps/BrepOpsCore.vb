@@ -4,8 +4,8 @@ Namespace Rhino.Geometry
     Private Sub New()
     End Sub
 
-    ''' <summary>UV divisions of curved faces for every operation here (about 1e-3 relative accuracy on curved shapes).</summary>
-    Friend Const Divisions As Integer = 48
+    ''' <summary>UV divisions of curved faces for every operation here (a sphere's volume within about 5e-4 relative).</summary>
+    Friend Const Divisions As Integer = 128
 
     Friend NotInheritable Class TessTri
       Public P As Point3d()

@@ -1,6 +1,6 @@
 ' Stand-in for RhinoCommon (host of Surface Components): BSP-tree constructive solid geometry over planar polygons, shared (Friend) by the Brep and Mesh booleans and splits.
 ' Polygons are Point3d arrays wound counter-clockwise seen from outside (right-hand normal points out of the solid).
-' Results are convex planar polygons; Triangulate fans them into triangles. Open inputs act as the half-spaces of their polygons' planes.
+' Results are convex planar polygons; Triangulate fans them into triangles. Open inputs act as the half-spaces of their polygons' planes (of the polygons nearby, once many are parted by axis planes).
 Namespace Rhino.Geometry
   Friend NotInheritable Class BspCsg
     Private Sub New()
@@ -32,40 +32,37 @@ Namespace Rhino.Geometry
     ''' <summary>Everything inside A or B.</summary>
     Friend Shared Function Union(a As IEnumerable(Of Point3d()), b As IEnumerable(Of Point3d())) As List(Of Point3d())
       Dim eps As Double = Epsilon(a, b)
-      Dim na As Node = Build(ToPolys(a), eps), nb As Node = Build(ToPolys(b), eps)
+      Dim na As Node = Build(ToPolys(a, eps), eps), nb As Node = Build(ToPolys(b, eps), eps)
       ClipTo(na, nb, eps) : ClipTo(nb, na, eps)
       Invert(nb) : ClipTo(nb, na, eps) : Invert(nb)
-      Insert(na, AllPolys(nb), eps)
-      Return ToArrays(AllPolys(na))
+      Return Both(na, nb)
     End Function
 
     ''' <summary>Everything inside both A and B.</summary>
     Friend Shared Function Intersection(a As IEnumerable(Of Point3d()), b As IEnumerable(Of Point3d())) As List(Of Point3d())
       Dim eps As Double = Epsilon(a, b)
-      Dim na As Node = Build(ToPolys(a), eps), nb As Node = Build(ToPolys(b), eps)
+      Dim na As Node = Build(ToPolys(a, eps), eps), nb As Node = Build(ToPolys(b, eps), eps)
       Invert(na) : ClipTo(nb, na, eps) : Invert(nb)
       ClipTo(na, nb, eps) : ClipTo(nb, na, eps)
-      Insert(na, AllPolys(nb), eps)
-      Invert(na)
-      Return ToArrays(AllPolys(na))
+      Invert(na) : Invert(nb)
+      Return Both(na, nb)
     End Function
 
     ''' <summary>Everything inside A and outside B.</summary>
     Friend Shared Function Difference(a As IEnumerable(Of Point3d()), b As IEnumerable(Of Point3d())) As List(Of Point3d())
       Dim eps As Double = Epsilon(a, b)
-      Dim na As Node = Build(ToPolys(a), eps), nb As Node = Build(ToPolys(b), eps)
+      Dim na As Node = Build(ToPolys(a, eps), eps), nb As Node = Build(ToPolys(b, eps), eps)
       Invert(na) : ClipTo(na, nb, eps) : ClipTo(nb, na, eps)
-      Invert(nb) : ClipTo(nb, na, eps) : Invert(nb)
-      Insert(na, AllPolys(nb), eps)
+      Invert(nb) : ClipTo(nb, na, eps)
       Invert(na)
-      Return ToArrays(AllPolys(na))
+      Return Both(na, nb)
     End Function
 
     ''' <summary>Sorts the polygons of A (a solid or an open surface) into the parts outside B and the parts inside B. Neither set is closed.</summary>
     Friend Shared Sub Split(a As IEnumerable(Of Point3d()), b As IEnumerable(Of Point3d()), ByRef outside As List(Of Point3d()), ByRef inside As List(Of Point3d()))
       Dim eps As Double = Epsilon(a, b)
-      Dim nb As Node = Build(ToPolys(b), eps)
-      Dim pa As List(Of Poly) = ToPolys(a)
+      Dim nb As Node = Build(ToPolys(b, eps), eps)
+      Dim pa As List(Of Poly) = ToPolys(a, eps)
       outside = ToArrays(ClipPolys(nb, pa, eps))
       Invert(nb)
       inside = ToArrays(ClipPolys(nb, pa, eps))
@@ -150,23 +147,34 @@ Namespace Rhino.Geometry
       Return 0.0000001 * m
     End Function
 
-    Private Shared Function ToPolys(src As IEnumerable(Of Point3d())) As List(Of Poly)
+    Private Shared Function ToPolys(src As IEnumerable(Of Point3d()), eps As Double) As List(Of Poly)
       Dim list As New List(Of Poly)
       For Each pts As Point3d() In src
         If pts Is Nothing OrElse pts.Length < 3 Then Continue For
         ' Newell's normal, robust for any planar polygon.
         Dim n As New Vector3d(0, 0, 0)
         Dim c As New Vector3d(0, 0, 0)
+        Dim longest As Double = 0
         For i As Integer = 0 To pts.Length - 1
           Dim p As Point3d = pts(i), q As Point3d = pts((i + 1) Mod pts.Length)
           n = n + New Vector3d((p.Y - q.Y) * (p.Z + q.Z), (p.Z - q.Z) * (p.X + q.X), (p.X - q.X) * (p.Y + q.Y))
           c = c + New Vector3d(p)
+          longest = Math.Max(longest, p.DistanceTo(q))
         Next
-        If n.Length < 1.0E-20 Then Continue For
+        ' A sliver no wider than eps (twice its area over its longest side) has no trustworthy plane: its own points
+        ' would lie off it, and a tree node on that plane would pass the sliver on forever.
+        If n.Length <= eps * longest Then Continue For
         n = n / n.Length
         list.Add(New Poly With {.Pts = New List(Of Point3d)(pts), .N = n, .W = n * (c / pts.Length)})
       Next
       Return list
+    End Function
+
+    ''' <summary>The polygons left in both trees: what the plain method gets by inserting B's into A's tree, which splits but never drops.</summary>
+    Private Shared Function Both(na As Node, nb As Node) As List(Of Point3d())
+      Dim r As List(Of Poly) = AllPolys(na)
+      r.AddRange(AllPolys(nb))
+      Return ToArrays(r)
     End Function
 
     Private Shared Function ToArrays(polys As List(Of Poly)) As List(Of Point3d())
@@ -190,13 +198,16 @@ Namespace Rhino.Geometry
         Dim item = stack.Pop()
         Dim node As Node = item.Key
         If item.Value.Count = 0 Then Continue While
-        If Not node.HasPlane Then
-          node.HasPlane = True : node.N = item.Value(0).N : node.W = item.Value(0).W
-        End If
         Dim front As New List(Of Poly), back As New List(Of Poly)
-        For Each p As Poly In item.Value
-          SplitPoly(node, p, node.Polys, node.Polys, front, back, eps)
-        Next
+        If Not node.HasPlane Then
+          node.HasPlane = True
+          If Not (item.Value.Count > Leaf AndAlso MedianPlane(node, item.Value, eps, front, back)) Then node.N = item.Value(0).N : node.W = item.Value(0).W
+        End If
+        If front.Count = 0 Then
+          For Each p As Poly In item.Value
+            SplitPoly(node, p, node.Polys, node.Polys, front, back, eps)
+          Next
+        End If
         If front.Count > 0 Then
           If node.Front Is Nothing Then node.Front = New Node
           stack.Push(New KeyValuePair(Of Node, List(Of Poly))(node.Front, front))
@@ -207,6 +218,35 @@ Namespace Rhino.Geometry
         End If
       End While
     End Sub
+
+    ''' <summary>Above this many polygons a new node parts them by MedianPlane.</summary>
+    Private Const Leaf As Integer = 32
+
+    ''' <summary>
+    ''' Parts many polygons by an axis plane across their widest extent, in the widest gap between their corners in the
+    ''' middle half (so it passes no corner closely and cuts off no sliver): a node that holds no polygon, so that the
+    ''' tree of a finely faceted smooth solid stays shallow rather than chaining one facet plane after the other. Both
+    ''' sides must keep polygons (else False and nothing is parted): every leaf of the plain tree below still lies beside
+    ''' a polygon on its node's plane, so inside and outside stay as the plain tree has them.
+    ''' </summary>
+    Private Shared Function MedianPlane(node As Node, polys As List(Of Poly), eps As Double, front As List(Of Poly), back As List(Of Poly)) As Boolean
+      Dim pts As List(Of Point3d) = polys.SelectMany(Function(p) p.Pts).ToList()
+      Dim d As Vector3d = New BoundingBox(pts).Diagonal
+      node.N = If(d.X >= d.Y AndAlso d.X >= d.Z, Vector3d.XAxis, If(d.Y >= d.Z, Vector3d.YAxis, Vector3d.ZAxis))
+      Dim keys As Double() = pts.Select(Function(q) node.N * New Vector3d(q)).ToArray()
+      Array.Sort(keys)
+      Dim best As Integer = keys.Length \ 4
+      For i As Integer = best To 3 * keys.Length \ 4 - 1
+        If keys(i + 1) - keys(i) > keys(best + 1) - keys(best) Then best = i
+      Next
+      node.W = (keys(best) + keys(best + 1)) / 2
+      For Each p As Poly In polys
+        SplitPoly(node, p, front, back, front, back, eps)
+      Next
+      If front.Count > 0 AndAlso back.Count > 0 AndAlso front.Count < polys.Count AndAlso back.Count < polys.Count Then Return True
+      front.Clear() : back.Clear()
+      Return False
+    End Function
 
     Private Shared Function Nodes(root As Node) As List(Of Node)
       Dim all As New List(Of Node)
@@ -251,6 +291,7 @@ Namespace Rhino.Geometry
       While stack.Count > 0
         Dim item = stack.Pop()
         Dim node As Node = item.Key
+        If item.Value.Count = 0 Then Continue While
         Dim front As New List(Of Poly), back As New List(Of Poly)
         For Each p As Poly In item.Value
           SplitPoly(node, p, front, back, front, back, eps)
