@@ -220,7 +220,7 @@ Namespace Rhino.Geometry
     End Sub
 
     ''' <summary>Above this many polygons a new node parts them by MedianPlane.</summary>
-    Private Const Leaf As Integer = 32
+    Private Const Leaf As Integer = 128
 
     ''' <summary>
     ''' Parts many polygons by an axis plane across their widest extent, in the widest gap between their corners in the
