@@ -261,6 +261,7 @@ Namespace Rhino.Geometry
     End Function
 
     Private Shared Function IsSingular(c As Curve) As Boolean
+      If c.PointAtStart.DistanceTo(c.PointAtEnd) > RhinoMath.ZeroTolerance * 1000 Then Return False
       Dim pts As List(Of Point3d) = BrepCurveSampling.Sample(c, 8)
       For Each p As Point3d In pts
         If p.DistanceTo(pts(0)) > RhinoMath.ZeroTolerance * 1000 Then Return False

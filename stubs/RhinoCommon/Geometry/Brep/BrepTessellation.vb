@@ -246,16 +246,16 @@ Namespace Rhino.Geometry
       Dim srf As Surface = face.UnderlyingSurface()
       Dim du As Double = srf.Domain(0).Length, dv As Double = srf.Domain(1).Length
       Dim flat As Boolean = IsAffine(srf)
-      Dim index As New Dictionary(Of Point2d, Integer)
+      Dim index As New Dictionary(Of (Double, Double), Integer)
       For Each tri As Point2d() In Triangulate(outer, holes)
         Dim pieces As New List(Of Point2d())
         Split(tri, If(flat, 0.0, 1.0 / Math.Max(1, divisions)), du, dv, 0, pieces)
         For Each piece As Point2d() In pieces
           Dim ids(2) As Integer
           For k As Integer = 0 To 2
-            If Not index.TryGetValue(piece(k), ids(k)) Then
+            If Not index.TryGetValue((piece(k).X, piece(k).Y), ids(k)) Then
               ids(k) = result.Points.Count
-              index(piece(k)) = ids(k)
+              index((piece(k).X, piece(k).Y)) = ids(k)
               result.UV.Add(piece(k))
               result.Points.Add(srf.PointAt(piece(k).X, piece(k).Y))
             End If

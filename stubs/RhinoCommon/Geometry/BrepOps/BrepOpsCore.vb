@@ -94,10 +94,17 @@ Namespace Rhino.Geometry
         n.Unitize()
         loops.Add(l) : w.Normals.Add(n) : w.Source.Add(pi)
       Next
-      ' Mend T-junctions: put on each side every vertex lying inside it (vertices found by x through a sorted index).
-      Dim order As Integer() = Enumerable.Range(0, verts.Count).ToArray()
-      Dim xs As Double() = verts.Select(Function(v) v.X).ToArray()
-      Array.Sort(xs, order)
+      ' Mend T-junctions: put on each side every vertex lying inside it (vertices found through a grid of cells a mean side long).
+      Dim h As Double = 0, sideCount As Integer = 0
+      For Each l As List(Of Integer) In loops
+        For k As Integer = 0 To l.Count - 1
+          h += verts(l(k)).DistanceTo(verts(l((k + 1) Mod l.Count))) : sideCount += 1
+        Next
+      Next
+      Dim near As New PointGrid(Math.Max(h / Math.Max(sideCount, 1), 1000 * tol))
+      For vi As Integer = 0 To verts.Count - 1
+        near.Add(verts(vi), vi)
+      Next
       For li As Integer = 0 To loops.Count - 1
         Dim l As List(Of Integer) = loops(li)
         Dim mended As New List(Of Integer)
@@ -109,16 +116,9 @@ Namespace Rhino.Geometry
           Dim inner As New List(Of KeyValuePair(Of Double, Integer))
           Dim lo As New Point3d(Math.Min(a.X, b.X) - tol, Math.Min(a.Y, b.Y) - tol, Math.Min(a.Z, b.Z) - tol)
           Dim hi As New Point3d(Math.Max(a.X, b.X) + tol, Math.Max(a.Y, b.Y) + tol, Math.Max(a.Z, b.Z) + tol)
-          Dim first As Integer = Array.BinarySearch(xs, lo.X)
-          If first < 0 Then first = Not first
-          While first > 0 AndAlso xs(first - 1) >= lo.X
-            first -= 1
-          End While
-          For oi As Integer = first To xs.Length - 1
-            If xs(oi) > hi.X Then Exit For
-            Dim vi As Integer = order(oi)
+          For Each vi As Integer In near.InBox(lo, hi)
             Dim v As Point3d = verts(vi)
-            If v.Y < lo.Y OrElse v.Y > hi.Y OrElse v.Z < lo.Z OrElse v.Z > hi.Z Then Continue For
+            If v.X < lo.X OrElse v.X > hi.X OrElse v.Y < lo.Y OrElse v.Y > hi.Y OrElse v.Z < lo.Z OrElse v.Z > hi.Z Then Continue For
             If vi = l(k) OrElse vi = l((k + 1) Mod l.Count) Then Continue For
             Dim s As Double = ((v - a) * d) / len2
             If s <= 0 OrElse s >= 1 Then Continue For
@@ -263,6 +263,13 @@ Namespace Rhino.Geometry
       End Function
       Public Function Find(p As Point3d, pts As List(Of Point3d)) As Integer
         Dim cx As Long = CLng(Math.Floor(p.X / m_tol)), cy As Long = CLng(Math.Floor(p.Y / m_tol)), cz As Long = CLng(Math.Floor(p.Z / m_tol))
+        ' Its own cell first, where a repeated point is.
+        Dim own As List(Of Integer) = Nothing
+        If m_cells.TryGetValue(Key(cx, cy, cz), own) Then
+          For Each j As Integer In own
+            If pts(j).DistanceTo(p) <= m_tol Then Return j
+          Next
+        End If
         For dx As Long = -1 To 1
           For dy As Long = -1 To 1
             For dz As Long = -1 To 1
@@ -276,6 +283,21 @@ Namespace Rhino.Geometry
           Next
         Next
         Return -1
+      End Function
+      ''' <summary>The indices added in the cells that the box from lo to hi meets.</summary>
+      Public Iterator Function InBox(lo As Point3d, hi As Point3d) As IEnumerable(Of Integer)
+        For cx As Long = CLng(Math.Floor(lo.X / m_tol)) To CLng(Math.Floor(hi.X / m_tol))
+          For cy As Long = CLng(Math.Floor(lo.Y / m_tol)) To CLng(Math.Floor(hi.Y / m_tol))
+            For cz As Long = CLng(Math.Floor(lo.Z / m_tol)) To CLng(Math.Floor(hi.Z / m_tol))
+              Dim l As List(Of Integer) = Nothing
+              If m_cells.TryGetValue(Key(cx, cy, cz), l) Then
+                For Each j As Integer In l
+                  Yield j
+                Next
+              End If
+            Next
+          Next
+        Next
       End Function
       Public Sub Add(p As Point3d, index As Integer)
         Dim k As Long = Key(CLng(Math.Floor(p.X / m_tol)), CLng(Math.Floor(p.Y / m_tol)), CLng(Math.Floor(p.Z / m_tol)))
@@ -305,22 +327,16 @@ Namespace Rhino.Geometry
       If umax - umin <= 0 OrElse vmax - vmin <= 0 Then Return
       Dim c As Point3d = o + umin * x + vmin * y
       Dim srf As New BrepPlaneSurface(c, c + (umax - umin) * x, c + (vmax - vmin) * y)
-      ' The outer loop is the one of largest area; it runs counter-clockwise about n.
-      Dim uvLoops As New List(Of List(Of Point2d))
-      For Each lp As List(Of Integer) In boundary
-        Dim uv As New List(Of Point2d)
-        For Each i As Integer In lp
-          Dim d As Vector3d = verts(i) - c
-          uv.Add(New Point2d(d * x, d * y))
-        Next
-        uvLoops.Add(uv)
-      Next
-      uvLoops.Sort(Function(a, b) Math.Abs(BrepTessellation.SignedArea(b)).CompareTo(Math.Abs(BrepTessellation.SignedArea(a))))
+      ' The outer loop is the one of largest area; it runs counter-clockwise about n. Each side's edge is the line between its vertices.
+      Dim uvOf As Func(Of List(Of Integer), List(Of Point2d)) = Function(lp) lp.ConvertAll(Function(i) New Point2d((verts(i) - c) * x, (verts(i) - c) * y))
+      boundary.Sort(Function(a, b) Math.Abs(BrepTessellation.SignedArea(uvOf(b))).CompareTo(Math.Abs(BrepTessellation.SignedArea(uvOf(a)))))
       Dim specs As New List(Of List(Of Brep.TrimSpec))
-      For Each uv As List(Of Point2d) In uvLoops
+      For Each bl As List(Of Integer) In boundary
+        Dim uv As List(Of Point2d) = uvOf(bl)
         Dim lp As New List(Of Brep.TrimSpec)
         For k As Integer = 0 To uv.Count - 1
-          lp.Add(New Brep.TrimSpec(New List(Of Point2d) From {uv(k), uv((k + 1) Mod uv.Count)}))
+          Dim k1 As Integer = (k + 1) Mod uv.Count
+          lp.Add(New Brep.TrimSpec(New List(Of Point2d) From {uv(k), uv(k1)}, New LineCurve(verts(bl(k)), verts(bl(k1)))))
         Next
         specs.Add(lp)
       Next

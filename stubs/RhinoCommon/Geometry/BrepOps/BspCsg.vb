@@ -85,8 +85,13 @@ Namespace Rhino.Geometry
       Dim cells As New Dictionary(Of Long, List(Of Integer))
       Dim pts As New List(Of Point3d), owners As New List(Of Integer)
       Dim tol As Double = Math.Max(tolerance, 1.0E-9)
+      ' A point met before is joined to the first polygon it was met in, which is already joined to every point near it.
+      Dim firstOwner As New Dictionary(Of (Double, Double, Double), Integer)
       For i As Integer = 0 To polys.Count - 1
         For Each p As Point3d In polys(i)
+          Dim seen As Integer
+          If firstOwner.TryGetValue((p.X, p.Y, p.Z), seen) Then sets.Union(i, seen) : Continue For
+          firstOwner((p.X, p.Y, p.Z)) = i
           Dim cx As Long = CLng(Math.Floor(p.X / tol)), cy As Long = CLng(Math.Floor(p.Y / tol)), cz As Long = CLng(Math.Floor(p.Z / tol))
           For dx As Integer = -1 To 1
             For dy As Integer = -1 To 1
@@ -230,10 +235,14 @@ Namespace Rhino.Geometry
     ''' a polygon on its node's plane, so inside and outside stay as the plain tree has them.
     ''' </summary>
     Private Shared Function MedianPlane(node As Node, polys As List(Of Poly), eps As Double, front As List(Of Poly), back As List(Of Poly)) As Boolean
-      Dim pts As List(Of Point3d) = polys.SelectMany(Function(p) p.Pts).ToList()
+      Dim pts As New List(Of Point3d)
+      For Each p As Poly In polys
+        pts.AddRange(p.Pts)
+      Next
       Dim d As Vector3d = New BoundingBox(pts).Diagonal
-      node.N = If(d.X >= d.Y AndAlso d.X >= d.Z, Vector3d.XAxis, If(d.Y >= d.Z, Vector3d.YAxis, Vector3d.ZAxis))
-      Dim keys As Double() = pts.Select(Function(q) node.N * New Vector3d(q)).ToArray()
+      Dim axis As Integer = If(d.X >= d.Y AndAlso d.X >= d.Z, 0, If(d.Y >= d.Z, 1, 2))
+      node.N = {Vector3d.XAxis, Vector3d.YAxis, Vector3d.ZAxis}(axis)
+      Dim keys As Double() = pts.ConvertAll(Function(q) If(axis = 0, q.X, If(axis = 1, q.Y, q.Z))).ToArray()
       Array.Sort(keys)
       Dim best As Integer = keys.Length \ 4
       For i As Integer = best To 3 * keys.Length \ 4 - 1
@@ -320,8 +329,10 @@ Namespace Rhino.Geometry
       Dim types(count - 1) As Integer
       Dim dist(count - 1) As Double
       Dim polyType As Integer = 0
+      Dim nx As Double = plane.N.X, ny As Double = plane.N.Y, nz As Double = plane.N.Z, w As Double = plane.W
       For i As Integer = 0 To count - 1
-        Dim t As Double = plane.N * New Vector3d(p.Pts(i)) - plane.W
+        Dim q As Point3d = p.Pts(i)
+        Dim t As Double = nx * q.X + ny * q.Y + nz * q.Z - w
         dist(i) = t
         types(i) = If(t < -eps, BACK_, If(t > eps, FRONT_, COPLANAR))
         polyType = polyType Or types(i)
