@@ -1,6 +1,7 @@
 Imports Grasshopper.Kernel
 Imports Rhino.Geometry
 Imports Xunit
+Imports AC = SurfaceComponents.AnalysisComponents
 Imports Srf = SurfaceComponents.SurfaceComponents
 
 ''' <summary>Surface makers whose inputs have corners or a zero length: the result keeps to the shape the inputs set.</summary>
@@ -28,6 +29,18 @@ Public Class SurfaceMakerTests
       Next
     Next
     Return res
+  End Function
+
+  ''' <summary>A component of type T wired to output 0 of the source.</summary>
+  Private Shared Function Wired(Of T As {IGH_Component, New})(host As Host, source As IGH_Component) As T
+    Dim c = host.Place(Of T)()
+    c.Params.Input(0).AddSource(source.Params.Output(0))
+    Return c
+  End Function
+
+  ''' <summary>The largest distance of the Brep's samples from the cylinders of radius r about the legs of the rail, each point measured from its nearest.</summary>
+  Private Shared Function Stray(b As Brep, legs As Point3d(), r As Double) As Double
+    Return Samples(b).Max(Function(p) Enumerable.Range(0, legs.Length - 1).Min(Function(k) Math.Abs(New Line(legs(k), legs(k + 1)).DistanceTo(p, False) - r)))
   End Function
 
   ''' <summary>
@@ -83,5 +96,56 @@ Public Class SurfaceMakerTests
     Assert.Empty(fromLine.RuntimeMessages(GH_RuntimeMessageLevel.Error))
     Near(Math.PI * Math.Sqrt(5), Area(Host.Output(Of Brep)(fromLine, 0).Single()), 0.002)
     Near(Math.PI * Math.Sqrt(5), Area(Host.Output(Of Brep)(fromPolyline, 0).Single()), 0.002)
+  End Sub
+
+  ''' <summary>
+  ''' Closed rails that start at a corner: a square from (0,0,0) (Pipe, Pipe Variable, and Sweep1 of a circle, all of radius
+  ''' 0.5) and a skew quadrilateral (Pipe) close into solid rings mitered at the start as at the other corners, of volume
+  ''' pi r^2 times the rail's length, with no warning from Volume.
+  ''' </summary>
+  <Fact>
+  Public Sub PipesAndSweepAlongClosedRailsStartedAtCorner()
+    Dim square As New PolylineCurve({Pt(0, 0, 0), Pt(4, 0, 0), Pt(4, 4, 0), Pt(0, 4, 0), Pt(0, 0, 0)})
+    Dim skew As New PolylineCurve({Pt(0, 0, 0), Pt(4, 0, 0), Pt(4, 4, 2), Pt(0, 4, 0), Pt(0, 0, 0)})
+    Dim host As New Host()
+    Dim pipe = host.Place(Of Srf.Component_PipeSurface)()
+    host.Feed(pipe, 0, square) : host.Feed(pipe, 1, 0.5)
+    Dim varPipe = host.Place(Of Srf.Component_PipeSurfaceEx)()
+    host.Feed(varPipe, 0, square) : host.Feed(varPipe, 1, 0.0) : host.Feed(varPipe, 2, 0.5)
+    Dim sweep = host.Place(Of Srf.Component_Sweep1)()
+    host.Feed(sweep, 0, square) : host.Feed(sweep, 1, New ArcCurve(New Circle(New Plane(Pt(2, 0, 0), Vector3d.XAxis), 0.5)))
+    Dim skewPipe = host.Place(Of Srf.Component_PipeSurface)()
+    host.Feed(skewPipe, 0, skew) : host.Feed(skewPipe, 1, 0.5)
+    Dim makers As IGH_Component() = {pipe, varPipe, sweep, skewPipe}
+    Dim volumes = makers.Select(Function(m) Wired(Of AC.Component_VolumeProperties)(host, m)).ToList()
+    host.Solve()
+    For k = 0 To 3
+      Assert.True(Host.Output(Of Brep)(makers(k), 0).Single().IsSolid)
+      Assert.Empty(volumes(k).RuntimeMessages(GH_RuntimeMessageLevel.Warning))
+      Near(Math.PI * 0.25 * If(k < 3, 16, 8 + 2 * Math.Sqrt(20)), Host.Output(Of Double)(volumes(k), 0).Single(), 0.0001)
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' A pipe of radius 0.5 along rails that bend by 20 degrees at vertices between the corner finder's old samples (three legs
+  ''' of 4 in a plane; legs of 3, 5 and 5 rising out of it) keeps to the mitered cylinders about its legs as closely as a
+  ''' pipe along one straight leg keeps to its own.
+  ''' </summary>
+  <Fact>
+  Public Sub PipeMiteredAtShallowBends()
+    Dim a As Double = 20 * Math.PI / 180
+    Dim flat = {Pt(0, 0, 0), Pt(4, 0, 0), Pt(4 + 4 * Math.Cos(a), 4 * Math.Sin(a), 0), Pt(4 + 4 * Math.Cos(a) + 4 * Math.Cos(2 * a), 4 * Math.Sin(a) + 4 * Math.Sin(2 * a), 0)}
+    Dim rising = {Pt(0, 0, 0), Pt(3, 0, 0), Pt(3 + 5 * Math.Cos(a), 5 * Math.Sin(a), 0), Pt(3 + 5 * Math.Cos(a) * (1 + Math.Cos(a)), 5 * Math.Sin(a) * (1 + Math.Cos(a)), 5 * Math.Sin(a))}
+    Dim straight = {Pt(0, 0, 0), Pt(4, 0, 0)}
+    Dim host As New Host()
+    Dim pipes = {flat, rising, straight}.Select(Function(legs)
+                                                  Dim p = host.Place(Of Srf.Component_PipeSurface)()
+                                                  host.Feed(p, 0, New PolylineCurve(legs)) : host.Feed(p, 1, 0.5)
+                                                  Return p
+                                                End Function).ToList()
+    host.Solve()
+    Dim reach As Double = Stray(Host.Output(Of Brep)(pipes(2), 0).Single(), straight, 0.5)
+    Assert.InRange(Stray(Host.Output(Of Brep)(pipes(0), 0).Single(), flat, 0.5), 0, reach + 0.000001)
+    Assert.InRange(Stray(Host.Output(Of Brep)(pipes(1), 0).Single(), rising, 0.5), 0, reach + 0.000001)
   End Sub
 End Class

@@ -1,6 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): the shared sampling behind the surface makers. Curves are sampled at
-' normalized parameters (about 48 spans, split at kinks found from the samples) and the makers' surfaces are cubic splines
-' through those samples, joined with C0 knots at the kinks; frames along rails are rotation-minimizing (double reflection).
+' normalized parameters (about 48 spans, split at the kinks: the curve's own breaks where it turns) and the makers' surfaces
+' are cubic splines through those samples, joined with C0 knots at the kinks; frames along rails are rotation-minimizing
+' (double reflection), and a closed rail is crossed at its start like any other point (mitered there when it turns there).
 Namespace Rhino.Geometry
   Friend Module SurfaceMaking
     Const Spans As Integer = 48
@@ -9,11 +10,17 @@ Namespace Rhino.Geometry
       Return c.PointAt(c.Domain.ParameterAt(s))
     End Function
 
-    ''' <summary>Unit tangent at normalized s: the mean of the unit chords to either side (at a kink, the bisector).</summary>
+    ''' <summary>The point at normalized s, taken round a closed curve past its ends, else held at them.</summary>
+    Function Around(c As Curve, s As Double) As Point3d
+      If IsClosedCurve(c) Then Return At(c, s - Math.Floor(s))
+      Return At(c, Math.Max(0.0, Math.Min(1.0, s)))
+    End Function
+
+    ''' <summary>Unit tangent at normalized s: the mean of the unit chords to either side (at a kink, the bisector; round a closed curve's start).</summary>
     Function TangentAt(c As Curve, s As Double) As Vector3d
       Const h As Double = 0.0001
       Dim p As Point3d = At(c, s)
-      Dim a As Vector3d = p - At(c, Math.Max(0.0, s - h)), b As Vector3d = At(c, Math.Min(1.0, s + h)) - p
+      Dim a As Vector3d = p - Around(c, s - h), b As Vector3d = Around(c, s + h) - p
       a.Unitize() : b.Unitize()
       Dim t As Vector3d = a + b
       t.Unitize()
@@ -25,25 +32,23 @@ Namespace Rhino.Geometry
       Return a.DistanceTo(b) <= 1.0E-8 * Math.Max(1.0, a.DistanceTo(At(c, 0.5)))
     End Function
 
-    ''' <summary>Normalized parameters of corners: where the chords of 200 samples turn by more than 15 degrees, refined to the point farthest from the neighbours' chord.</summary>
+    ''' <summary>Whether the curve is closed and its tangent turns at its start, from the one arriving at its end by more than a degree.</summary>
+    Function StartIsKink(c As Curve) As Boolean
+      If Not IsClosedCurve(c) Then Return False
+      Dim a As Vector3d = c.DerivativeAt(c.Domain.T1, 1, CurveEvaluationSide.Below)(1), b As Vector3d = c.DerivativeAt(c.Domain.T0, 1, CurveEvaluationSide.Above)(1)
+      Return a.Unitize() AndAlso b.Unitize() AndAlso a * b < Math.Cos(RhinoMath.ToRadians(1))
+    End Function
+
+    ''' <summary>
+    ''' Normalized parameters of the corners inside the curve, exactly where they are: its own breaks (a polyline's vertices,
+    ''' a polycurve's joints, a NURBS curve's knots) where its tangent turns (Curve.GetNextDiscontinuity).
+    ''' </summary>
     Function Kinks(c As Curve) As List(Of Double)
-      Const m As Integer = 200
       Dim res As New List(Of Double)
-      Dim p(m) As Point3d
-      For i As Integer = 0 To m : p(i) = At(c, i / m) : Next
-      For i As Integer = 1 To m - 1
-        Dim a As Vector3d = p(i) - p(i - 1), b As Vector3d = p(i + 1) - p(i)
-        If a.IsZero OrElse b.IsZero Then Continue For
-        If (a * b) / (a.Length * b.Length) > Math.Cos(15 * Math.PI / 180) Then Continue For
-        Dim chord As New Line(p(i - 1), p(i + 1))
-        Dim lo As Double = (i - 1.0) / m, hi As Double = (i + 1.0) / m
-        For k As Integer = 1 To 60
-          Dim t1 As Double = lo + (hi - lo) / 3, t2 As Double = hi - (hi - lo) / 3
-          If chord.DistanceTo(At(c, t1), False) < chord.DistanceTo(At(c, t2), False) Then lo = t1 Else hi = t2
-        Next
-        Dim s As Double = (lo + hi) / 2
-        If s > 1.0E-6 AndAlso s < 1 - 1.0E-6 AndAlso (res.Count = 0 OrElse s - res(res.Count - 1) > 1.0E-4) Then res.Add(s)
-      Next
+      Dim d As Interval = c.Domain, t As Double = d.Min
+      While c.GetNextDiscontinuity(Continuity.G1_continuous, t, d.Max, t)
+        res.Add(d.NormalizedParameterAt(t))
+      End While
       Return res
     End Function
 
@@ -177,19 +182,22 @@ Namespace Rhino.Geometry
     End Function
 
     ''' <summary>
-    ''' Miters rows of sections carried along a rail at its corners (stations s, corner indices breaks): the row at a corner
-    ''' is stretched along the bend by 1 / cos(half the bend) so it lies on the bisecting plane, and between corners each
-    ''' column of the rows is sampled again, evenly from plane to plane (running on straight past its last row where it
-    ''' must reach further), so that the spline through the rows keeps to the sections' path.
+    ''' Miters rows of sections carried along a rail at its corners (stations s, corner indices breaks, and the first and
+    ''' last rows where a closed rail turns at its start): the row at a corner is stretched along the bend by
+    ''' 1 / cos(half the bend) so it lies on the bisecting plane, and between corners each column of the rows is sampled
+    ''' again, evenly from plane to plane (running on straight past its last row where it must reach further), so that the
+    ''' spline through the rows keeps to the sections' path.
     ''' </summary>
     Sub MiterRows(rows As IList(Of Point3d()), rail As Curve, s As Double(), breaks As List(Of Integer))
       Const h As Double = 0.0001
       If breaks Is Nothing Then Return
       Dim orig As Point3d()() = rows.Select(Function(r) r.ToArray()).ToArray()
       Dim planes As New Dictionary(Of Integer, Plane)
-      For Each kb As Integer In breaks
+      Dim corners As New List(Of Integer)(breaks)
+      If StartIsKink(rail) Then corners.AddRange({0, s.Length - 1})
+      For Each kb As Integer In corners
         Dim k As Point3d = At(rail, s(kb))
-        Dim tin As Vector3d = k - At(rail, s(kb) - h), tout As Vector3d = At(rail, s(kb) + h) - k
+        Dim tin As Vector3d = k - Around(rail, s(kb) - h), tout As Vector3d = Around(rail, s(kb) + h) - k
         If Not tin.Unitize() OrElse Not tout.Unitize() Then Continue For
         Dim d As Vector3d = tout - tin, bis As Vector3d = tin + tout
         If Not d.Unitize() OrElse Not bis.Unitize() Then Continue For
