@@ -31,6 +31,16 @@ Public Class SurfaceMakerTests
     Return res
   End Function
 
+  ''' <summary>A Pipe of radius 0.5 with flat caps and a Sweep1 of the unit square about the X axis, both along the rail.</summary>
+  Private Shared Function PipeAndSweep(host As Host, rail As Curve) As IGH_Component()
+    Dim pipe = host.Place(Of Srf.Component_PipeSurface)()
+    host.Feed(pipe, 0, rail) : host.Feed(pipe, 1, 0.5) : host.Feed(pipe, 2, 1)
+    Dim sweep = host.Place(Of Srf.Component_Sweep1)()
+    host.Feed(sweep, 0, rail)
+    host.Feed(sweep, 1, New PolylineCurve({Pt(0, -0.5, -0.5), Pt(0, 0.5, -0.5), Pt(0, 0.5, 0.5), Pt(0, -0.5, 0.5), Pt(0, -0.5, -0.5)}))
+    Return {pipe, sweep}
+  End Function
+
   ''' <summary>A component of type T wired to output 0 of the source.</summary>
   Private Shared Function Wired(Of T As {IGH_Component, New})(host As Host, source As IGH_Component) As T
     Dim c = host.Place(Of T)()
@@ -68,17 +78,12 @@ Public Class SurfaceMakerTests
   ''' </summary>
   <Fact>
   Public Sub PipeAndSweepKeepToRailAtCorner()
-    Dim rail As New PolylineCurve({Pt(0, 0, 0), Pt(4, 0, 0), Pt(4, 3, 0)})
     Dim host As New Host()
-    Dim pipe = host.Place(Of Srf.Component_PipeSurface)()
-    host.Feed(pipe, 0, rail) : host.Feed(pipe, 1, 0.5) : host.Feed(pipe, 2, 1)
-    Dim sweep = host.Place(Of Srf.Component_Sweep1)()
-    host.Feed(sweep, 0, rail)
-    host.Feed(sweep, 1, New PolylineCurve({Pt(0, -0.5, -0.5), Pt(0, 0.5, -0.5), Pt(0, 0.5, 0.5), Pt(0, -0.5, 0.5), Pt(0, -0.5, -0.5)}))
+    Dim made = PipeAndSweep(host, New PolylineCurve({Pt(0, 0, 0), Pt(4, 0, 0), Pt(4, 3, 0)}))
     host.Solve()
-    Dim p = Host.Output(Of Brep)(pipe, 0).Single()
+    Dim p = Host.Output(Of Brep)(made(0), 0).Single()
     Near(7.5 * Math.PI, Area(p), 0.0005)
-    Dim s = Host.Output(Of Brep)(sweep, 0).Single()
+    Dim s = Host.Output(Of Brep)(made(1), 0).Single()
     Near(28.0, Area(s), 0.0005)
     Assert.All(Samples(p).Concat(Samples(s)), Sub(q) Assert.True(q.Y >= -0.5001 AndAlso q.X <= 4.5001 AndAlso Math.Abs(q.Z) <= 0.5001, q.ToString()))
   End Sub
@@ -147,5 +152,19 @@ Public Class SurfaceMakerTests
     Dim reach As Double = Stray(Host.Output(Of Brep)(pipes(2), 0).Single(), straight, 0.5)
     Assert.InRange(Stray(Host.Output(Of Brep)(pipes(0), 0).Single(), flat, 0.5), 0, reach + 0.000001)
     Assert.InRange(Stray(Host.Output(Of Brep)(pipes(1), 0).Single(), rising, 0.5), 0, reach + 0.000001)
+  End Sub
+
+  ''' <summary>
+  ''' Along the rail (0,0,0) (3,0,0) (3,4,0) (3,4,5), whose corners fall at a third and two thirds of its domain, a pipe of
+  ''' radius 0.5 with flat caps has area 2 pi r * 12 + 2 pi r^2 = 12.5 pi and a unit square swept has area 4 * 12 = 48.
+  ''' </summary>
+  <Fact>
+  Public Sub AreaOfTubesCreasedOffTheMeasuringGrid()
+    Dim host As New Host()
+    Dim made = PipeAndSweep(host, New PolylineCurve({Pt(0, 0, 0), Pt(3, 0, 0), Pt(3, 4, 0), Pt(3, 4, 5)}))
+    Dim areas = made.Select(Function(m) Wired(Of AC.Component_AreaProperties)(host, m)).ToList()
+    host.Solve()
+    Near(12.5 * Math.PI, Host.Output(Of Double)(areas(0), 0).Single(), 0.00001)
+    Near(48.0, Host.Output(Of Double)(areas(1), 0).Single(), 0.00001)
   End Sub
 End Class

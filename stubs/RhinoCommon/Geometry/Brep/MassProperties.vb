@@ -1,6 +1,6 @@
 ' Stand-in for RhinoCommon (host of Surface Components): area and volume mass properties, integrated exactly over
-' flat triangles: a Brep's faces tessellated (BrepTessellation.FaceTriangles) at two densities and extrapolated
-' (Richardson), planar closed curves' fine polygons (added up over a curve list), a mesh's faces. The errors given are the change from the finer
+' flat triangles: a Brep's faces, split at their creases, tessellated (BrepTessellation.FaceTriangles) at two densities
+' and extrapolated (Richardson), planar closed curves' fine polygons (added up over a curve list), a mesh's faces. The errors given are the change from the finer
 ' tessellation to the extrapolated value (zero on affine faces and on meshes), or from a curve's polygon half as fine.
 ' The overload over a list of curves is in Curves/AreaMassProperties.Curves.vb. The tolerance and the flags of the
 ' Compute overloads are accepted; every moment is always computed.
@@ -57,11 +57,16 @@ Namespace Rhino.Geometry
 
     ''' <summary>The Brep's sums extrapolated from two tessellations, and the finer of them (to measure the error by).</summary>
     Public Shared Sub OfBrep(brep As Brep, solid As Boolean, ByRef best As MassSums, ByRef fine As MassSums)
-      fine = OfBrep(brep, solid, 64)
       Dim flat As Boolean = True
       For Each f As BrepFace In brep.Faces
         flat = flat AndAlso BrepTessellation.IsAffine(f.UnderlyingSurface())
       Next
+      ' a curved face is measured in pieces split at its creases, so that no triangle folds across one
+      If Not flat Then
+        brep = brep.DuplicateBrep()
+        brep.Faces.SplitKinkyFaces(RhinoMath.ToRadians(1))
+      End If
+      fine = OfBrep(brep, solid, 64)
       ' affine faces are tessellated exactly at any density
       best = If(flat, fine, Extrapolate(fine, OfBrep(brep, solid, 32)))
     End Sub
