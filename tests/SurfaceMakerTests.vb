@@ -104,9 +104,9 @@ Public Class SurfaceMakerTests
   End Sub
 
   ''' <summary>
-  ''' Closed rails that start at a corner: a square from (0,0,0) (Pipe, Pipe Variable, and Sweep1 of a circle, all of radius
-  ''' 0.5) and a skew quadrilateral (Pipe) close into solid rings mitered at the start as at the other corners, of volume
-  ''' pi r^2 times the rail's length, with no warning from Volume.
+  ''' Closed rails that start at a corner: a square from (0,0,0) (Pipe, Pipe Variable, and Sweep1 of a circle drawn there
+  ''' square to the first side, all of radius 0.5) and a skew quadrilateral (Pipe) close into solid rings mitered at the
+  ''' start as at the other corners, of volume pi r^2 times the rail's length, with no warning from Volume.
   ''' </summary>
   <Fact>
   Public Sub PipesAndSweepAlongClosedRailsStartedAtCorner()
@@ -118,7 +118,7 @@ Public Class SurfaceMakerTests
     Dim varPipe = host.Place(Of Srf.Component_PipeSurfaceEx)()
     host.Feed(varPipe, 0, square) : host.Feed(varPipe, 1, 0.0) : host.Feed(varPipe, 2, 0.5)
     Dim sweep = host.Place(Of Srf.Component_Sweep1)()
-    host.Feed(sweep, 0, square) : host.Feed(sweep, 1, New ArcCurve(New Circle(New Plane(Pt(2, 0, 0), Vector3d.XAxis), 0.5)))
+    host.Feed(sweep, 0, square) : host.Feed(sweep, 1, New ArcCurve(New Circle(New Plane(Pt(0, 0, 0), Vector3d.XAxis), 0.5)))
     Dim skewPipe = host.Place(Of Srf.Component_PipeSurface)()
     host.Feed(skewPipe, 0, skew) : host.Feed(skewPipe, 1, 0.5)
     Dim makers As IGH_Component() = {pipe, varPipe, sweep, skewPipe}

@@ -229,9 +229,9 @@ Namespace Rhino.Geometry
 
   Friend Module Sweeping
     ''' <summary>
-    ''' Each section is tied to the rail station nearest its centre and kept in that station's rotation-minimizing frame;
-    ''' at every station the neighbouring sections' placements are blended by rail parameter. u runs along the sections,
-    ''' v along the rail.
+    ''' Each section is tied to the rail station nearest its centre and kept in that station's rotation-minimizing frame
+    ''' (at a corner, turned onto the leg the section is drawn square to: SurfaceMaking.SectionFrame); at every station the
+    ''' neighbouring sections' placements are blended by rail parameter. u runs along the sections, v along the rail.
     ''' </summary>
     Function OneRail(rail As Curve, shapes As IEnumerable(Of Curve)) As NurbsSurface
       If rail Is Nothing OrElse shapes Is Nothing Then Return Nothing
@@ -245,7 +245,7 @@ Namespace Rhino.Geometry
                                  Dim row As Point3d() = SurfaceMaking.Row(c, s)
                                  Dim centre As Point3d = New BoundingBox(row).Center
                                  Dim st As Integer = Enumerable.Range(0, pts.Length).OrderBy(Function(i) pts(i).DistanceTo(centre)).First()
-                                 Dim f As Plane = fr(st)
+                                 Dim f As Plane = SurfaceMaking.SectionFrame(fr, rail, t, bt, st, row)
                                  Return New With {.Station = st, .Local = row.Select(Function(p) New Vector3d((p - f.Origin) * f.XAxis, (p - f.Origin) * f.YAxis, (p - f.Origin) * f.ZAxis)).ToArray()}
                                End Function).OrderBy(Function(x) x.Station).ToList()
       Dim rows As New List(Of Point3d())

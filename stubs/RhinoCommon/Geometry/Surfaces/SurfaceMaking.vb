@@ -193,9 +193,7 @@ Namespace Rhino.Geometry
       If breaks Is Nothing Then Return
       Dim orig As Point3d()() = rows.Select(Function(r) r.ToArray()).ToArray()
       Dim planes As New Dictionary(Of Integer, Plane)
-      Dim corners As New List(Of Integer)(breaks)
-      If StartIsKink(rail) Then corners.AddRange({0, s.Length - 1})
-      For Each kb As Integer In corners
+      For Each kb As Integer In Corners(rail, s, breaks)
         Dim k As Point3d = At(rail, s(kb))
         Dim tin As Vector3d = k - Around(rail, s(kb) - h), tout As Vector3d = Around(rail, s(kb) + h) - k
         If Not tin.Unitize() OrElse Not tout.Unitize() Then Continue For
@@ -221,6 +219,35 @@ Namespace Rhino.Geometry
         Next
       Next
     End Sub
+
+    ''' <summary>Indices of the rail's corners among its stations s: the kinks (breaks), and the first and last where a closed rail turns at its start.</summary>
+    Function Corners(rail As Curve, s As Double(), breaks As List(Of Integer)) As List(Of Integer)
+      Dim res As New List(Of Integer)(breaks)
+      If StartIsKink(rail) Then res.AddRange({0, s.Length - 1})
+      Return res
+    End Function
+
+    ''' <summary>
+    ''' The frame to read a section's points in at station i: at a corner, of the station's frame (square to the bisector)
+    ''' and that frame turned onto the incoming or the outgoing leg, the one the points lie flattest in, so that a section
+    ''' drawn square to a leg at the corner is carried as drawn; elsewhere the station's frame.
+    ''' </summary>
+    Function SectionFrame(fr As Plane(), rail As Curve, s As Double(), breaks As List(Of Integer), i As Integer, pts As Point3d()) As Plane
+      Const h As Double = 0.0001
+      Dim f As Plane = fr(i)
+      If Not Corners(rail, s, breaks).Contains(i) Then Return f
+      Dim k As Point3d = At(rail, s(i))
+      Dim best As Plane = f, flat As Double = pts.Sum(Function(p) Math.Abs(f.DistanceTo(p)))
+      For Each leg As Vector3d In {k - Around(rail, s(i) - h), Around(rail, s(i) + h) - k}
+        Dim axis As Vector3d = Vector3d.CrossProduct(f.ZAxis, leg)
+        If Not leg.Unitize() OrElse Not axis.Unitize() Then Continue For
+        Dim g As Plane = f
+        g.Transform(Transform.Rotation(Math.Acos(Math.Max(-1, Math.Min(1, f.ZAxis * leg))), axis, f.Origin))
+        Dim off As Double = pts.Sum(Function(p) Math.Abs(g.DistanceTo(p)))
+        If off < flat Then best = g : flat = off
+      Next
+      Return best
+    End Function
 
     ''' <summary>Column j of rows n0..n1 at the fractional row index x: the cubic through the four nearest rows, straight on past the ends.</summary>
     Private Function ColumnAt(rows As Point3d()(), j As Integer, n0 As Integer, n1 As Integer, x As Double) As Point3d
