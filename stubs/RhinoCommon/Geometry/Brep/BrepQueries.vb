@@ -424,8 +424,8 @@ Namespace Rhino.Geometry
     ''' <summary>
     ''' Parameters of the domain's ends and of the creases of the surface along direction dir: on five iso curves, a
     ''' span of a 64-step grid whose tangents turn by more than angle is halved until the turn stays in one tiny span
-    ''' (a crease) or falls under angle (a smooth bend). Chords too short to have a direction (poles, collapsed edges)
-    ''' are passed over.
+    ''' (a crease, cut at its Corner) or falls under angle (a smooth bend). Chords too short to have a direction (poles,
+    ''' collapsed edges) are passed over.
     ''' </summary>
     Friend Function Creases(f As BrepFace, dir As Integer, angle As Double) As List(Of Double)
       Const N As Integer = 64
@@ -447,11 +447,40 @@ Namespace Rhino.Geometry
     Private Sub Kinks(srf As Surface, dir As Integer, a As Double, b As Double, angle As Double, cuts As List(Of Double))
       If Turn(srf, dir, a, b) <= angle Then Return
       Dim m As Double = (a + b) / 2
-      If b - a < 0.000001 * srf.Domain(dir).Length Then AddCut(cuts, m, srf.Domain(dir)) : Return
+      If b - a < 0.000001 * srf.Domain(dir).Length Then AddCut(cuts, Corner(srf, dir, a, b), srf.Domain(dir)) : Return
       Kinks(srf, dir, a, m, angle, cuts)
       If Turn(srf, dir, m, m) > angle Then AddCut(cuts, m, srf.Domain(dir))
       Kinks(srf, dir, m, b, angle, cuts)
     End Sub
+
+    ''' <summary>
+    ''' The parameter of the kink in the tiny span [a, b]: on the iso curve that turns most, the point x where the line
+    ''' arriving at a (its chord from a - h) and the line leaving b (its chord to b + h) meet, h = b - a, then the parameter
+    ''' that reaches x, halving [a, b] by which line the curve is on. Exact where the curve is straight on both sides, as a
+    ''' polyline is, however it is parameterized.
+    ''' </summary>
+    Private Function Corner(srf As Surface, dir As Integer, a As Double, b As Double) As Double
+      Dim d As Interval = srf.Domain(dir), other As Interval = srf.Domain(1 - dir), h As Double = b - a
+      Dim best As Double = -1, o As Double = 0, u1 As Vector3d, u2 As Vector3d, tiny As Double = TinyChord(srf)
+      For j As Integer = 0 To 4
+        Dim oj As Double = other.ParameterAt(j / 4.0)
+        Dim v1 As Vector3d = Chord(srf, dir, Math.Max(d.T0, a - h), a, oj), v2 As Vector3d = Chord(srf, dir, b, Math.Min(d.T1, b + h), oj)
+        If v1.Length <= tiny OrElse v2.Length <= tiny OrElse Not v1.Unitize() OrElse Not v2.Unitize() OrElse (v1 - v2).Length <= best Then Continue For
+        best = (v1 - v2).Length : o = oj : u1 = v1 : u2 = v2
+      Next
+      Dim c As Double = u1 * u2
+      If best < 0 OrElse 1 - c * c < 0.000000000001 Then Return (a + b) / 2
+      ' x - C(a) from the lines' closest points C(a) + s1 u1 and C(b) + s2 u2
+      Dim ab As Vector3d = Chord(srf, dir, a, b, o)
+      Dim s1 As Double = (u1 * ab - c * (u2 * ab)) / (1 - c * c), s2 As Double = (c * (u1 * ab) - u2 * ab) / (1 - c * c)
+      Dim x As Vector3d = 0.5 * (s1 * u1 + ab + s2 * u2)
+      Dim lo As Double = a, hi As Double = b
+      For it As Integer = 1 To 60
+        Dim m As Double = (lo + hi) / 2
+        If (Chord(srf, dir, a, m, o) - x) * (u1 + u2) < 0 Then lo = m Else hi = m
+      Next
+      Return (lo + hi) / 2
+    End Function
 
     ''' <summary>Adds a cut unless it falls within a tiny span of the last one.</summary>
     Private Sub AddCut(cuts As List(Of Double), t As Double, d As Interval)
@@ -461,9 +490,7 @@ Namespace Rhino.Geometry
     ''' <summary>The largest angle, over five iso curves, between the tangent leaving t0 and the one arriving at t1.</summary>
     Private Function Turn(srf As Surface, dir As Integer, t0 As Double, t1 As Double) As Double
       Dim e As Double = 0.00000001 * srf.Domain(dir).Length, other As Interval = srf.Domain(1 - dir)
-      Dim mid As Point3d = srf.PointAt(srf.Domain(0).Mid, srf.Domain(1).Mid)
-      Dim tiny As Double = 0.000000000001 * (mid.DistanceTo(srf.PointAt(srf.Domain(0).T0, srf.Domain(1).T0)) + mid.DistanceTo(srf.PointAt(srf.Domain(0).T1, srf.Domain(1).T1)))
-      Dim worst As Double = 0
+      Dim tiny As Double = TinyChord(srf), worst As Double = 0
       For j As Integer = 0 To 4
         Dim o As Double = other.ParameterAt(j / 4.0)
         Dim before As Vector3d = Chord(srf, dir, t1 - e, t1, o), after As Vector3d = Chord(srf, dir, t0, t0 + e, o)
@@ -471,6 +498,12 @@ Namespace Rhino.Geometry
         worst = Math.Max(worst, Math.Acos(Math.Max(-1, Math.Min(1, before * after))))
       Next
       Return worst
+    End Function
+
+    ''' <summary>A chord length too short to have a direction (at a pole or a collapsed edge).</summary>
+    Private Function TinyChord(srf As Surface) As Double
+      Dim mid As Point3d = srf.PointAt(srf.Domain(0).Mid, srf.Domain(1).Mid)
+      Return 0.000000000001 * (mid.DistanceTo(srf.PointAt(srf.Domain(0).T0, srf.Domain(1).T0)) + mid.DistanceTo(srf.PointAt(srf.Domain(0).T1, srf.Domain(1).T1)))
     End Function
 
     Private Function Chord(srf As Surface, dir As Integer, t0 As Double, t1 As Double, o As Double) As Vector3d

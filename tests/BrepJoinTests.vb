@@ -1,0 +1,69 @@
+Imports Grasshopper.Kernel
+Imports Rhino.Geometry
+Imports Xunit
+Imports AC = SurfaceComponents.AnalysisComponents
+Imports PC = SurfaceComponents.PrimitiveComponents
+Imports SC = SurfaceComponents.SurfaceComponents
+Imports SO = SurfaceComponents.SolidComponents
+
+''' <summary>Breps of polygons whose corners fall anywhere in their domains: creases, joins along long edges, Boundary Volume's cells.</summary>
+Public Class BrepJoinTests
+  ''' <summary>A closed polyline through the points (x, y pairs) at height z.</summary>
+  Private Shared Function Poly(z As Double, ParamArray xy As Double()) As PolylineCurve
+    Dim pts As New List(Of Point3d)
+    For i As Integer = 0 To xy.Length - 1 Step 2
+      pts.Add(New Point3d(xy(i), xy(i + 1), z))
+    Next
+    pts.Add(pts(0))
+    Return New PolylineCurve(pts)
+  End Function
+
+  ''' <summary>The pentagon P, area 11.75, at height z.</summary>
+  Private Shared Function Penta(Optional z As Double = 0) As PolylineCurve
+    Return Poly(z, 0, 0, 3, 0, 4, 2, 1.5, 3.5, -1, 2)
+  End Function
+
+  Private Shared Function Wire(Of T As {IGH_Component, New})(host As Host, ParamArray sources As IGH_Component()) As T
+    Dim c As T = host.Place(Of T)()
+    For Each s As IGH_Component In sources
+      c.Params.Input(0).AddSource(s.Params.Output(0))
+    Next
+    Return c
+  End Function
+
+  Private Shared Function Extrude(host As Host, base As Object, Optional source As IGH_Component = Nothing) As IGH_Component
+    Dim c = host.Place(Of SC.Component_Extrude)()
+    If source Is Nothing Then host.Feed(c, 0, base) Else c.Params.Input(0).AddSource(source.Params.Output(0))
+    host.Feed(c, 1, New Vector3d(0, 0, 2))
+    Return c
+  End Function
+
+  <Fact>
+  Public Sub ExtrusionsOfPolygonsCreaseOnTheirCorners()
+    Dim host As New Host()
+    Dim walls = Extrude(host, Penta())
+    Dim triangle = Extrude(host, Poly(0, 0, 0, 3, 0, 1, 2.5))
+    Dim parts = Wire(Of AC.Component_DeconstructBrep)(host, walls), tparts = Wire(Of AC.Component_DeconstructBrep)(host, triangle)
+    ' The 3 x 3 square started mid-side, capped, with the box [1,5] x [1,2] x [1,3]: 18 + 8 - 2.
+    Dim square As New PolylineCurve({New Point3d(1.5, 0, 0), New Point3d(3, 0, 0), New Point3d(3, 3, 0), New Point3d(0, 3, 0), New Point3d(0, 0, 0), New Point3d(1.5, 0, 0)})
+    Dim union = Wire(Of SO.Component_BooleanUnion)(host, Wire(Of SC.Component_CapPlanarHoles)(host, Extrude(host, square)))
+    host.Feed(union, 0, Brep.CreateFromBox(New BoundingBox(New Point3d(1, 1, 1), New Point3d(5, 2, 3))))
+    ' P's prism less the box [2,5] x [1,5] x [-1,1]: 23.5 - 2.95.
+    Dim diff = Wire(Of SO.Component_BooleanDifference)(host, Wire(Of SC.Component_CapPlanarHoles)(host, walls))
+    host.Feed(diff, 1, Brep.CreateFromBox(New BoundingBox(New Point3d(2, 1, -1), New Point3d(5, 5, 1))))
+    Dim vu = Wire(Of AC.Component_VolumeProperties)(host, union), vd = Wire(Of AC.Component_VolumeProperties)(host, diff)
+    host.Solve()
+    For Each c In {New With {.Parts = parts, .Curve = Penta(), .Faces = 5}, New With {.Parts = tparts, .Curve = Poly(0, 0, 0, 3, 0, 1, 2.5), .Faces = 3}}
+      Assert.Equal(c.Faces, Host.Output(c.Parts, 0).Count)
+      Dim corners As New List(Of Point3d)(c.Curve.ToPolyline())
+      corners.AddRange(corners.ConvertAll(Function(p) p + New Vector3d(0, 0, 2)))
+      For Each v As Point3d In Host.Output(Of Point3d)(c.Parts, 2)
+        Assert.True(corners.Exists(Function(p) p.DistanceTo(v) <= 0.000000001), $"vertex {v.X:R}, {v.Y:R}, {v.Z:R}")
+      Next
+    Next
+    Assert.True(Host.Output(Of Brep)(union, 0).Single().IsSolid)
+    Assert.Equal(24.0, Host.Output(Of Double)(vu, 0).Single(), 6)
+    Assert.All(Host.Output(Of Brep)(diff, 0), Sub(b) Assert.True(b.IsSolid))
+    Assert.Equal(20.55, Host.Output(Of Double)(vd, 0).Sum(), 6)
+  End Sub
+End Class
