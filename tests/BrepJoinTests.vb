@@ -66,4 +66,60 @@ Public Class BrepJoinTests
     Assert.All(Host.Output(Of Brep)(diff, 0), Sub(b) Assert.True(b.IsSolid))
     Assert.Equal(20.55, Host.Output(Of Double)(vd, 0).Sum(), 6)
   End Sub
+
+  <Fact>
+  Public Sub JoinsMatchEdgesAlongLongEdges()
+    Dim host As New Host()
+    ' P's region extruded by Extrude and Extrude Linear: closed prisms of 7 faces and 2 x 11.75.
+    Dim region = Wire(Of SC.Component_BoundarySurfaces)(host)
+    host.Feed(region, 0, Penta())
+    Dim linear = Wire(Of SC.Component_ExtrudeLinear)(host, region)
+    host.Feed(linear, 2, New Line(Point3d.Origin, New Point3d(0, 0, 2)))
+    Dim prism = Extrude(host, Nothing, region)
+    Dim volumes = Wire(Of AC.Component_VolumeProperties)(host, prism, linear)
+    ' P's walls with its ends joined: 5 + 2 faces, 5 x 3 edges; with the top started on a side it is closed too.
+    Dim top = Wire(Of SC.Component_BoundarySurfaces)(host), sideTop = Wire(Of SC.Component_BoundarySurfaces)(host)
+    host.Feed(top, 0, Penta(2))
+    host.Feed(sideTop, 0, Poly(2, 3.5, 1, 4, 2, 1.5, 3.5, -1, 2, 0, 0, 3, 0))
+    Dim walls = Extrude(host, Penta())
+    Dim join = Wire(Of SC.Component_BrepJoin)(host, walls, region, top), sideJoin = Wire(Of SC.Component_BrepJoin)(host, walls, region, sideTop)
+    Dim parts = Wire(Of AC.Component_DeconstructBrep)(host, join)
+    ' The plane [0,6] x [0,4] split along x = 2 joins again, and merges into one face of 24.
+    Dim plane = host.Place(Of PC.Component_PlaneSurface)()
+    host.Feed(plane, 1, New Interval(0, 6)) : host.Feed(plane, 2, New Interval(0, 4))
+    Dim split = Wire(Of SO.Component_SurfaceCurveSplit)(host, plane)
+    host.Feed(split, 1, New LineCurve(New Point3d(2, -1, 0), New Point3d(2, 5, 0)))
+    Dim halves = Wire(Of SC.Component_BrepJoin)(host, split)
+    Dim merge = Wire(Of SC.Component_MergeCoPlanarFaces)(host, halves)
+    Dim area = Wire(Of AC.Component_AreaProperties)(host, merge)
+    ' The box [0,3] x [0,1] x [0,1] of nine pieces: the front split at x = 1.5, the top at x = 1 and x = 2.
+    Dim box As New List(Of Object)
+    Dim Rect = Sub(a As Point3d, b As Point3d, c As Point3d) box.Add(Brep.CreateFromCornerPoints(a, b, c, a + (c - b), 0.001))
+    For Each x As Double() In {New Double() {0, 1.5}, New Double() {1.5, 3}}
+      Rect(New Point3d(x(0), 0, 0), New Point3d(x(1), 0, 0), New Point3d(x(1), 0, 1))
+    Next
+    For Each x As Double() In {New Double() {0, 1}, New Double() {1, 2}, New Double() {2, 3}}
+      Rect(New Point3d(x(0), 0, 1), New Point3d(x(1), 0, 1), New Point3d(x(1), 1, 1))
+    Next
+    Rect(New Point3d(0, 0, 0), New Point3d(3, 0, 0), New Point3d(3, 1, 0))
+    Rect(New Point3d(0, 1, 0), New Point3d(3, 1, 0), New Point3d(3, 1, 1))
+    Rect(New Point3d(0, 0, 0), New Point3d(0, 1, 0), New Point3d(0, 1, 1))
+    Rect(New Point3d(3, 0, 0), New Point3d(3, 1, 0), New Point3d(3, 1, 1))
+    Dim boxJoin = host.Place(Of SC.Component_BrepJoin)()
+    host.Feed(boxJoin, 0, box.ToArray())
+    host.Solve()
+    For Each b As Brep In Host.Output(Of Brep)(prism, 0).Concat(Host.Output(Of Brep)(linear, 0))
+      Assert.True(b.IsSolid)
+      Assert.Equal(7, b.Faces.Count)
+    Next
+    Assert.Equal({23.5, 23.5}, Host.Output(Of Double)(volumes, 0).Select(Function(v) Math.Round(v, 9)))
+    Assert.Equal({True}, Host.Output(Of Boolean)(join, 1))
+    Assert.Equal({True}, Host.Output(Of Boolean)(sideJoin, 1))
+    Assert.Equal(7, Host.Output(parts, 0).Count)
+    Assert.Equal(15, Host.Output(parts, 1).Count)
+    Assert.Equal(2, Host.Output(Of Brep)(halves, 0).Single().Faces.Count)
+    Assert.Equal(1, Host.Output(Of Integer)(merge, 2).Single())
+    Assert.Equal(24.0, Host.Output(Of Double)(area, 0).Single(), 5)
+    Assert.Equal({True}, Host.Output(Of Boolean)(boxJoin, 1))
+  End Sub
 End Class

@@ -1,7 +1,8 @@
 ' Stand-in for RhinoCommon (host of Surface Components): boundary representations. A Brep holds faces (a surface
 ' each, with trim loops kept as polygons of Point2d in the face's UV space), edges (a 3D curve each, with the trims
 ' that use it), vertices, loops and trims. Edges are matched by sampling within the given tolerance (default 0.01): a
-' naked edge is first split where a naked edge running along part of it ends, and an edge may gather more than two trims.
+' naked edge is first split where a naked edge running along part of it ends or turns off it (polylines at their
+' corners, closed edges at their starts too), and an edge may gather more than two trims.
 Imports System.Collections
 Imports System.Collections.Generic
 
@@ -323,34 +324,49 @@ Namespace Rhino.Geometry
              (ea(0).DistanceTo(eb(1)) <= tolerance AndAlso ea(1).DistanceTo(eb(0)) <= tolerance)
     End Function
 
-    ''' <summary>Splits each naked edge where a naked edge that runs along part of it ends, so the pieces can match.</summary>
+    ''' <summary>
+    ''' Splits each naked edge where a naked edge that runs along part of it ends or turns off it, so the pieces can
+    ''' match: at the other edge's ends (a closed edge's start too) with a side along it, and at its polyline corners with
+    ''' one side along it and the other off it (a side is along it when its point 10 tolerances, at most halfway, from the
+    ''' corner is). Edges are seen as their polylines, a polyline's own corners else its sample polyline, so the corners
+    ''' are exact.
+    ''' </summary>
     Private Sub SplitAtEdgeEnds(tolerance As Double)
-      Const N As Integer = 256
       Dim naked As List(Of BrepEdge) = m_edges.Items.FindAll(Function(e) e.TrimList.Count = 1)
-      Dim fine As New Dictionary(Of BrepEdge, List(Of Point3d)), boxes As New Dictionary(Of BrepEdge, BoundingBox)
+      Dim poly As New Dictionary(Of BrepEdge, List(Of Point3d)), corners As New Dictionary(Of BrepEdge, Boolean), boxes As New Dictionary(Of BrepEdge, BoundingBox)
       For Each e As BrepEdge In naked
-        fine(e) = BrepCurveSampling.Sample(e, N)
-        Dim bb As New BoundingBox(fine(e))
+        Dim pl As Polyline = Nothing
+        corners(e) = e.TryGetPolyline(pl)
+        poly(e) = If(corners(e), New List(Of Point3d)(pl), New List(Of Point3d)(e.Sampled()))
+        Dim bb As New BoundingBox(poly(e))
         bb.Inflate(tolerance)
         boxes(e) = bb
       Next
       For Each a As BrepEdge In naked
-        Dim pa As List(Of Point3d) = fine(a), at As New List(Of Point3d)
+        Dim pa As List(Of Point3d) = poly(a), at As New List(Of Point3d)
+        Dim onA As Func(Of Point3d, Boolean) = Function(q) boxes(a).Contains(q) AndAlso BrepCurveSampling.DistanceToPolyline(q, pa) <= tolerance
         For Each b As BrepEdge In naked
-          Dim pb As List(Of Point3d) = fine(b)
-          If b Is a OrElse pb(0).DistanceTo(pb(N)) <= tolerance OrElse Not boxes(a).Contains(pb(0)) OrElse Not boxes(a).Contains(pb(N)) Then Continue For
-          Dim along As Boolean = True
-          For k As Integer = 0 To N Step 16
-            If BrepCurveSampling.DistanceToPolyline(pb(k), pa) > tolerance Then along = False : Exit For
-          Next
-          If Not along Then Continue For
-          For Each p As Point3d In {pb(0), pb(N)}
-            If p.DistanceTo(pa(0)) > tolerance AndAlso p.DistanceTo(pa(N)) > tolerance AndAlso Not at.Exists(Function(q) q.DistanceTo(p) <= tolerance) Then at.Add(p)
+          Dim pb As List(Of Point3d) = poly(b), last As Integer = pb.Count - 1
+          If b Is a Then Continue For
+          Dim closed As Boolean = pb(0).DistanceTo(pb(last)) <= tolerance
+          For k As Integer = 0 To last
+            Dim isEnd As Boolean = (k = 0 OrElse k = last)
+            If (Not isEnd AndAlso Not corners(b)) OrElse (closed AndAlso k = last) Then Continue For
+            Dim p As Point3d = pb(k)
+            If p.DistanceTo(pa(0)) <= tolerance OrElse p.DistanceTo(pa(pa.Count - 1)) <= tolerance OrElse at.Exists(Function(q) q.DistanceTo(p) <= tolerance) OrElse Not onA(p) Then Continue For
+            Dim k0 As Integer = If(k > 0, k - 1, If(closed, last - 1, -1)), k1 As Integer = If(k < last, k + 1, -1)
+            Dim before As Boolean = k0 >= 0 AndAlso onA(Toward(p, pb(k0), 10 * tolerance)), after As Boolean = k1 >= 0 AndAlso onA(Toward(p, pb(k1), 10 * tolerance))
+            If If(isEnd, before OrElse after, before <> after) Then at.Add(p)
           Next
         Next
         If at.Count > 0 Then SplitEdge(a, at)
       Next
     End Sub
+
+    ''' <summary>The point the given distance from p toward q, but no further than halfway.</summary>
+    Private Shared Function Toward(p As Point3d, q As Point3d, distance As Double) As Point3d
+      Return p + Math.Min(0.5, distance / Math.Max(p.DistanceTo(q), distance)) * (q - p)
+    End Function
 
     ''' <summary>Replaces a naked edge and its trim by pieces that end at the given points, each edge the surface traced along its trim.</summary>
     Private Sub SplitEdge(e As BrepEdge, at As List(Of Point3d))
