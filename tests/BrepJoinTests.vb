@@ -122,4 +122,38 @@ Public Class BrepJoinTests
     Assert.Equal(24.0, Host.Output(Of Double)(area, 0).Single(), 5)
     Assert.Equal({True}, Host.Output(Of Boolean)(boxJoin, 1))
   End Sub
+
+  <Fact>
+  Public Sub BoundaryVolumeGivesTheCellsThatFacesDivide()
+    ' Plane Surfaces on the faces of the box [0,4] x [0,2] x [0,3], 6 x 6 about their centres, and one at x = 1.
+    Dim host As New Host()
+    Dim sheets = host.Place(Of PC.Component_PlaneSurface)()
+    Dim planes As New List(Of Object)
+    For Each n As Vector3d In {Vector3d.XAxis, Vector3d.YAxis, Vector3d.ZAxis}
+      For Each side As Double In {-1.0, 1.0}
+        planes.Add(New Plane(New Point3d(2, 1, 1.5) + side * (n * New Vector3d(2, 1, 1.5)) * n, n))
+      Next
+    Next
+    host.Feed(sheets, 0, planes.ToArray())
+    host.Feed(sheets, 1, New Interval(-3, 3)) : host.Feed(sheets, 2, New Interval(-3, 3))
+    Dim box = Wire(Of SO.Component_CreateSolid)(host, sheets)
+    Dim parts = Wire(Of AC.Component_DeconstructBrep)(host, box)
+    Dim cells = Wire(Of SO.Component_CreateSolid)(host, sheets)
+    host.Feed(cells, 0, Brep.CreateFromSurface(New PlaneSurface(New Plane(New Point3d(1, 1, 1.5), Vector3d.XAxis), New Interval(-3, 3), New Interval(-3, 3))))
+    ' A Sphere 4Pt unit ball about (1, 1, 1) halved by a plane through its centre: 2 pi / 3.
+    Dim ball = host.Place(Of PC.Component_Sphere4Pt)()
+    host.Feed(ball, 0, New Point3d(2, 1, 1)) : host.Feed(ball, 1, New Point3d(0, 1, 1))
+    host.Feed(ball, 2, New Point3d(1, 2, 1)) : host.Feed(ball, 3, New Point3d(1, 1, 2))
+    Dim half = host.Place(Of SO.Component_CreateSolid)()
+    half.Params.Input(0).AddSource(ball.Params.Output(2))
+    host.Feed(half, 0, Brep.CreateFromSurface(New PlaneSurface(New Plane(New Point3d(1, 1, 1), Vector3d.ZAxis), New Interval(-2, 2), New Interval(-2, 2))))
+    Dim volumes = Wire(Of AC.Component_VolumeProperties)(host, box, cells, half)
+    host.Solve()
+    Assert.Equal({6, 12, 8}, {0, 1, 2}.Select(Function(i) Host.Output(parts, i).Count))
+    Dim v As List(Of Double) = Host.Output(Of Double)(volumes, 0)
+    Assert.Equal(24.0, v(0), 9)
+    Assert.Contains(Math.Round(v(1), 9), {6.0, 18.0})
+    Assert.Equal(6, Host.Output(Of Brep)(cells, 0).Single().Faces.Count)
+    Assert.InRange(v(2), 2 * Math.PI / 3 * 0.999, 2 * Math.PI / 3 * 1.001)
+  End Sub
 End Class

@@ -1,4 +1,4 @@
-' Stand-in for RhinoCommon (host of Surface Components): the Brep side of intersections and booleans: tessellated faces with their UV, and Breps of planar faces built from CSG polygons.
+' Stand-in for RhinoCommon (host of Surface Components): the Brep side of intersections and booleans: tessellated faces with their UV, and Breps of planar faces built from CSG polygons (a vertex that every face boundary through it runs straight through is dropped).
 Namespace Rhino.Geometry
   Friend NotInheritable Class BrepOpsCore
     Private Sub New()
@@ -169,6 +169,7 @@ Namespace Rhino.Geometry
       Next
       ' One face per group: its boundary is the sides not cancelled by a reverse side in the group.
       Dim brep As New Brep()
+      Dim boundaries As New List(Of List(Of List(Of Integer))), faceNormals As New List(Of Vector3d)
       For Each g As List(Of Integer) In groups.Values
         Dim count As New Dictionary(Of Long, Integer)
         For Each li As Integer In g
@@ -212,7 +213,24 @@ Namespace Rhino.Geometry
           End While
         Next
         If boundary.Count = 0 Then Continue For
-        AddPlanarFace(brep, boundary, normals(g(0)), verts)
+        boundaries.Add(boundary) : faceNormals.Add(normals(g(0)))
+      Next
+      ' A vertex that every boundary through it runs straight through (a T-junction mended on the polygons) is no corner.
+      Dim corner As New HashSet(Of Integer)
+      For Each boundary As List(Of List(Of Integer)) In boundaries
+        For Each lp As List(Of Integer) In boundary
+          For k As Integer = 0 To lp.Count - 1
+            Dim p As Point3d = verts(lp((k + lp.Count - 1) Mod lp.Count)), q As Point3d = verts(lp((k + 1) Mod lp.Count)), v As Point3d = verts(lp(k))
+            If (v - p) * (q - v) <= 0 OrElse v.DistanceTo(BrepCurveSampling.ClosestOnSegment(v, p, q)) > tol Then corner.Add(lp(k))
+          Next
+        Next
+      Next
+      For fi As Integer = 0 To boundaries.Count - 1
+        For Each lp As List(Of Integer) In boundaries(fi)
+          lp.RemoveAll(Function(i) Not corner.Contains(i))
+        Next
+        boundaries(fi).RemoveAll(Function(lp) lp.Count < 3)
+        If boundaries(fi).Count > 0 Then AddPlanarFace(brep, boundaries(fi), faceNormals(fi), verts)
       Next
       ' Share edges between the two faces whose sides run between the same two vertices.
       Dim firstEdge As New Dictionary(Of Long, BrepEdge)
