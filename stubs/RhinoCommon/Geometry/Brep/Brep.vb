@@ -495,8 +495,11 @@ Namespace Rhino.Geometry
         While stack.Count > 0
           Dim f As BrepFace = stack.Pop()
           group.Add(f.FaceIndex)
-          For Each g As Integer In f.AdjacentFaces()
-            If seen.Add(m_faces(g)) Then stack.Push(m_faces(g))
+          For Each t As BrepTrim In f.m_loops.SelectMany(Function(lp) lp.m_trims)
+            If t.m_edge Is Nothing Then Continue For
+            For Each o As BrepTrim In t.m_edge.TrimList
+              If seen.Add(o.Face) Then stack.Push(o.Face)
+            Next
           Next
         End While
         group.Sort()

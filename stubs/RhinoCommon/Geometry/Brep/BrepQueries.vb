@@ -373,7 +373,11 @@ Namespace Rhino.Geometry
       Return segs
     End Function
 
-    ''' <summary>Curves chained end to end into closed loops (within tolerance); curves left over are dropped.</summary>
+    ''' <summary>
+    ''' Curves chained end to end into closed loops: each step takes the curve with an end nearest the tip (within
+    ''' tolerance), unless the loop's start is nearer, which closes it; so curves shorter than the tolerance chain in
+    ''' order. Curves left over are dropped.
+    ''' </summary>
     Friend Function ChainLoops(curves As List(Of Curve), tolerance As Double) As List(Of List(Of Brep.LoopPart))
       Dim loops As New List(Of List(Of Brep.LoopPart))
       Dim left As New List(Of Curve)(curves)
@@ -382,24 +386,20 @@ Namespace Rhino.Geometry
         left.RemoveAt(0)
         Dim parts As New List(Of Brep.LoopPart) From {New Brep.LoopPart(first, False)}
         Dim start As Point3d = first.PointAt(first.Domain.T0), tip As Point3d = first.PointAt(first.Domain.T1)
-        While tip.DistanceTo(start) > tolerance
-          Dim found As Boolean = False
+        Do
+          Dim best As Integer = -1, bestD As Double = Double.MaxValue, reversed As Boolean = False
           For i As Integer = 0 To left.Count - 1
             Dim c As Curve = left(i)
-            Dim s As Point3d = c.PointAt(c.Domain.T0), e As Point3d = c.PointAt(c.Domain.T1)
-            If s.DistanceTo(tip) <= tolerance Then
-              parts.Add(New Brep.LoopPart(c, False)) : tip = e
-            ElseIf e.DistanceTo(tip) <= tolerance Then
-              parts.Add(New Brep.LoopPart(c, True)) : tip = s
-            Else
-              Continue For
-            End If
-            left.RemoveAt(i)
-            found = True
-            Exit For
+            Dim ds As Double = c.PointAt(c.Domain.T0).DistanceTo(tip), de As Double = c.PointAt(c.Domain.T1).DistanceTo(tip)
+            If ds < bestD Then best = i : bestD = ds : reversed = False
+            If de < bestD Then best = i : bestD = de : reversed = True
           Next
-          If Not found Then Exit While
-        End While
+          If bestD > tolerance OrElse bestD >= tip.DistanceTo(start) Then Exit Do
+          Dim nc As Curve = left(best)
+          parts.Add(New Brep.LoopPart(nc, reversed))
+          tip = If(reversed, nc.PointAt(nc.Domain.T0), nc.PointAt(nc.Domain.T1))
+          left.RemoveAt(best)
+        Loop
         If tip.DistanceTo(start) <= tolerance Then loops.Add(parts)
       End While
       Return loops

@@ -1,6 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): the Brep's own small geometry: an affine planar patch, a curve
 ' traced over a surface (or a plain polyline), curve sampling, and the tessellation of Brep faces into 3D triangles
-' clipped by their trims (BrepTessellation.FaceTriangles), which measures and meshing share.
+' clipped by their trims (BrepTessellation.FaceTriangles), which measures and meshing share; StitchedFaces gives faces
+' that share an edge the same points along it, for the solid operations.
 Imports System.Collections.Generic
 
 Namespace Rhino.Geometry
@@ -183,6 +184,13 @@ Namespace Rhino.Geometry
     ''' <summary>Whether two curves run along each other within tolerance, and whether in the same direction.</summary>
     Friend Function Coincide(a As Curve, b As Curve, tolerance As Double, ByRef sameDirection As Boolean) As Boolean
       Const N As Integer = 64
+      ' two straight segments: exactly when their ends pair up within tolerance
+      Dim la As Polyline = Nothing, lb As Polyline = Nothing
+      If a.TryGetPolyline(la) AndAlso b.TryGetPolyline(lb) AndAlso la.Count = 2 AndAlso lb.Count = 2 Then
+        Dim same As Double = Math.Max(la(0).DistanceTo(lb(0)), la(1).DistanceTo(lb(1))), other As Double = Math.Max(la(0).DistanceTo(lb(1)), la(1).DistanceTo(lb(0)))
+        sameDirection = same <= other
+        Return Math.Min(same, other) <= tolerance
+      End If
       Dim pa As List(Of Point3d) = Sample(a, N), pb As List(Of Point3d) = Sample(b, N)
       Dim aClosed As Boolean = pa(0).DistanceTo(pa(N)) <= tolerance, bClosed As Boolean = pb(0).DistanceTo(pb(N)) <= tolerance
       If aClosed <> bClosed Then Return False
@@ -264,6 +272,97 @@ Namespace Rhino.Geometry
         Next
       Next
       Return result
+    End Function
+
+    ''' <summary>
+    ''' Every face's triangles (FaceTriangles), stitched along the Brep's edges: each face's rim along an edge takes the
+    ''' points that the other faces on that edge have along it, each put in its nearest rim side (whose triangle is split
+    ''' into a fan), so faces that share an edge share its points, a planar cap's sampled rim and its curved wall's alike.
+    ''' </summary>
+    Friend Function StitchedFaces(brep As Brep, divisions As Integer) As List(Of FaceTessellation)
+      Dim faces As New List(Of FaceTessellation), owners As New List(Of Dictionary(Of (Integer, Integer), Integer))
+      Dim rims As New Dictionary(Of BrepTrim, List(Of (Integer, Integer))), faceOf As New Dictionary(Of BrepTrim, Integer)
+      Dim box As BoundingBox = BoundingBox.Empty
+      For Each f As BrepFace In brep.Faces
+        Dim t As FaceTessellation = FaceTriangles(f, divisions)
+        Dim owner As New Dictionary(Of (Integer, Integer), Integer)
+        For ti As Integer = 0 To t.Triangles.Count - 1
+          For k As Integer = 0 To 2
+            owner((t.Triangles(ti)(k), t.Triangles(ti)((k + 1) Mod 3))) = ti
+          Next
+        Next
+        box.Union(New BoundingBox(t.Points))
+        ' a trim's rim: the sides of one triangle only whose ends and middle lie on the trim in UV
+        Dim boundary As List(Of (Integer, Integer)) = owner.Keys.Where(Function(sd) Not owner.ContainsKey((sd.Item2, sd.Item1))).ToList()
+        Dim eps As Double = 0.000000001 * (f.Domain(0).Length + f.Domain(1).Length)
+        For Each lp As BrepLoop In f.Loops
+          For Each tr As BrepTrim In lp.Trims
+            If tr.Edge Is Nothing Then Continue For
+            Dim uv As List(Of Point3d) = tr.m_uv.ConvertAll(Function(p) New Point3d(p.X, p.Y, 0))
+            Dim onTrim As Func(Of Point2d, Boolean) = Function(p) BrepCurveSampling.DistanceToPolyline(New Point3d(p.X, p.Y, 0), uv) <= eps
+            rims(tr) = boundary.FindAll(Function(sd) onTrim(t.UV(sd.Item1)) AndAlso onTrim(t.UV(sd.Item2)) AndAlso onTrim(Mid(t.UV(sd.Item1), t.UV(sd.Item2))))
+            faceOf(tr) = faces.Count
+          Next
+        Next
+        faces.Add(t) : owners.Add(owner)
+      Next
+      Dim same As Double = RhinoMath.SqrtEpsilon * (1 + If(box.IsValid, box.Diagonal.Length, 0))
+      ' for each face, the points to put in each rim side: those the edge's other trims have and this one lacks
+      Dim inserts As New List(Of Dictionary(Of (Integer, Integer), List(Of Point3d)))
+      For Each t As FaceTessellation In faces
+        inserts.Add(New Dictionary(Of (Integer, Integer), List(Of Point3d)))
+      Next
+      ' a rim's points; inner ones only (on two of its sides), as the ends are the edge's vertices, which each face has already
+      Dim rimPoints As Func(Of BrepTrim, Boolean, List(Of Point3d)) =
+        Function(tr, inner) rims(tr).SelectMany(Function(sd) {sd.Item1, sd.Item2}).GroupBy(Function(i) i).Where(Function(g) Not inner OrElse g.Count() = 2).Select(Function(g) faces(faceOf(tr)).Points(g.Key)).ToList()
+      For Each e As BrepEdge In brep.Edges
+        For Each ta As BrepTrim In e.TrimList
+          If Not rims.ContainsKey(ta) OrElse rims(ta).Count = 0 Then Continue For
+          Dim t As FaceTessellation = faces(faceOf(ta)), into As Dictionary(Of (Integer, Integer), List(Of Point3d)) = inserts(faceOf(ta))
+          Dim own As List(Of Point3d) = rimPoints(ta, False)
+          For Each tb As BrepTrim In e.TrimList
+            If tb Is ta OrElse Not rims.ContainsKey(tb) Then Continue For
+            For Each q As Point3d In rimPoints(tb, True)
+              If own.Exists(Function(p) p.DistanceTo(q) <= same) Then Continue For
+              Dim best As (Integer, Integer) = rims(ta)(0), bestD As Double = Double.MaxValue
+              For Each sd As (Integer, Integer) In rims(ta)
+                Dim d As Double = q.DistanceTo(BrepCurveSampling.ClosestOnSegment(q, t.Points(sd.Item1), t.Points(sd.Item2)))
+                If d < bestD Then bestD = d : best = sd
+              Next
+              If Not into.ContainsKey(best) Then into(best) = New List(Of Point3d)
+              If Not into(best).Exists(Function(p) p.DistanceTo(q) <= same) Then into(best).Add(q)
+            Next
+          Next
+        Next
+      Next
+      ' each side with points: its triangle (i, j, k) becomes the fan i, q1, ..., qn, j about k
+      For fi As Integer = 0 To faces.Count - 1
+        Dim t As FaceTessellation = faces(fi), owner As Dictionary(Of (Integer, Integer), Integer) = owners(fi)
+        For Each kv As KeyValuePair(Of (Integer, Integer), List(Of Point3d)) In inserts(fi)
+          Dim i As Integer = kv.Key.Item1, j As Integer = kv.Key.Item2
+          Dim a As Point3d = t.Points(i), ab As Vector3d = t.Points(j) - a
+          Dim along As Func(Of Point3d, Double) = Function(q) ((q - a) * ab) / (ab * ab)
+          Dim tri As Integer() = t.Triangles(owner((i, j)))
+          Dim k As Integer = tri((Array.IndexOf(tri, j) + 1) Mod 3)
+          Dim chain As New List(Of Integer) From {i}
+          For Each q As Point3d In kv.Value.OrderBy(along)
+            Dim s As Double = Math.Max(0, Math.Min(1, along(q)))
+            t.UV.Add(New Point2d(t.UV(i).X + s * (t.UV(j).X - t.UV(i).X), t.UV(i).Y + s * (t.UV(j).Y - t.UV(i).Y)))
+            t.Points.Add(q)
+            chain.Add(t.Points.Count - 1)
+          Next
+          chain.Add(j)
+          Dim slot As Integer = owner((i, j))
+          For m As Integer = 0 To chain.Count - 2
+            Dim nt As Integer() = {chain(m), chain(m + 1), k}
+            If m > 0 Then slot = t.Triangles.Count : t.Triangles.Add(nt) Else t.Triangles(slot) = nt
+            For n As Integer = 0 To 2
+              owner((nt(n), nt((n + 1) Mod 3))) = slot
+            Next
+          Next
+        Next
+      Next
+      Return faces
     End Function
 
     Private Sub Split(t As Point2d(), limit As Double, du As Double, dv As Double, depth As Integer, into As List(Of Point2d()))
@@ -432,7 +531,8 @@ Namespace Rhino.Geometry
         scale = Math.Max(scale, Math.Max(Math.Abs(p.X), Math.Abs(p.Y)))
       Next
       Dim eps As Double = 0.000000000001 * (scale + 1) ^ 2
-      Dim guard As Integer = 0
+      ' the search for the next ear starts past the last one cut, so ears go round the polygon and no corner gathers a fan of slivers
+      Dim guard As Integer = 0, start As Integer = 0
       While idx.Count > 3 AndAlso guard < 100000
         guard += 1
         Dim found As Boolean = False
@@ -442,7 +542,8 @@ Namespace Rhino.Geometry
         For k As Integer = 0 To idx.Count - 1
           If Cross(poly(idx((k + idx.Count - 1) Mod idx.Count)), poly(idx(k)), poly(idx((k + 1) Mod idx.Count))) <= eps Then reflex.Add(idx(k))
         Next
-        For k As Integer = 0 To idx.Count - 1
+        For s As Integer = 0 To idx.Count - 1
+          Dim k As Integer = (start + s) Mod idx.Count
           Dim a As Point2d = poly(idx((k + idx.Count - 1) Mod idx.Count)), b As Point2d = poly(idx(k)), c As Point2d = poly(idx((k + 1) Mod idx.Count))
           Dim cr As Double = Cross(a, b, c)
           If cr > bestC Then bestC = cr : bestI = k
@@ -450,6 +551,7 @@ Namespace Rhino.Geometry
             ' a spike or a straight run: drop the middle point without a triangle
             idx.RemoveAt(k)
             found = True
+            start = k
             Exit For
           End If
           If cr < 0 Then Continue For
@@ -463,6 +565,7 @@ Namespace Rhino.Geometry
           tris.Add({a, b, c})
           idx.RemoveAt(k)
           found = True
+          start = k + 1
           Exit For
         Next
         If Not found Then

@@ -1,15 +1,28 @@
 ' Stand-in for RhinoCommon (host of Surface Components): Brep.CreateSolid, the closed regions that Breps bound, on their tessellation.
 ' Each Brep is cut by the others (as BSP half-spaces) into pieces; pieces with a free side that no piece of another Brep shares are
 ' dropped until none is left; the rest are wound alike, turned outward and built into Breps of planar faces. Only closed results
-' are returned. Curved inputs whose tessellation leaves cracks between triangles may yield nothing.
+' are returned. Inputs are tessellated together, their edges matched within tolerance, so a curved face and a planar cap that meet
+' at an edge share its points.
 Namespace Rhino.Geometry
   Partial Public Class Brep
     Public Shared Function CreateSolid(breps As IEnumerable(Of Brep), tolerance As Double) As Brep()
+      Dim tol As Double = Math.Max(tolerance, 0.000001)
+      ' The inputs' faces in one Brep whose edges are matched, so faces of two inputs that meet at an edge share its points.
+      Dim joint As New Brep(), inputOf As New Dictionary(Of BrepFace, Integer)
       Dim inputs As New List(Of List(Of Point3d()))
       For Each b As Brep In breps
-        If b IsNot Nothing Then inputs.Add(BrepOpsCore.Polygons(b, BrepOpsCore.Divisions))
+        If b Is Nothing Then Continue For
+        Dim first As Integer = joint.Faces.Count
+        joint.Append(b)
+        For fi As Integer = first To joint.Faces.Count - 1
+          inputOf(joint.Faces(fi)) = inputs.Count
+        Next
+        inputs.Add(New List(Of Point3d()))
       Next
-      Dim tol As Double = Math.Max(tolerance, 0.000001)
+      joint.MatchEdges(tol)
+      For Each t As BrepOpsCore.TessTri In BrepOpsCore.Tessellate(joint, BrepOpsCore.Divisions)
+        inputs(inputOf(t.Face)).Add(t.P)
+      Next
       ' Pieces: the connected polygons of one input that lie on one side of each other input.
       Dim owner As New List(Of Integer), pieceOf As New List(Of Integer), all As New List(Of Point3d())
       Dim pieceCount As Integer = 0

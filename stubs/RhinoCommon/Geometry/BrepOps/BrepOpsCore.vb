@@ -1,4 +1,4 @@
-' Stand-in for RhinoCommon (host of Surface Components): the Brep side of intersections and booleans: tessellated faces with their UV, and Breps of planar faces built from CSG polygons.
+' Stand-in for RhinoCommon (host of Surface Components): the Brep side of intersections and booleans: tessellated faces with their UV (stitched, so faces that share an edge share its points), and Breps of planar faces built from CSG polygons.
 Namespace Rhino.Geometry
   Friend NotInheritable Class BrepOpsCore
     Private Sub New()
@@ -15,8 +15,9 @@ Namespace Rhino.Geometry
 
     Friend Shared Function Tessellate(brep As Brep, divisions As Integer) As List(Of TessTri)
       Dim r As New List(Of TessTri)
-      For Each f As BrepFace In brep.Faces
-        Dim t As FaceTessellation = BrepTessellation.FaceTriangles(f, divisions)
+      Dim faces As List(Of FaceTessellation) = BrepTessellation.StitchedFaces(brep, divisions)
+      For fi As Integer = 0 To faces.Count - 1
+        Dim t As FaceTessellation = faces(fi), f As BrepFace = brep.Faces(fi)
         For Each ids As Integer() In t.Triangles
           r.Add(New TessTri With {.P = {t.Points(ids(0)), t.Points(ids(1)), t.Points(ids(2))}, .UV = {t.UV(ids(0)), t.UV(ids(1)), t.UV(ids(2))}, .Face = f})
         Next
