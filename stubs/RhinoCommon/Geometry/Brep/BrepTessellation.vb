@@ -101,6 +101,16 @@ Namespace Rhino.Geometry
       Return True
     End Function
 
+    ''' <summary>Its UV points when it traces srf (the two surfaces meet at each of them), else Nothing.</summary>
+    Friend Function UVOn(srf As Surface) As List(Of Point2d)
+      If m_srf Is Nothing Then Return Nothing
+      For Each p As Point3d In m_pts
+        Dim a As Point3d = m_srf.PointAt(p.X, p.Y)
+        If a.DistanceTo(srf.PointAt(p.X, p.Y)) > 0.000000001 * (1 + Math.Abs(a.X) + Math.Abs(a.Y) + Math.Abs(a.Z)) Then Return Nothing
+      Next
+      Return m_pts.ConvertAll(Function(p) New Point2d(p.X, p.Y))
+    End Function
+
     ''' <summary>Each segment's ends, with 256 steps between on a curved surface.</summary>
     Friend Overrides Function SampleParameters() As List(Of Double)
       Dim steps As Integer = If(m_srf Is Nothing OrElse BrepTessellation.IsAffine(m_srf), 1, 256)
@@ -232,7 +242,8 @@ Namespace Rhino.Geometry
   Friend Module BrepTessellation
     ''' <summary>
     ''' The face's trimmed region in UV cut into triangles (the loops are exact polygon edges), then, unless the
-    ''' surface is affine in (u, v), split evenly until no triangle spans more than 1/divisions of the domain in u or v.
+    ''' surface is affine in (u, v), split evenly until no triangle spans more than 1/divisions of the domain in u or v
+    ''' (one with a corner over 150 degrees first cut in two from that corner).
     ''' </summary>
     Friend Function FaceTriangles(face As BrepFace, divisions As Integer) As FaceTessellation
       Dim result As New FaceTessellation()
@@ -278,6 +289,19 @@ Namespace Rhino.Geometry
         into.Add(t)
         Return
       End If
+      For k As Integer = 0 To 2
+        Dim a As Point2d = t(k), b As Point2d = t((k + 1) Mod 3), c As Point2d = t((k + 2) Mod 3)
+        Dim ux As Double = a.X - c.X, uy As Double = a.Y - c.Y, vx As Double = b.X - c.X, vy As Double = b.Y - c.Y
+        If ux * vx + uy * vy < -0.866 * Math.Sqrt((ux * ux + uy * uy) * (vx * vx + vy * vy)) Then
+          ' A corner over 150 degrees is first cut square to its opposite side: quartered as it is, such a triangle's
+          ' flat pieces would lie side by side across a curved surface and add area.
+          Dim s As Double = -(ux * (b.X - a.X) + uy * (b.Y - a.Y)) / ((b.X - a.X) ^ 2 + (b.Y - a.Y) ^ 2)
+          Dim f As New Point2d(a.X + s * (b.X - a.X), a.Y + s * (b.Y - a.Y))
+          Split({a, f, c}, limit, du, dv, depth + 1, into)
+          Split({f, b, c}, limit, du, dv, depth + 1, into)
+          Return
+        End If
+      Next
       Dim m As Point2d() = {Mid(t(0), t(1)), Mid(t(1), t(2)), Mid(t(2), t(0))}
       Split({t(0), m(0), m(2)}, limit, du, dv, depth + 1, into)
       Split({m(0), t(1), m(1)}, limit, du, dv, depth + 1, into)

@@ -1,5 +1,5 @@
 ' Stand-in for RhinoCommon (host of Surface Components): curves on Brep faces: Curve.PullToBrepFace and BrepFace.Split by curves.
-' Curves go to the face's UV space by closest points at their samples (at least 128), cut where they cross the seam of a closed surface. Split cuts the face's trim region with Clipper2 along each curve widened to a sliver of 1e-7 of the UV box's size, so piece edges sit within that of the curve. The tolerances are accepted and ignored.
+' Curves go to the face's UV space by closest points at their samples (at least 128), or, traced on the face's own surface (as pulled curves are), by their UV points; they are cut where they cross the seam of a closed surface. Split cuts the face's trim region with Clipper2 along each curve widened to a sliver of 1e-7 of the UV box's size, the slivers united first so that where two meet or cross they cut as one, so piece edges sit within that of the curve. The tolerances are accepted and ignored.
 Imports Clipper2Lib
 
 Namespace Rhino.Geometry
@@ -86,7 +86,9 @@ Namespace Rhino.Geometry
       For Each c As Curve In curves
         If c Is Nothing Then Continue For
         ' A curve across the seam of a closed direction cuts as open pieces.
-        Dim parts As List(Of List(Of Point2d)) = SeamPieces(c.PullToUV(Me))
+        Dim traced As BrepTraceCurve = TryCast(c, BrepTraceCurve)
+        Dim uv As List(Of Point2d) = If(traced Is Nothing, Nothing, traced.UVOn(UnderlyingSurface()))
+        Dim parts As List(Of List(Of Point2d)) = SeamPieces(If(uv, c.PullToUV(Me)))
         Dim closed As Boolean = c.IsClosed AndAlso parts.Count = 1 AndAlso Math.Abs(parts(0)(0).X - parts(0).Last().X) + Math.Abs(parts(0)(0).Y - parts(0).Last().Y) <= 0.000000001 * size
         For Each piece As List(Of Point2d) In parts
           Dim path As New PathD(piece.Select(toUnit))
@@ -101,7 +103,8 @@ Namespace Rhino.Geometry
         Next
       Next
       If cuts.Count = 0 Then Return Nothing
-      Dim pieces As PathsD = Clipper.Difference(region, cuts, FillRule.EvenOdd, 8)
+      ' Slivers that overlap where two pieces of a cut meet stay one cut.
+      Dim pieces As PathsD = Clipper.Difference(region, Clipper.Union(cuts, New PathsD(), FillRule.NonZero, 8), FillRule.EvenOdd, 8)
       Dim outers As List(Of PathD) = pieces.Where(Function(p) Clipper.Area(p) > 1.0E-09).ToList()
       If outers.Count = 0 Then Return Nothing
       Dim groups As List(Of List(Of PathD)) = outers.Select(Function(o) New List(Of PathD) From {o}).ToList()
