@@ -19,13 +19,19 @@ Public Class CurvedSurfaceTests
     Return New Sphere(Plane.WorldXY, r).ToNurbsSurface()
   End Function
 
+  ''' <summary>Sphere 4Pt through the points at r along +X, +Y, +Z and -X from centre c.</summary>
+  Private Shared Function Sphere4Pt(host As Host, c As Point3d, r As Double) As Prim.Component_Sphere4Pt
+    Dim fit = host.Place(Of Prim.Component_Sphere4Pt)()
+    host.Feed(fit, 0, c + r * Vector3d.XAxis) : host.Feed(fit, 1, c + r * Vector3d.YAxis)
+    host.Feed(fit, 2, c + r * Vector3d.ZAxis) : host.Feed(fit, 3, c - r * Vector3d.XAxis)
+    Return fit
+  End Function
+
   ''' <summary>Brep Closest Point (and its obsolete form) on the Sphere 4Pt sphere of radius 2, Surface Closest Point on a sphere of radius 5: the foot is r·p/|p|, the distance ||p| - r|, the normal p/|p|.</summary>
   <Fact>
   Public Sub ClosestPointsOnSpheresAreExact()
     Dim host As New Host()
-    Dim fit = host.Place(Of Prim.Component_Sphere4Pt)()
-    host.Feed(fit, 0, New Point3d(2, 0, 0)) : host.Feed(fit, 1, New Point3d(0, 2, 0))
-    host.Feed(fit, 2, New Point3d(0, 0, 2)) : host.Feed(fit, 3, New Point3d(-2, 0, 0))
+    Dim fit = Sphere4Pt(host, Point3d.Origin, 2)
     Dim cp = host.Place(Of AC.Component_BRepClosestPoint)()
     Dim old = host.Place(Of AC.Component_BRepClosestPoint_OBSOLETE)()
     Dim srf = host.Place(Of AC.Component_SurfaceClosestPoint)()
@@ -116,5 +122,53 @@ Public Class CurvedSurfaceTests
     Assert.Equal(2, hits.Count)
     Near(New Point3d(-x, 0, 4.99), hits(0))
     Near(New Point3d(x, 0, 4.99), hits(1))
+  End Sub
+
+  ''' <summary>
+  ''' On the Sphere 4Pt sphere of centre (1,2,3), radius 3, at its poles (v = pi/2 and -pi/2, several u): Evaluate Surface
+  ''' (and its obsolete form) gives the normals +Z and -Z, Offset Surface by 1 the points (1,2,7) and (1,2,-1), Surface
+  ''' Curvature G = 1/9 and M = -1/3; Surface | Curve and Brep | Curve of the axis hit both poles, normals -Z and +Z.
+  ''' </summary>
+  <Fact>
+  Public Sub SpherePolesHaveNormalsAndCurvature()
+    Dim host As New Host()
+    Dim fit = Sphere4Pt(host, New Point3d(1, 2, 3), 3)
+    Dim uvs As Object() = {New Point3d(1, Math.PI / 2, 0), New Point3d(0, -Math.PI / 2, 0), New Point3d(4, Math.PI / 2, 0), New Point3d(2.5, -Math.PI / 2, 0), New Point3d(2 * Math.PI, Math.PI / 2, 0)}
+    Dim up As Vector3d() = {Vector3d.ZAxis, -Vector3d.ZAxis, Vector3d.ZAxis, -Vector3d.ZAxis, Vector3d.ZAxis}
+    Dim eval = host.Place(Of AC.Component_EvaluateSurface)()
+    Dim old = host.Place(Of AC.Component_EvaluateSurface_OBSOLETE)()
+    Dim curv = host.Place(Of AC.Component_SurfaceCurvature)()
+    For Each c In {DirectCast(eval, Grasshopper.Kernel.IGH_Component), old, curv}
+      c.Params.Input(0).AddSource(fit.Params.Output(2))
+      host.Feed(c, 1, uvs)
+    Next
+    Dim offset = host.Place(Of Srf.Component_OffsetSurface)()
+    offset.Params.Input(0).AddSource(fit.Params.Output(2))
+    host.Feed(offset, 1, 1.0)
+    Dim axis As New LineCurve(New Point3d(1, 2, -2), New Point3d(1, 2, 8))
+    Dim srf = host.Place(Of SC.Component_SurfaceCurveIntersect)()
+    Dim brp = host.Place(Of SC.Component_BRepCurveIntersect)()
+    For Each c In {DirectCast(srf, Grasshopper.Kernel.IGH_Component), brp}
+      c.Params.Input(0).AddSource(fit.Params.Output(2))
+      host.Feed(c, 1, axis)
+    Next
+    host.Solve()
+    Dim face As BrepFace = Host.Output(Of Brep)(offset, 0).Single().Faces.First()
+    For i As Integer = 0 To 4
+      Near(up(i), Host.Output(Of Vector3d)(eval, 1)(i))
+      Near(up(i), Host.Output(Of Vector3d)(old, 1)(i))
+      Near(up(i), Host.Output(Of Plane)(curv, 0)(i).ZAxis)
+      Near(New Point3d(1, 2, 3) + 4 * up(i), face.PointAt(uvs(i).X, uvs(i).Y))
+      Assert.Equal(1 / 9.0, Host.Output(Of Double)(curv, 1)(i), 6)
+      Assert.Equal(-1 / 3.0, Host.Output(Of Double)(curv, 2)(i), 6)
+    Next
+    For Each c In {DirectCast(srf, Grasshopper.Kernel.IGH_Component), brp}
+      Dim hits = Host.Output(Of Point3d)(c, 1)
+      Assert.Equal(2, hits.Count)
+      Near(New Point3d(1, 2, 0), hits(0))
+      Near(New Point3d(1, 2, 6), hits(1))
+    Next
+    Near(-Vector3d.ZAxis, Host.Output(Of Vector3d)(srf, 3)(0))
+    Near(Vector3d.ZAxis, Host.Output(Of Vector3d)(srf, 3)(1))
   End Sub
 End Class

@@ -1,4 +1,4 @@
-' Stand-in for RhinoCommon (host of Surface Components): surface evaluation and analysis on the base Surface, written from Domain and PointAt alone (derivatives by central differences, one-sided at the domain's ends; closest point by a grid search then Newton steps that cross the seam of a closed direction; planarity on a sampled grid). Tolerances passed to IsPlanar/TryGetPlane are honoured on the sampled grid only.
+' Stand-in for RhinoCommon (host of Surface Components): surface evaluation and analysis on the base Surface, written from Domain and PointAt alone (derivatives by central differences, one-sided at the domain's ends; at a pole, where one first derivative vanishes, the normal, frame and curvature are their limits there; closest point by a grid search then Newton steps that cross the seam of a closed direction; planarity on a sampled grid). Tolerances passed to IsPlanar/TryGetPlane are honoured on the sampled grid only.
 Namespace Rhino.Geometry
   Partial Public MustInherit Class Surface
     ''' <summary>Central-difference step for a direction: 1e-4 of the domain length.</summary>
@@ -52,19 +52,35 @@ Namespace Rhino.Geometry
       Return su.IsValid AndAlso sv.IsValid
     End Function
 
-    ''' <summary>Unit Su x Sv, without any face orientation; at a degenerate point a neighbouring normal is used.</summary>
-    Friend Function RawNormalAt(u As Double, v As Double) As Vector3d
-      Dim p As Point3d, d As Vector3d() = Nothing
-      If Not Evaluate(u, v, 1, p, d) Then Return Vector3d.Unset
-      Dim n As Vector3d = Vector3d.CrossProduct(d(0), d(1))
-      If Not n.Unitize() Then
-        ' Degenerate point (a pole): step a little towards the domain's middle.
-        Dim du As Interval = Domain(0), dv As Interval = Domain(1)
-        Dim uu As Double = u + 0.001 * (du.Mid - u), vv As Double = v + 0.001 * (dv.Mid - v)
-        If Not Evaluate(uu, vv, 1, p, d) Then Return Vector3d.Unset
-        n = Vector3d.CrossProduct(d(0), d(1))
-        If Not n.Unitize() Then Return Vector3d.Unset
+    ''' <summary>A pole: |Su x Sv| below 1e-8 of |Su|² + |Sv|² (rounding leaves it a little off zero there).</summary>
+    Private Shared Function AtPole(su As Vector3d, sv As Vector3d) As Boolean
+      Return Vector3d.CrossProduct(su, sv).Length <= 0.00000001 * (su * su + sv * sv)
+    End Function
+
+    ''' <summary>
+    ''' Su and Sv, each unit. At a pole (AtPole) the shorter one is replaced by the limit of its direction, s·Suv, s the
+    ''' sign of a step from the pole towards the domain's middle in the other direction (S = pole + step·Suv + ... there).
+    ''' </summary>
+    Private Function Tangents(u As Double, v As Double, ByRef p As Point3d, ByRef su As Vector3d, ByRef sv As Vector3d) As Boolean
+      Dim d As Vector3d() = Nothing
+      If Not Evaluate(u, v, 1, p, d) Then Return False
+      su = d(0) : sv = d(1)
+      If AtPole(su, sv) AndAlso Evaluate(u, v, 2, p, d) Then
+        If su.Length <= sv.Length Then
+          su = If(v > Domain(1).Mid, -1.0, 1.0) * d(3)
+        Else
+          sv = If(u > Domain(0).Mid, -1.0, 1.0) * d(3)
+        End If
       End If
+      Return su.Unitize() AndAlso sv.Unitize()
+    End Function
+
+    ''' <summary>Unit Su x Sv, without any face orientation; at a pole, its limit (Tangents).</summary>
+    Friend Function RawNormalAt(u As Double, v As Double) As Vector3d
+      Dim p As Point3d, su, sv As Vector3d
+      If Not Tangents(u, v, p, su, sv) Then Return Vector3d.Unset
+      Dim n As Vector3d = Vector3d.CrossProduct(su, sv)
+      If Not n.Unitize() Then Return Vector3d.Unset
       Return n
     End Function
 
@@ -84,13 +100,13 @@ Namespace Rhino.Geometry
 
     ''' <summary>Origin at the point, X along Su, Z the (oriented) normal, Y = Z x X.</summary>
     Public Function FrameAt(u As Double, v As Double, ByRef frame As Plane) As Boolean
-      Dim p As Point3d, d As Vector3d() = Nothing
-      If Not Evaluate(u, v, 1, p, d) Then Return False
+      Dim p As Point3d, su, sv As Vector3d
+      If Not Tangents(u, v, p, su, sv) Then Return False
       Dim n As Vector3d = NormalAt(u, v)
       If Not n.IsValid Then Return False
-      Dim x As Vector3d = d(0) - (d(0) * n) * n
+      Dim x As Vector3d = su - (su * n) * n
       If Not x.Unitize() Then
-        x = Vector3d.CrossProduct(d(1), n)
+        x = Vector3d.CrossProduct(sv, n)
         If Not x.Unitize() Then Return False
       End If
       frame = New Plane(p, x, Vector3d.CrossProduct(n, x))
@@ -105,6 +121,16 @@ Namespace Rhino.Geometry
       If Not n.IsValid Then Return Nothing
       Dim e As Double = d(0) * d(0), f As Double = d(0) * d(1), g As Double = d(1) * d(1)
       Dim l As Double = d(2) * n, m As Double = d(3) * n, nn As Double = d(4) * n
+      Dim x As Vector3d, y As Vector3d
+      If AtPole(d(0), d(1)) AndAlso Tangents(u, v, p, x, y) Then
+        ' A pole: its second fundamental form in the frame (x, n × x), x the limit tangent, from the normal curvatures
+        ' of the curves through it.
+        If d(0).Length > d(1).Length Then x = y
+        y = Vector3d.CrossProduct(n, x)
+        If Not PoleForm(u, v, n, x, y, l, m, nn) Then Return Nothing
+        d = {x, y}
+        e = 1 : f = 0 : g = 1
+      End If
       Dim det As Double = e * g - f * f
       If Not (det > 1.0E-24) Then Return Nothing
       Dim gauss As Double = (l * nn - m * m) / det
@@ -122,6 +148,35 @@ Namespace Rhino.Geometry
       Dim dir2 As Vector3d = Vector3d.CrossProduct(n, dir1)
       dir2.Unitize()
       Return New SurfaceCurvature(New Point2d(u, v), p, n, gauss, mean, New Double() {k1, k2}, New Vector3d() {dir1, dir2})
+    End Function
+
+    ''' <summary>
+    ''' The second fundamental form (l, m, nn) at a pole in the unit frame (x, y): the curves of the direction that does
+    ''' not vanish pass through it at 8 values of the other, each along its tangent t with normal curvature
+    ''' S''·n / |S'|² = l·tx² + 2m·tx·ty + nn·ty², fitted by least squares.
+    ''' </summary>
+    Private Function PoleForm(u As Double, v As Double, n As Vector3d, x As Vector3d, y As Vector3d, ByRef l As Double, ByRef m As Double, ByRef nn As Double) As Boolean
+      Dim p As Point3d, d As Vector3d() = Nothing, pole As Integer = 0
+      If Not Evaluate(u, v, 1, p, d) Then Return False
+      If d(0).Length > d(1).Length Then pole = 1
+      ' The normal equations' columns c0, c1, c2 and right side r, solved by Cramer's rule.
+      Dim c0, c1, c2, r As Vector3d
+      For k As Integer = 0 To 7
+        Dim t As Double = Domain(pole).ParameterAt((k + 0.5) / 8)
+        If Not Evaluate(If(pole = 0, t, u), If(pole = 0, v, t), 2, p, d) Then Return False
+        Dim s1 As Vector3d = If(pole = 0, d(1), d(0)), s2 As Vector3d = If(pole = 0, d(4), d(2))
+        Dim w As Double = s1 * s1
+        If Not (w > 0) Then Continue For
+        Dim tx As Double = (s1 * x) / Math.Sqrt(w), ty As Double = (s1 * y) / Math.Sqrt(w)
+        Dim row As New Vector3d(tx * tx, 2 * tx * ty, ty * ty)
+        c0 += row.X * row : c1 += row.Y * row : c2 += row.Z * row : r += (s2 * n) / w * row
+      Next
+      Dim full As Double = c0 * Vector3d.CrossProduct(c1, c2)
+      If Not (Math.Abs(full) > 0.000000000001) Then Return False
+      l = r * Vector3d.CrossProduct(c1, c2) / full
+      m = c0 * Vector3d.CrossProduct(r, c2) / full
+      nn = c0 * Vector3d.CrossProduct(c1, r) / full
+      Return True
     End Function
 
     ''' <summary>Eigenvector of the shape operator for eigenvalue k, as a unit 3D tangent; Unset at an umbilic.</summary>
