@@ -57,8 +57,16 @@ Public Class ClosedTessellationTests
     Dim host As New Host()
     Dim parts = Wire(Of AC.Component_DeconstructBrep)(host, {Capped(host, New Plane(New Point3d(1, 2, 3), New Vector3d(0, 1, 1)), 1.5, 2.5).Params.Output(0)})
     Dim solid = Wire(Of SO.Component_CreateSolid)(host, {parts.Params.Output(0)})
+    ' a Cylinder's wall and two discs from Boundary Surfaces whose circles start elsewhere on its rims
+    Dim wall = host.Place(Of PC.Component_Cylinder)()
+    host.Feed(wall, 1, 1.0) : host.Feed(wall, 2, 2.0)
+    Dim discs = host.Place(Of SC.Component_BoundarySurfaces)()
+    host.Feed(discs, 0, New Circle(New Plane(Point3d.Origin, New Vector3d(Math.Cos(0.37), Math.Sin(0.37), 0), New Vector3d(-Math.Sin(0.37), Math.Cos(0.37), 0)), 1),
+                        New Circle(New Plane(New Point3d(0, 0, 2), New Vector3d(Math.Cos(1.9), Math.Sin(1.9), 0), New Vector3d(-Math.Sin(1.9), Math.Cos(1.9), 0)), 1))
+    Dim drum = Wire(Of SO.Component_CreateSolid)(host, {wall.Params.Output(0), discs.Params.Output(0)})
     host.Solve()
     Solids(solid, Math.PI * 1.5 * 1.5 * 2.5)
+    Solids(drum, 2 * Math.PI)
   End Sub
 
   <Fact>

@@ -312,17 +312,52 @@ Namespace Rhino.Geometry
       For Each t As FaceTessellation In faces
         inserts.Add(New Dictionary(Of (Integer, Integer), List(Of Point3d)))
       Next
-      ' a rim's points; inner ones only (on two of its sides), as the ends are the edge's vertices, which each face has already
+      ' a rim's points; along an open edge inner ones only (on two of its sides), as its ends are the edge's vertices, which
+      ' each face has already; a closed edge's rims may start at different points, so there the ends count too
       Dim rimPoints As Func(Of BrepTrim, Boolean, List(Of Point3d)) =
         Function(tr, inner) rims(tr).SelectMany(Function(sd) {sd.Item1, sd.Item2}).GroupBy(Function(i) i).Where(Function(g) Not inner OrElse g.Count() = 2).Select(Function(g) faces(faceOf(tr)).Points(g.Key)).ToList()
+      ' each inner rim point of a trim with its shorter rim side's length
+      Dim innerSides As Func(Of BrepTrim, Dictionary(Of Integer, Double)) =
+        Function(tr)
+          Dim pts As List(Of Point3d) = faces(faceOf(tr)).Points, d As New Dictionary(Of Integer, Double), seen As New Dictionary(Of Integer, Integer)
+          For Each sd As (Integer, Integer) In rims(tr)
+            For Each i As Integer In {sd.Item1, sd.Item2}
+              d(i) = Math.Min(If(d.ContainsKey(i), d(i), Double.MaxValue), pts(sd.Item1).DistanceTo(pts(sd.Item2)))
+              seen(i) = If(seen.ContainsKey(i), seen(i), 0) + 1
+            Next
+          Next
+          For Each i As Integer In seen.Keys.Where(Function(k) seen(k) < 2).ToList()
+            d.Remove(i)
+          Next
+          Return d
+        End Function
+      ' an inner rim point within a quarter side of an inner point of the edge's first trim moves onto it, rather than
+      ' leave the two a sliver apart
       For Each e As BrepEdge In brep.Edges
+        Dim ref As BrepTrim = e.TrimList.Find(Function(tr) rims.ContainsKey(tr))
+        If ref Is Nothing Then Continue For
+        Dim refSides As Dictionary(Of Integer, Double) = innerSides(ref), refPts As List(Of Point3d) = faces(faceOf(ref)).Points
+        For Each tb As BrepTrim In e.TrimList
+          If tb Is ref OrElse Not rims.ContainsKey(tb) Then Continue For
+          Dim pts As List(Of Point3d) = faces(faceOf(tb)).Points
+          For Each kv As KeyValuePair(Of Integer, Double) In innerSides(tb)
+            Dim best As Integer = -1, bestD As Double = Double.MaxValue
+            For Each r As Integer In refSides.Keys
+              If pts(kv.Key).DistanceTo(refPts(r)) < bestD Then bestD = pts(kv.Key).DistanceTo(refPts(r)) : best = r
+            Next
+            If best >= 0 AndAlso bestD <= 0.25 * Math.Min(kv.Value, refSides(best)) Then pts(kv.Key) = refPts(best)
+          Next
+        Next
+      Next
+      For Each e As BrepEdge In brep.Edges
+        Dim closed As Boolean = e.PointAtStart.DistanceTo(e.PointAtEnd) <= same
         For Each ta As BrepTrim In e.TrimList
           If Not rims.ContainsKey(ta) OrElse rims(ta).Count = 0 Then Continue For
           Dim t As FaceTessellation = faces(faceOf(ta)), into As Dictionary(Of (Integer, Integer), List(Of Point3d)) = inserts(faceOf(ta))
           Dim own As List(Of Point3d) = rimPoints(ta, False)
           For Each tb As BrepTrim In e.TrimList
             If tb Is ta OrElse Not rims.ContainsKey(tb) Then Continue For
-            For Each q As Point3d In rimPoints(tb, True)
+            For Each q As Point3d In rimPoints(tb, Not closed)
               If own.Exists(Function(p) p.DistanceTo(q) <= same) Then Continue For
               Dim best As (Integer, Integer) = rims(ta)(0), bestD As Double = Double.MaxValue
               For Each sd As (Integer, Integer) In rims(ta)
