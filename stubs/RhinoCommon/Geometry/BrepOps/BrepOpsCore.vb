@@ -76,7 +76,9 @@ Namespace Rhino.Geometry
           scale = Math.Max(scale, Math.Max(Math.Abs(q.X), Math.Max(Math.Abs(q.Y), Math.Abs(q.Z))))
         Next
       Next
-      Dim w As New Welded With {.Tol = 0.000001 * scale}
+      ' within the BSP's own epsilon: a wider one joined cut points that the BSP keeps apart near a sliver's sharp corner
+      ' (a cap's rim triangles cut by another solid's facet planes) and left cracks between the sides that hold them
+      Dim w As New Welded With {.Tol = 0.0000001 * scale}
       w.Grid = New PointGrid(w.Tol)
       Dim tol As Double = w.Tol, verts As List(Of Point3d) = w.Verts, loops As List(Of List(Of Integer)) = w.Loops
       For pi As Integer = 0 To polys.Count - 1
