@@ -46,7 +46,14 @@ Public Class ClosedTessellationTests
     Dim stubs = Wire(Of SO.Component_BooleanDifference)(host, {cyl}, {box})
     Dim top = host.Feed(host.Place(Of SO.Component_BooleanUnion)(), 0, Brep.CreateFromBox(New BoundingBox(New Point3d(-3, -3, 2), New Point3d(3, 3, 4))))
     Dim frustum = Wire(Of SO.Component_BooleanDifference)(host, {Capped(host, Plane.WorldXY, 2, 3, True).Params.Output(0)}, {top})
+    ' a tilted capped cylinder (r 1.5, length 2.5) and the unit ball about its base's centre, half of it inside
+    Dim ball = host.Place(Of PC.Component_Sphere4Pt)()
+    host.Feed(ball, 0, New Point3d(2, 2, 3)) : host.Feed(ball, 1, New Point3d(0, 2, 3))
+    host.Feed(ball, 2, New Point3d(1, 3, 3)) : host.Feed(ball, 3, New Point3d(1, 2, 4))
+    Dim drum = Capped(host, New Plane(New Point3d(1, 2, 3), New Vector3d(1, 1, 0.3)), 1.5, 2.5).Params.Output(0)
+    Dim bulge = Wire(Of SO.Component_BooleanUnion)(host, {drum, ball.Params.Output(2)})
     host.Solve()
+    Solids(bulge, Math.PI * 1.5 * 1.5 * 2.5 + 2 * Math.PI / 3)
     Solids(union, 32 + 2 * Math.PI)
     Solids(stubs, Math.PI, Math.PI)
     Solids(frustum, 4 * Math.PI - 4 * Math.PI / 27)
@@ -57,8 +64,16 @@ Public Class ClosedTessellationTests
     Dim host As New Host()
     Dim parts = Wire(Of AC.Component_DeconstructBrep)(host, {Capped(host, New Plane(New Point3d(1, 2, 3), New Vector3d(0, 1, 1)), 1.5, 2.5).Params.Output(0)})
     Dim solid = Wire(Of SO.Component_CreateSolid)(host, {parts.Params.Output(0)})
+    ' a Cylinder's wall and two discs from Boundary Surfaces whose circles start elsewhere on its rims
+    Dim wall = host.Place(Of PC.Component_Cylinder)()
+    host.Feed(wall, 1, 1.0) : host.Feed(wall, 2, 2.0)
+    Dim discs = host.Place(Of SC.Component_BoundarySurfaces)()
+    host.Feed(discs, 0, New Circle(New Plane(Point3d.Origin, New Vector3d(Math.Cos(0.37), Math.Sin(0.37), 0), New Vector3d(-Math.Sin(0.37), Math.Cos(0.37), 0)), 1),
+                        New Circle(New Plane(New Point3d(0, 0, 2), New Vector3d(Math.Cos(1.9), Math.Sin(1.9), 0), New Vector3d(-Math.Sin(1.9), Math.Cos(1.9), 0)), 1))
+    Dim drum = Wire(Of SO.Component_CreateSolid)(host, {wall.Params.Output(0), discs.Params.Output(0)})
     host.Solve()
     Solids(solid, Math.PI * 1.5 * 1.5 * 2.5)
+    Solids(drum, 2 * Math.PI)
   End Sub
 
   <Fact>

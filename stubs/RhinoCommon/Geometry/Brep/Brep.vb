@@ -2,7 +2,7 @@
 ' each, with trim loops kept as polygons of Point2d in the face's UV space), edges (a 3D curve each, with the trims
 ' that use it), vertices, loops and trims. Edges are matched by sampling within the given tolerance (default 0.01): a
 ' naked edge is first split where a naked edge running along part of it ends or turns off it (polylines at their
-' corners, closed edges at their starts too), and an edge may gather more than two trims.
+' corners, closed polylines at their starts too), and an edge may gather more than two trims.
 Imports System.Collections
 Imports System.Collections.Generic
 
@@ -326,7 +326,7 @@ Namespace Rhino.Geometry
 
     ''' <summary>
     ''' Splits each naked edge where a naked edge that runs along part of it ends or turns off it, so the pieces can
-    ''' match: at the other edge's ends (a closed edge's start too) with a side along it, and at its polyline corners with
+    ''' match: at the other edge's ends (a closed polyline's start too; a smooth closed edge has none) with a side along it, and at its polyline corners with
     ''' one side along it and the other off it (a side is along it when its point 10 tolerances, at most halfway, from the
     ''' corner is). Edges are seen as their polylines, a polyline's own corners else its sample polyline, so the corners
     ''' are exact.
@@ -351,7 +351,7 @@ Namespace Rhino.Geometry
           Dim closed As Boolean = pb(0).DistanceTo(pb(last)) <= tolerance
           For k As Integer = 0 To last
             Dim isEnd As Boolean = (k = 0 OrElse k = last)
-            If (Not isEnd AndAlso Not corners(b)) OrElse (closed AndAlso k = last) Then Continue For
+            If (Not isEnd AndAlso Not corners(b)) OrElse (closed AndAlso (k = last OrElse Not corners(b))) Then Continue For
             Dim p As Point3d = pb(k)
             If p.DistanceTo(pa(0)) <= tolerance OrElse p.DistanceTo(pa(pa.Count - 1)) <= tolerance OrElse at.Exists(Function(q) q.DistanceTo(p) <= tolerance) OrElse Not onA(p) Then Continue For
             Dim k0 As Integer = If(k > 0, k - 1, If(closed, last - 1, -1)), k1 As Integer = If(k < last, k + 1, -1)
