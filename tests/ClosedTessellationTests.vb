@@ -2,11 +2,12 @@ Imports Grasshopper.Kernel
 Imports Rhino.Geometry
 Imports Xunit
 Imports AC = SurfaceComponents.AnalysisComponents
+Imports MC = SurfaceComponents.MeshComponents
 Imports PC = SurfaceComponents.PrimitiveComponents
 Imports SC = SurfaceComponents.SurfaceComponents
 Imports SO = SurfaceComponents.SolidComponents
 
-''' <summary>Breps with planar caps on curved faces stay closed through booleans, Boundary Volume and Cap Holes.</summary>
+''' <summary>Breps with planar caps on curved faces stay closed through booleans, Boundary Volume, Cap Holes and Mesh Brep; meshes keep no face collapsed at a pole.</summary>
 Public Class ClosedTessellationTests
   ''' <summary>The Cylinder (or Cone) component on the plane, through Cap Holes.</summary>
   Private Shared Function Capped(host As Host, pl As Plane, r As Double, l As Double, Optional cone As Boolean = False) As IGH_Component
@@ -90,5 +91,75 @@ Public Class ClosedTessellationTests
     Solids(cap, 2 * Math.PI, 2 * Math.PI)
     Solids(capEx, 2 * Math.PI, 2 * Math.PI)
     Assert.Equal({True, True}, Host.Output(Of Boolean)(capEx, 2))
+  End Sub
+
+  ''' <summary>Asserts each edge of the mesh borders two faces (a naked one only with both ends at height rimZ), no face has zero area, and every vertex passes onShape.</summary>
+  Private Shared Sub Sound(m As Mesh, onShape As Func(Of Point3d, Boolean), Optional rimZ As Double = Double.NaN)
+    Dim t = m.TopologyEdges
+    For e As Integer = 0 To t.Count - 1
+      Dim l = t.EdgeLine(e), n = t.GetConnectedFaces(e).Length
+      If n <> 1 OrElse Math.Abs(l.From.Z - rimZ) > 0.000000001 OrElse Math.Abs(l.To.Z - rimZ) > 0.000000001 Then Assert.Equal(2, n)
+    Next
+    Dim v = m.Vertices.ToPoint3dArray()
+    For Each f In Enumerable.Range(0, m.Faces.Count).Select(Function(i) m.Faces(i))
+      Dim area = Vector3d.CrossProduct(v(f.B) - v(f.A), v(f.C) - v(f.A)).Length + If(f.IsQuad, Vector3d.CrossProduct(v(f.C) - v(f.A), v(f.D) - v(f.A)).Length, 0)
+      Assert.True(area > 0.000000001, "a face of zero area")
+    Next
+    Assert.All(v, Sub(p) Assert.True(onShape(p), "a vertex off the Brep"))
+  End Sub
+
+  <Fact>
+  Public Sub MeshBrepOfCappedCylinderAndConeIsClosed()
+    Dim host As New Host()
+    Dim speed = host.Place(Of MC.Component_MeshSettingsJaggedAndFaster)()
+    Dim custom = host.Place(Of MC.Component_MeshSettingsCustom)()
+    host.Feed(custom, 9, 0.3)
+    Dim shapes = {Capped(host, Plane.WorldXY, 2, 5), Capped(host, Plane.WorldXY, 2, 3, True)}
+    Dim meshes = (From s In shapes From st In {speed, custom} Select Wire(Of MC.Component_MeshBRep)(host, {s.Params.Output(0)}, {st.Params.Output(0)})).ToList()
+    host.Solve()
+    ' wall radius at height z, top, and the true area of the cylinder (r 2, length 5) and the cone (r 2, height 3)
+    Dim radius As Func(Of Double, Double)() = {Function(z) 2.0, Function(z) 2 * (3 - z) / 3}
+    Dim top As Double() = {5, 3}, area As Double() = {20 * Math.PI + 8 * Math.PI, 2 * Math.PI * Math.Sqrt(13) + 4 * Math.PI}
+    For k As Integer = 0 To 3
+      Dim s As Integer = k \ 2
+      Dim m = Host.Output(Of Mesh)(meshes(k), 0).Single()
+      Sound(m, Function(p)
+                 Dim r = Math.Sqrt(p.X * p.X + p.Y * p.Y)
+                 Dim onCap = (Math.Abs(p.Z) < 0.000000001 OrElse Math.Abs(p.Z - top(s)) < 0.000000001) AndAlso r <= 2.000000001
+                 Return onCap OrElse (Math.Abs(r - radius(s)(p.Z)) < 0.000000001 AndAlso p.Z > -0.000000001 AndAlso p.Z < top(s) + 0.000000001)
+               End Function)
+      Assert.InRange(AreaMassProperties.Compute(m).Area, 0.9 * area(s), area(s))
+    Next
+  End Sub
+
+  <Fact>
+  Public Sub MeshBrepLeavesNoFaceCollapsedAtAPoleOrApex()
+    Dim host As New Host()
+    Dim sphere = host.Place(Of PC.Component_Sphere4Pt)()
+    host.Feed(sphere, 0, New Point3d(3, 0, 0)) : host.Feed(sphere, 1, New Point3d(-3, 0, 0))
+    host.Feed(sphere, 2, New Point3d(0, 3, 0)) : host.Feed(sphere, 3, New Point3d(0, 0, 3))
+    Dim ball = host.Place(Of SC.Component_RevSurface)()
+    host.Feed(ball, 0, New ArcCurve(New Circle(New Plane(Point3d.Origin, -Vector3d.ZAxis, Vector3d.XAxis), 3), New Interval(0, Math.PI)))
+    host.Feed(ball, 1, New Line(New Point3d(0, 0, -3), New Point3d(0, 0, 3)))
+    Dim cone = host.Place(Of PC.Component_Cone)()
+    host.Feed(cone, 1, 2.0) : host.Feed(cone, 2, 3.0)
+    Dim custom = host.Place(Of MC.Component_MeshSettingsCustom)()
+    host.Feed(custom, 9, 0.3)
+    Dim sources = {sphere.Params.Output(2), ball.Params.Output(0), cone.Params.Output(0)}
+    Dim meshes = sources.Select(Function(src) Wire(Of MC.Component_MeshBRep)(host, {src})).Concat(
+                 sources.Select(Function(src) Wire(Of MC.Component_MeshBRep)(host, {src}, {custom.Params.Output(0)}))).ToList()
+    host.Solve()
+    For k As Integer = 0 To meshes.Count - 1
+      Dim m = Host.Output(Of Mesh)(meshes(k), 0).Single()
+      If k Mod 3 = 2 Then
+        Sound(m, Function(p) Math.Abs(Math.Sqrt(p.X * p.X + p.Y * p.Y) - 2 * (3 - p.Z) / 3) < 0.000000001, 0)
+      Else
+        Sound(m, Function(p) Math.Abs(p.DistanceTo(Point3d.Origin) - 3) < 0.000000001)
+      End If
+      Dim v = m.Vertices.ToPoint3dArray()
+      Dim atPole = Enumerable.Range(0, m.Faces.Count).Where(Function(i) {m.Faces(i).A, m.Faces(i).B, m.Faces(i).C}.Any(Function(j) v(j).DistanceTo(New Point3d(0, 0, 3)) < 0.000000001)).ToList()
+      Assert.NotEmpty(atPole)
+      Assert.All(atPole, Sub(i) Assert.True(m.Faces(i).IsTriangle))
+    Next
   End Sub
 End Class

@@ -1,7 +1,7 @@
 ' Stand-in for RhinoCommon (host of Surface Components): the Brep's own small geometry: an affine planar patch, a curve
 ' traced over a surface (or a plain polyline), curve sampling, and the tessellation of Brep faces into 3D triangles
 ' clipped by their trims (BrepTessellation.FaceTriangles), which measures and meshing share; StitchedFaces gives faces
-' that share an edge the same points along it, for the solid operations.
+' that share an edge the same points along it and drops triangles collapsed at a pole, for meshes and solid operations.
 Imports System.Collections.Generic
 
 Namespace Rhino.Geometry
@@ -396,6 +396,11 @@ Namespace Rhino.Geometry
             Next
           Next
         Next
+        ' a triangle with two corners at one point (at a pole or apex) covers nothing: left out
+        t.Triangles.RemoveAll(Function(tri)
+                                Dim sides As Double() = {t.Points(tri(0)).DistanceTo(t.Points(tri(1))), t.Points(tri(1)).DistanceTo(t.Points(tri(2))), t.Points(tri(2)).DistanceTo(t.Points(tri(0)))}
+                                Return sides.Min() <= 0.0000000001 * sides.Max()
+                              End Function)
       Next
       Return faces
     End Function

@@ -1,7 +1,8 @@
 ' Stand-in for RhinoCommon (host of Surface Components): MeshingParameters and the mesh makers (plane grids, boxes, Breps and surfaces).
 ' Brep faces are cut into triangles by the Brep's face tessellation (trims exact), split into sqrt(GridMinCount) divisions
 ' of the domain each way (GridMaxCount caps it); MaximumEdgeLength, when set, raises the divisions of curved faces until
-' no edge is longer. Planar faces keep their fewest triangles whatever the settings. JaggedSeams, RefineGrid, SimplePlanes,
+' no edge is longer. Planar faces keep their fewest triangles whatever the settings, with the points their curved
+' neighbours have along a shared edge. JaggedSeams, RefineGrid, SimplePlanes,
 ' GridAngle, GridAspectRatio, MinimumEdgeLength and the tolerances are kept but not honoured.
 Namespace Rhino.Geometry
   Public Class MeshingParameters
@@ -74,8 +75,10 @@ Namespace Rhino.Geometry
 
     ''' <summary>
     ''' One mesh per face of the Brep, its triangles wound as the face's normal points, vertex normals from the triangles.
-    ''' Every curved face is cut by one division count, the least that meets MaximumEdgeLength on all of them, and a
-    ''' vertex within a rounding distance of an earlier one takes its place, so faces that share an edge share its vertices.
+    ''' Every curved face is cut by one division count, the least that meets MaximumEdgeLength on all of them; the faces
+    ''' are stitched (BrepTessellation.StitchedFaces), so faces that share an edge share its points (a planar cap's rim and
+    ''' its wall's alike) and no triangle is left collapsed at a pole, and a vertex within a rounding distance of an earlier
+    ''' one takes its place, so those points become shared vertices.
     ''' </summary>
     Public Shared Function CreateFromBrep(brep As Brep, meshingParameters As MeshingParameters) As Mesh()
       If brep Is Nothing Then Return Nothing
@@ -95,7 +98,7 @@ Namespace Rhino.Geometry
           m = finer : divisions = more
         End While
       Next
-      Dim result As List(Of Mesh) = brep.Faces.Select(Function(f) FaceMesh(f, divisions)).Where(Function(m) m.Faces.Count > 0).ToList()
+      Dim result As List(Of Mesh) = BrepTessellation.StitchedFaces(brep, divisions).Select(Function(t) FaceMesh(t)).Where(Function(m) m.Faces.Count > 0).ToList()
       Dim tol As Double = RhinoMath.SqrtEpsilon * (1 + brep.GetBoundingBox(False).Diagonal.Length)
       Dim all = result.SelectMany(Function(m) Enumerable.Range(0, m.V.Count).Select(Function(i) (m, i))).OrderBy(Function(x) x.m.V(x.i).X).ToList()
       For k As Integer = 0 To all.Count - 1
@@ -111,7 +114,10 @@ Namespace Rhino.Geometry
     End Function
 
     Private Shared Function FaceMesh(face As BrepFace, divisions As Integer) As Mesh
-      Dim t As FaceTessellation = BrepTessellation.FaceTriangles(face, divisions)
+      Return FaceMesh(BrepTessellation.FaceTriangles(face, divisions))
+    End Function
+
+    Private Shared Function FaceMesh(t As FaceTessellation) As Mesh
       Dim m As New Mesh()
       m.V.AddRange(t.Points)
       For Each tri As Integer() In t.Triangles
