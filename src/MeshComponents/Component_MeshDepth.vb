@@ -87,6 +87,8 @@ Public Class Component_MeshDepth
 
         Dim gradient As Grasshopper.GUI.Gradient.GH_Gradient = CreateGradient(min, max)
 
+        ' The input mesh may be shared with other components, so the depths colour a copy.
+        m = m.DuplicateMesh()
         ' Any existing vertex colours are replaced with white before depths are applied.
         m.VertexColors.CreateMonotoneMesh(Drawing.Color.White)
 
