@@ -643,6 +643,28 @@ Public Class MeshTests
     Assert.Equal(-1.0F, r.Normals(r.Faces(0).A).Z)
   End Sub
 
+  ''' <summary>
+  ''' Unweld only parts, Weld only joins: at 2 radians the cube's own 24 side vertices and a cylinder tube's seam stay
+  ''' apart; at 0.3 radians a welded pyramid (sides 60 degrees apart) keeps its 5.
+  ''' </summary>
+  <Fact>
+  Public Sub WeldAndUnweldKeepWhatTheyShould()
+    Dim pyramid As New Mesh()
+    pyramid.Vertices.Add(0, 0, 0) : pyramid.Vertices.Add(2, 0, 0) : pyramid.Vertices.Add(2, 2, 0) : pyramid.Vertices.Add(0, 2, 0) : pyramid.Vertices.Add(1, 1, 1)
+    pyramid.Faces.AddFace(0, 3, 2, 1) : pyramid.Faces.AddFace(0, 1, 4) : pyramid.Faces.AddFace(1, 2, 4) : pyramid.Faces.AddFace(2, 3, 4) : pyramid.Faces.AddFace(3, 0, 4)
+    Dim tube = Mesh.CreateFromSurface(RevSurface.Create(New LineCurve(New Point3d(2, 0, 0), New Point3d(2, 0, 5)), New Line(New Point3d(0, 0, 0), New Point3d(0, 0, 1))), New MeshingParameters())
+    Dim host As New Host()
+    Dim w = host.Place(Of Component_MeshWeld)()
+    host.Feed(w, 0, pyramid)
+    host.Feed(w, 1, 0.3)
+    Dim u = host.Place(Of Component_MeshUnweld)()
+    host.Feed(u, 0, Cube(2), tube)
+    host.Feed(u, 1, 2.0)
+    host.Solve()
+    Assert.Equal(5, Host.Output(Of Mesh)(w, 0)(0).Vertices.Count)
+    Assert.Equal({24, tube.Vertices.Count}, Host.Output(Of Mesh)(u, 0).Select(Function(m) m.Vertices.Count))
+  End Sub
+
   <Fact>
   Public Sub SprayBlendsBySquareDistance()
     Dim host As New Host()

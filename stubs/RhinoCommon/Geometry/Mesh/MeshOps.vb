@@ -79,7 +79,11 @@ Namespace Rhino.Geometry
       Return flipped
     End Function
 
-    ''' <summary>Groups the corners around each topology vertex: two faces that share an edge there fall in one group when their normals differ by at most the angle (below it when below is set).</summary>
+    ''' <summary>
+    ''' Groups the corners around each topology vertex: two faces that share an edge there fall in one group when their
+    ''' normals differ by at most the angle (below it when below is set, and then only corners on one vertex: an unweld
+    ''' never joins); without below, corners on one vertex stay together (a weld never parts).
+    ''' </summary>
     Private Function CornerGroups(angle As Double, Optional below As Boolean = False) As List(Of List(Of Integer()))
       Dim count As Integer
       Dim tv As Integer() = TopologyVertexMap(count)
@@ -99,7 +103,10 @@ Namespace Rhino.Geometry
         For p As Integer = 0 To items.Length - 1
           For q As Integer = p + 1 To items.Length - 1
             Dim fa As Integer = cs(items(p))(0), fb As Integer = cs(items(q))(0)
-            If SharesEdgeAt(fa, fb, grp.Key, tv) Then
+            Dim same As Boolean = cs(items(p))(2) = cs(items(q))(2)
+            If Not below AndAlso same Then
+              sets.Union(items(q), items(p))
+            ElseIf (same OrElse Not below) AndAlso SharesEdgeAt(fa, fb, grp.Key, tv) Then
               Dim ang As Double = Math.Acos(Math.Max(-1.0, Math.Min(1.0, normals(fa) * normals(fb))))
               If If(below, ang < angle - 1.0E-9, ang <= angle + 1.0E-9) Then sets.Union(items(q), items(p))
             End If
