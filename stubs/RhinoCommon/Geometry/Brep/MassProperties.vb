@@ -2,8 +2,8 @@
 ' flat triangles: a Brep's faces, split at their creases, tessellated (BrepTessellation.FaceTriangles) at two densities
 ' and extrapolated (Richardson), planar closed curves' fine polygons (added up over a curve list), a mesh's faces. The errors given are the change from the finer
 ' tessellation to the extrapolated value (zero on affine faces and on meshes), or from a curve's polygon half as fine.
-' The overload over a list of curves is in Curves/AreaMassProperties.Curves.vb. The tolerance and the flags of the
-' Compute overloads are accepted; every moment is always computed.
+' The overload over a list of curves is in Curves/AreaMassProperties.Curves.vb. The tolerance of the Compute overloads is
+' accepted; the flags of the Brep and mesh overloads leave the moments not asked for at zero (the area is always computed).
 Imports System.Collections.Generic
 
 Namespace Rhino.Geometry
@@ -71,6 +71,15 @@ Namespace Rhino.Geometry
       best = If(flat, fine, Extrapolate(fine, OfBrep(brep, solid, 32)))
     End Sub
 
+    ''' <summary>A copy with the moments not asked for left at zero.</summary>
+    Public Function Only(firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As MassSums
+      Dim r As New MassSums() With {.Mass = Mass, .First = If(firstMoments, First, Vector3d.Zero)}
+      For i As Integer = 0 To 5
+        If If(i < 3, secondMoments, productMoments) Then r.S(i) = S(i)
+      Next
+      Return r
+    End Function
+
     Public Sub Merge(other As MassSums)
       Mass += other.Mass
       First += other.First
@@ -122,6 +131,12 @@ Namespace Rhino.Geometry
 
     Friend Sub New(fine As MassSums, coarse As MassSums)
       m_fine = fine : m_coarse = coarse
+    End Sub
+
+    ''' <summary>Leaves the moments not asked for at zero, as the flagged Compute overloads do.</summary>
+    Friend Sub Keep(firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean)
+      m_fine = m_fine.Only(firstMoments, secondMoments, productMoments)
+      m_coarse = m_coarse.Only(firstMoments, secondMoments, productMoments)
     End Sub
 
     Friend ReadOnly Property Mass As Double
@@ -290,7 +305,9 @@ Namespace Rhino.Geometry
     End Function
 
     Public Shared Function Compute(brep As Brep, area As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As AreaMassProperties
-      Return Compute(brep)
+      Dim amp As AreaMassProperties = Compute(brep)
+      amp?.Keep(firstMoments, secondMoments, productMoments)
+      Return amp
     End Function
 
     ''' <summary>Exact over the mesh's flat faces, so the errors are zero.</summary>
@@ -300,7 +317,9 @@ Namespace Rhino.Geometry
     End Function
 
     Public Shared Function Compute(mesh As Mesh, area As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As AreaMassProperties
-      Return Compute(mesh)
+      Dim amp As AreaMassProperties = Compute(mesh)
+      amp?.Keep(firstMoments, secondMoments, productMoments)
+      Return amp
     End Function
 
     Public Shared Function Compute(surface As Surface) As AreaMassProperties
@@ -383,11 +402,15 @@ Namespace Rhino.Geometry
     End Function
 
     Public Shared Function Compute(mesh As Mesh, volume As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As VolumeMassProperties
-      Return Compute(mesh)
+      Dim vmp As VolumeMassProperties = Compute(mesh)
+      vmp?.Keep(firstMoments, secondMoments, productMoments)
+      Return vmp
     End Function
 
     Public Shared Function Compute(brep As Brep, volume As Boolean, firstMoments As Boolean, secondMoments As Boolean, productMoments As Boolean) As VolumeMassProperties
-      Return Compute(brep)
+      Dim vmp As VolumeMassProperties = Compute(brep)
+      vmp?.Keep(firstMoments, secondMoments, productMoments)
+      Return vmp
     End Function
   End Class
 End Namespace

@@ -78,7 +78,8 @@ Namespace Rhino.Geometry.Intersect
           Dim a As Double = ts(i), b As Double = ts(j)
           If i > 0 Then a = Refine(dist, ts(i - 1), ts(i), tolerance)
           If j < ts.Count - 1 Then b = Refine(dist, ts(j), ts(j + 1), tolerance)
-          If j > i AndAlso curve.PointAt(a).DistanceTo(curve.PointAt(b)) > tolerance Then
+          ' The run has length when a sample in it lies off its start (a closed curve's run can end where it began).
+          If j > i AndAlso Enumerable.Range(i, j - i + 1).Any(Function(k) curve.PointAt(ts(k)).DistanceTo(curve.PointAt(a)) > tolerance) Then
             events.Add(New IntersectionEvent With {.IsOverlap = True, .ParameterA = a, .OverlapA = New Interval(a, b), .PointA = curve.PointAt(a), .PointA2 = curve.PointAt(b), .PointB = plane.ClosestPoint(curve.PointAt(a)), .PointB2 = plane.ClosestPoint(curve.PointAt(b))})
           Else
             Dim t As Double = If(i = j, ts(i), 0.5 * (a + b))
