@@ -199,7 +199,7 @@ Public Class BrepTests
     Dim block123 As Box = Block(New Interval(0, 1), New Interval(0, 2), New Interval(0, 3))
     Dim square As New PolylineCurve({New Point3d(0, 0, 0), New Point3d(2, 0, 0), New Point3d(2, 2, 0), New Point3d(0, 2, 0), New Point3d(0, 0, 0)})
     host.Feed(area, 0, block123, New Rectangle3d(Plane.WorldXY, 3, 2), New LineCurve(New Point3d(0, 0, 0), New Point3d(1, 0, 0)))
-    host.Feed(moments, 0, square)
+    host.Feed(moments, 0, square, Brep.CreateFromBox(block123), Mesh.CreateFromBox(block123, 1, 1, 1))
     host.Feed(volume, 0, block123, Cube().Faces(0).DuplicateFace(False))
     host.Feed(vmoments, 0, Mesh.CreateFromBox(Block(New Interval(0, 1), New Interval(0, 1), New Interval(0, 1)), 1, 1, 1))
     host.Solve()
@@ -211,6 +211,12 @@ Public Class BrepTests
     Assert.Equal(4.0, Host.Output(Of Double)(moments, 0)(0), 9)
     Near(New Point3d(1, 1, 0), Host.Output(Of Point3d)(moments, 1)(0))
     Near(New Vector3d(4 / 3.0, 4 / 3.0, 8 / 3.0), Host.Output(Of Vector3d)(moments, 2)(0))
+    ' the 1 x 2 x 3 box's faces as a Brep and as a mesh: second moments about the centroid (23/6, 34/3, 45/2)
+    For i As Integer = 1 To 2
+      Near(New Point3d(0.5, 1, 1.5), Host.Output(Of Point3d)(moments, 1)(i))
+      Near(New Vector3d(34 / 3.0 + 45 / 2.0, 23 / 6.0 + 45 / 2.0, 23 / 6.0 + 34 / 3.0), Host.Output(Of Vector3d)(moments, 2)(i), 0.00001)
+      Near(New Vector3d(23 / 6.0, 34 / 3.0, 45 / 2.0), Host.Output(Of Vector3d)(moments, 4)(i), 0.00001)
+    Next
     Assert.Equal(6.0, Host.Output(Of Double)(volume, 0)(0), 9)
     Near(New Point3d(0.5, 1, 1.5), Host.Output(Of Point3d)(volume, 1)(0))
     Assert.Contains("Volume cannot be reliably computed for an open brep.", Errors(volume, GH_RuntimeMessageLevel.Warning))
@@ -245,6 +251,14 @@ Public Class BrepTests
     host.Feed(many, 0, Cube(), Cube(0.5), Cube(5))
     host.Feed(odd, 0, Plane.WorldXY)
     host.Feed(odd, 1, Cube())
+    ' a line wholly inside the unit cube, as a Brep and as a mesh, collides with it; one beside it does not
+    Dim inBrep = host.Place(Of AC.Component_CollisionOneToMany)()
+    Dim inMesh = host.Place(Of AC.Component_CollisionOneToMany)()
+    For Each c In {inBrep, inMesh}
+      host.Feed(c, 0, New LineCurve(New Point3d(0.3, 0.5, 0.5), New Point3d(0.7, 0.5, 0.5)), New LineCurve(New Point3d(2.3, 0.5, 0.5), New Point3d(2.7, 0.5, 0.5)))
+    Next
+    host.Feed(inBrep, 1, New Point3d(3, 3, 3), Cube())
+    host.Feed(inMesh, 1, New Point3d(3, 3, 3), Mesh.CreateFromBox(Block(New Interval(0, 1), New Interval(0, 1), New Interval(0, 1)), 1, 1, 1))
     host.Solve()
     ' the cube holds the small box; the far point touches nothing
     Assert.Equal({True, False}, Host.Output(Of Boolean)(one, 0))
@@ -253,6 +267,10 @@ Public Class BrepTests
     Assert.Equal({1, 0, -1}, Host.Output(Of Integer)(many, 1))
     Assert.Contains("Collider is of an unhandled type [Plane]", Errors(odd, GH_RuntimeMessageLevel.Warning))
     Assert.Equal({False}, Host.Output(Of Boolean)(odd, 0))
+    For Each c In {inBrep, inMesh}
+      Assert.Equal({True, False}, Host.Output(Of Boolean)(c, 0))
+      Assert.Equal({1, -1}, Host.Output(Of Integer)(c, 1))
+    Next
   End Sub
 
   <Fact>
@@ -317,6 +335,14 @@ Public Class BrepTests
     Dim ef = c.Params.Output(2).VolatileData
     Assert.Equal(12, ef.PathCount)
     Assert.All(Enumerable.Range(0, 12), Sub(i) Assert.Equal(2, ef.get_Branch(i).Count))
+    ' a face that gives no mesh leaves a blank in the shown preview, which the next solution disposes
+    Dim flat = host.Place(Of AC.Component_BRepTopology)()
+    flat.Hidden = False
+    host.Feed(flat, 0, Brep.CreateFromSurface(New PlaneSurface(Plane.WorldXY, New Interval(0, 1), New Interval(0, 0))))
+    host.Solve()
+    Assert.True(flat.ClippingBox.IsValid)
+    host.Document.NewSolution(True)
+    Assert.Equal(1, flat.Params.Output(1).VolatileData.PathCount)
   End Sub
   <Fact>
   Public Sub AreaMomentsAndProperties()

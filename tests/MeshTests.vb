@@ -152,12 +152,16 @@ Public Class MeshTests
   Public Sub DepthColoursByDistanceThroughCube()
     Dim host As New Host()
     Dim c = host.Place(Of Component_MeshDepth)()
-    host.Feed(c, 0, Cube(3))
+    host.Feed(c, 0, Cube(3), Grid(2, 2))
     host.Solve()
     ' Depth 3 lies between the grips 2.8 (LawnGreen) and 4.6 (YellowGreen), a ninth of the way.
     Dim r = Host.Output(Of Mesh)(c, 0)(0)
     Assert.Equal(24, r.VertexColors.Count)
     Assert.All(Enumerable.Range(0, 24), Sub(i) Assert.Equal(Color.FromArgb(127, 247, 6).ToArgb(), r.VertexColors(i).ToArgb()))
+    ' Every ray from the open grid misses: the far end's colour, and not valid.
+    Dim open = Host.Output(Of Mesh)(c, 0)(1)
+    Assert.All(Enumerable.Range(0, 9), Sub(i) Assert.Equal(Color.DarkBlue.ToArgb(), open.VertexColors(i).ToArgb()))
+    Assert.Equal({True, False}, Host.Output(Of Boolean)(c, 1))
 
     Dim host2 As New Host()
     Dim c2 = host2.Place(Of Component_MeshDepth)()
@@ -591,6 +595,13 @@ Public Class MeshTests
     FeedText(host2, bad, 1, "7[0.25;0.25;0.25;0.25]")
     host2.Solve()
     Assert.Equal({"Mesh parameter has an invalid face index"}, bad.RuntimeMessages(GH_RuntimeMessageLevel.Error))
+    ' a weight that is not a number: the text is no mesh parameter
+    Dim notNumber = host2.Place(Of Component_MeshEvaluate)()
+    host2.Feed(notNumber, 0, Coloured())
+    FeedText(host2, notNumber, 1, "1[0.25;0.25;x;0.25]")
+    host2.Solve()
+    Assert.Equal({"Data conversion failed from Text to GH_MeshPoint"}, notNumber.Params.Input(1).RuntimeMessages(GH_RuntimeMessageLevel.Error))
+    Assert.Empty(notNumber.RuntimeMessages(GH_RuntimeMessageLevel.Error))
   End Sub
 
   <Fact>

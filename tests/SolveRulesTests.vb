@@ -12,7 +12,7 @@ Public Class SolveRulesTests
     Return param.VolatileData.Paths.Select(Function(p) p.ToString()).ToArray()
   End Function
 
-  ''' <summary>Patch on one point, Contour on a point and Box Corners on an unset box throw: each shows an Error on itself and gives nothing; a later component still solves.</summary>
+  ''' <summary>Contour on a point and Box Corners on an unset box throw, Patch on one point fails: each shows an Error on itself and gives nothing; a later component still solves.</summary>
   <Fact>
   Public Sub ExceptionInSolveStaysOnItsComponent()
     Dim host As New Host()

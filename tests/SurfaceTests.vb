@@ -89,11 +89,14 @@ Public Class SurfaceTests
     host.Feed(c, 0, Square(2, 1))
     host.Feed(c, 1, Pt(1, 1, 1))
     Dim bad = host.Place(Of Srf.Component_Patch)()
+    Dim one = host.Place(Of Srf.Component_Patch)()
+    host.Feed(one, 1, Pt(1, 2, 3))
     host.Solve()
     Dim b = Host.Output(Of Brep)(c, 0).Single()
     Near(4.0, Area(b))
     Assert.Equal(1.0, b.GetBoundingBox(True).Max.Z, 6)
     Assert.Contains("At least one point or curve is required for Patch", Errors(bad))
+    Assert.Equal({"Patch could not be created"}, Errors(one))
   End Sub
 
   ''' <summary>
@@ -473,13 +476,15 @@ Public Class SurfaceTests
     Dim c = host.Place(Of Srf.Component_FragmentPatch)()
     host.Feed(c, 0, New PolylineCurve(l.Concat({l(0)})), New PolylineCurve(l))
     Dim bad = host.Place(Of Srf.Component_FragmentPatch)()
-    host.Feed(bad, 0, Circ(1, 0))
+    host.Feed(bad, 0, Circ(1, 0), New PolylineCurve({Pt(0, 0, 0), Pt(2, 2, 0), Pt(2, 0, 0), Pt(0, 2, 0), Pt(0, 0, 0)}))
     host.Solve()
     Dim res = Host.Output(Of Brep)(c, 0)
     Near(3.0, Area(res(0)))
     Near(3.0, Area(res(1)))
     Assert.Contains("Boundary should be closed", Warnings(c))
     Assert.Contains("Boundary must be a polyline", Errors(bad))
+    ' a bow tie crosses itself and cannot be triangulated
+    Assert.Contains("Fragment patch could not be created", Errors(bad))
   End Sub
 
   ''' <summary>The plane z = 0.5 through a 4 x 2 x 2 box inflated by 1: a 6 x 4 section (area 24); a plane missing it falls back to 2 x 2.</summary>
@@ -505,10 +510,18 @@ Public Class SurfaceTests
     Dim sec = host.Place(Of Prim.Component_PlaneThroughShape)()
     sec.SectionLogic = True
     host.Feed(sec, 0, Plane.WorldXY) : host.Feed(sec, 1, Ln(Pt(0, 0, 1), Pt(2, 4, 1)))
+    ' in the plane: a circle of radius 2 about (5,5,0) started at 0.3 rad, and an L whose first leg lies in it
+    Dim inPlane = host.Place(Of Prim.Component_PlaneThroughShape)()
+    inPlane.SectionLogic = True
+    Dim circle As New Circle(New Plane(Pt(5, 5, 0), New Vector3d(Math.Cos(0.3), Math.Sin(0.3), 0), New Vector3d(-Math.Sin(0.3), Math.Cos(0.3), 0)), 2)
+    host.Feed(inPlane, 0, Plane.WorldXY) : host.Feed(inPlane, 1, New ArcCurve(circle), New PolylineCurve({Pt(0, 0, 0), Pt(4, 0, 0), Pt(4, 0, 3)}))
     host.Solve()
     Dim s = Host.Output(Of Brep)(c, 0).Single()
     Near(24.0, Area(s))
     Assert.Equal(Pt(3, 5, 0), s.GetBoundingBox(True).Max)
     Assert.Contains("Plane does not intersect shape", Warnings(sec))
+    Dim covers = Host.Output(Of Brep)(inPlane, 0)
+    Near(36.0, Area(covers(0)))
+    Near(12.0, Area(covers(1)))
   End Sub
 End Class

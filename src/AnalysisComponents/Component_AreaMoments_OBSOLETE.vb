@@ -96,10 +96,10 @@ Namespace AnalysisComponents
         amp = AreaMassProperties.Compute(curve, tolerance:=GH_Component.DocumentTolerance)
       End If
       If Not mesh Is Nothing Then
-        amp = AreaMassProperties.Compute(mesh, True, False, False, False)
+        amp = AreaMassProperties.Compute(mesh, True, True, True, True)
       End If
       If Not brep Is Nothing Then
-        amp = AreaMassProperties.Compute(brep, True, False, False, False)
+        amp = AreaMassProperties.Compute(brep, True, True, True, True)
       End If
       ' Input that matched no type and converted to nothing also ends here, with this generic
       ' error.

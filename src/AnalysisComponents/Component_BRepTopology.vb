@@ -66,7 +66,7 @@ Public Class Component_BRepTopology : Inherits GH_Component
       _brep = Nothing
       If (Not (_faces) Is Nothing) Then
         For Each geometry As CommonObject In _faces
-          geometry.Dispose()
+          If geometry IsNot Nothing Then geometry.Dispose()
         Next
         Me._faces.Clear()
         Me._faces = Nothing

@@ -40,7 +40,7 @@ Namespace AnalysisComponents
           If brp.IsSolid = False Then
             AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Only closed Breps are supported")
           Else
-            If brp.IsPointInside(pt, DocumentTolerance(), strict) Then
+            If brp.IsPointInside(pt, tolerance, strict) Then
               rc.Inside = True
               rc.Index = brp_index
               Return rc

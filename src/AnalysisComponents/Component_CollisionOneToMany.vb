@@ -427,6 +427,11 @@ defined:
                 Return True
             End If
         End If
+        ' Without a crossing, a curve can still lie wholly inside a solid, and then its start
+        ' point decides for all of it.
+        If B.IsSolid AndAlso B.IsPointInside(A.PointAtStart, tol, False) Then
+            Return True
+        End If
         Return False
     End Function
     Private Shared Function Collide(A As Curve, B As Mesh, tol As Double) As Boolean
@@ -436,6 +441,10 @@ defined:
         Dim X_indices As Integer() = Nothing
         Dim X_points As Point3d() = MeshPolyline(B, B_pol, X_indices)
         If X_points IsNot Nothing AndAlso X_points.Length > 0 Then
+            Return True
+        End If
+        ' Same containment check as for breps, using the curve's start point.
+        If B.IsClosed AndAlso B.IsPointInside(A.PointAtStart, tol, False) Then
             Return True
         End If
         Return False

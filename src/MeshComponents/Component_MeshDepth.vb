@@ -101,8 +101,8 @@ Public Class Component_MeshDepth
             Dim v As Vector3d = m.Normals(i) * -1.0F
             Dim r As New Ray3d(p + v * tol, v)
             Dim t As Double = Intersection.MeshRay(m, r)
-            ' A non-finite ray parameter takes the gradient's far end (DarkBlue).
-            If Not RhinoMath.IsValidDouble(t) Then
+            ' A miss (a negative or non-finite ray parameter) takes the gradient's far end (DarkBlue).
+            If Not RhinoMath.IsValidDouble(t) OrElse t < 0 Then
                 valid = False
                 m.VertexColors.SetColor(i, gradient.ColourAt(Double.MaxValue))
             Else

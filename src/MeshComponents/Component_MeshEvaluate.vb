@@ -261,7 +261,7 @@ Public Class GH_MeshPoint
 
   ''' <summary>
   ''' Parses the text form written by ToString1. Any exception raised while parsing is swallowed,
-  ''' and the method returns False.
+  ''' and the method returns False, as it does for an index or weight that is not a number.
   ''' </summary>
   Public Function CastFrom(source As Object) As Boolean Implements IGH_Goo.CastFrom
     ' Get string
@@ -278,7 +278,8 @@ Public Class GH_MeshPoint
           Dim right_index As Integer = str.LastIndexOf("]"c)
           ' The face index is the text before the first "[". The weights are the text between that
           ' "[" and the last "]".
-          GH_Convert.ToInt32(str.Substring(0, left_index), m_faceIndex, GH_Conversion.Primary)
+          Dim face As Integer, weights(3) As Double
+          If Not GH_Convert.ToInt32(str.Substring(0, left_index), face, GH_Conversion.Primary) Then Return False
           Dim part = str.Substring(left_index + 1, right_index - left_index - 1)
           ' Empty entries are dropped, so exactly four non-empty parts must remain.
           Dim coords As String() = part.Split(";".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
@@ -288,10 +289,13 @@ Public Class GH_MeshPoint
           If coords.Length <> 4 Then
             Throw New InvalidCastException("Barycentric coordinates do not match")
           End If
-          GH_Convert.ToDouble(coords(0), m_parameters(0), GH_Conversion.Primary)
-          GH_Convert.ToDouble(coords(1), m_parameters(1), GH_Conversion.Primary)
-          GH_Convert.ToDouble(coords(2), m_parameters(2), GH_Conversion.Primary)
-          GH_Convert.ToDouble(coords(3), m_parameters(3), GH_Conversion.Primary)
+          If Not GH_Convert.ToDouble(coords(0), weights(0), GH_Conversion.Primary) Then Return False
+          If Not GH_Convert.ToDouble(coords(1), weights(1), GH_Conversion.Primary) Then Return False
+          If Not GH_Convert.ToDouble(coords(2), weights(2), GH_Conversion.Primary) Then Return False
+          If Not GH_Convert.ToDouble(coords(3), weights(3), GH_Conversion.Primary) Then Return False
+          ' The fields change only once every part has been read.
+          m_faceIndex = face
+          m_parameters = weights
           Return True
         End If
       End If

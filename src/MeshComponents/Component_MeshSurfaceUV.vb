@@ -58,7 +58,10 @@ Namespace MeshComponents
             Dim nor As New List(Of Vector3d)
             Dim inc As New List(Of Boolean)
             If equalize = True Then
-                UVGridEqualized(gh_srf, Nu, Nv, pts, nor, inc)
+                If Not UVGridEqualized(gh_srf, Nu, Nv, pts, nor, inc) Then
+                    AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Span lengths could not be equalized")
+                    Return
+                End If
             Else
                 UVGrid(gh_srf, Nu, Nv, pts, nor, inc)
             End If

@@ -145,8 +145,14 @@ Skip:
 
         Dim pts As New List(Of Point3d)
         For Each ccx As IntersectionEvent In intersections
-            ' For an overlap event only its starting point is taken.
             pts.Add(ccx.PointA)
+            ' An overlap adds the corners of the part of the curve lying in the plane, boxed in plane
+            ' coordinates.
+            If ccx.IsOverlap Then
+                For Each c As Point3d In If(shapeCurve.Trim(ccx.OverlapA), shapeCurve).GetBoundingBox(basePlane).GetCorners()
+                    pts.Add(basePlane.PointAt(c.X, c.Y))
+                Next
+            End If
         Next
 
         Return PointExtents(basePlane, pts, X, Y)

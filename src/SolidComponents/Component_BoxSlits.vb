@@ -140,12 +140,20 @@ Public Class Component_BoxSlits
         ' All cutters are subtracted in one call, and every resulting piece goes into the slab's
         ' branch.
         Dim pieces() As Brep = Brep.CreateBooleanDifference({shape}, sla.Cutters, DocumentTolerance())
+        If pieces Is Nothing Then
+          Me.AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Slits could not be cut into box " & i)
+          Continue For
+        End If
         For Each piece In pieces
           output.Append(New GH_Brep(piece), p)
         Next
       Else
         output.Append(New GH_Brep(shape), p)
       End If
+    Next
+    ' The slabs' surfaces and cutters are not output, so they are released here.
+    For Each sla As Slab In slabs
+      If sla IsNot Nothing Then sla.Dispose()
     Next
 
     ' Set outputs
@@ -191,7 +199,7 @@ Public Class Component_BoxSlits
         Me.Surface = New PlaneSurface(Me.Section.Plane, Me.Section.X, Me.Section.Y)
         ' This holds half the thickness. Corners offsets by growth plus this on each side, so
         ' thickness 2 and gap 0.1 give a cutter 2.2 thick.
-        Me.Thickness = 0.5 * box.X.Length
+        Me.Thickness = 0.5 * sx
 
       ElseIf (sy < t * sx) AndAlso (sy < t * sz) Then
 
@@ -199,7 +207,7 @@ Public Class Component_BoxSlits
         Me.Shape = box.ToBrep()
         Me.Section = New Rectangle3d(plane, box.X.Length, box.Z.Length)
         Me.Surface = New PlaneSurface(Me.Section.Plane, Me.Section.X, Me.Section.Y)
-        Me.Thickness = 0.5 * box.Y.Length
+        Me.Thickness = 0.5 * sy
 
       ElseIf (sz < t * sx) AndAlso (sz < t * sy) Then
 
@@ -207,7 +215,7 @@ Public Class Component_BoxSlits
         Me.Shape = box.ToBrep()
         Me.Section = New Rectangle3d(plane, box.X.Length, box.Y.Length)
         Me.Surface = New PlaneSurface(Me.Section.Plane, Me.Section.X, Me.Section.Y)
-        Me.Thickness = 0.5 * box.Z.Length
+        Me.Thickness = 0.5 * sz
 
       Else
         Throw New ArgumentException("Box must be a clear slab, in that one dimension is clearly shorter than the other two")

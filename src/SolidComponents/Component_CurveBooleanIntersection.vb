@@ -64,6 +64,12 @@ Public Class Component_CurveBooleanIntersection
     End If
 
     '// Ignore regions that probably have no area from computation.
+    Dim ignored_a As Integer = Component_CurveBooleanUnion.RemoveEmptyRegions(crvs_01)
+    If ignored_a = 1 Then
+      AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "An empty A region was ignored.")
+    ElseIf ignored_a > 1 Then
+      AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, ignored_a & " empty A regions were ignored.")
+    End If
     Dim ignored_b As Integer = Component_CurveBooleanUnion.RemoveEmptyRegions(crvs_02)
     If ignored_b = 1 Then
       AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "An empty B region was ignored.")

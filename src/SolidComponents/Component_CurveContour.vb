@@ -160,11 +160,14 @@ Namespace SolidComponents
 
             ' Cull empty list from the top of the tree.
             For i As Integer = points.PathCount - 1 To 0 Step -1
-                ' Walks back from the last path and drops null or empty point branches. It stops
-                ' at the first filled one, so gaps between filled sections stay.
+                ' Walks back from the last path and drops null or empty point branches, with their
+                ' parameter branches. It stops at the first filled one, so gaps between filled
+                ' sections stay.
                 If (points.Branches(i) Is Nothing) Then
+                    parameters.RemovePath(points.Paths(i))
                     points.RemovePath(points.Paths(i))
                 ElseIf (points.Branches(i).Count = 0) Then
+                    parameters.RemovePath(points.Paths(i))
                     points.RemovePath(points.Paths(i))
                 Else
                     Exit For

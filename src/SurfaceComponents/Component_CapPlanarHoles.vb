@@ -143,10 +143,13 @@ Namespace SurfaceComponents
               End If
 
               Dim trimBrep As Brep = Component_FragmentPatch.FragmentPatch(trimPoly)
+              If trimBrep Is Nothing Then
+                Continue For
+              End If
 
               'add try brep
               Dim TryNewBrep() As Brep = Brep.JoinBreps(New Brep() {pBrep, trimBrep}, 1.0E-06)
-              If TryNewBrep.Length = 1 Then
+              If TryNewBrep IsNot Nothing AndAlso TryNewBrep.Length = 1 Then
                 nCaps += 1
                 pBrep = TryNewBrep(0)
               End If

@@ -67,6 +67,7 @@ Namespace SurfaceComponents
         Public Shared Function FragmentPatch(B As Polyline) As Brep
             ' Face indices A–D index the vertices of B, so B must not change after this call.
             Dim meshFaces As MeshFace() = B.TriangulateClosedPolyline()
+            If meshFaces Is Nothing Then Return Nothing
 
             Dim breps As New List(Of Brep)()
             For Each face As MeshFace In meshFaces

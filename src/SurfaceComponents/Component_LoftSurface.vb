@@ -147,7 +147,8 @@ Namespace SurfaceComponents
 
       Else
         ' Multiple loft pieces are joined at 0.00001, and only the first joined brep is output.
-        srf = Brep.JoinBreps(iResults, 0.00001)(0)
+        Dim joined As Brep() = Brep.JoinBreps(iResults, 0.00001)
+        If joined IsNot Nothing AndAlso joined.Length > 0 Then srf = joined(0)
       End If
 
       If srf Is Nothing Then Return

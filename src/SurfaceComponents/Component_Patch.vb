@@ -90,7 +90,7 @@ Namespace SurfaceComponents
             End If
 
             ' Spacing is 1% of the mean length of the input curves; points do not count. Curves of
-            ' 100 and 300 give 200 * 0.01 = 2.0.
+            ' 100 and 300 give 200 * 0.01 = 2.0, and points alone give 0.
             Dim avgLen As Double = 0.0
             Dim count As Integer = 0
             For Each crv As Curve In crvs
@@ -99,7 +99,7 @@ Namespace SurfaceComponents
                     avgLen += crv.GetLength()
                 End If
             Next
-            avgLen /= count
+            If count > 0 Then avgLen /= count
             avgLen *= 0.01
 
             ' One flag per edge of the starting surface. All False means no edge is held fixed.
@@ -108,6 +108,10 @@ Namespace SurfaceComponents
             ' The first patch only provides a starting surface. The second call refines it with
             ' trim, spacing and flexibility.
             Dim ns As Brep = Brep.CreatePatch(go, spans, spans, GH_Component.DocumentTolerance())
+            If ns Is Nothing Then
+                AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Patch could not be created")
+                Return
+            End If
             Dim bps As Brep = Brep.CreatePatch(go, DirectCast(ns.Faces(0), Surface), spans, spans, trim, False, avgLen, flex, 0.01, tweaks, GH_Component.DocumentTolerance())
             DA.SetData(0, bps)
         End Sub

@@ -88,8 +88,8 @@ Namespace SurfaceComponents
         Return
       End If
 
-      ' The start and end points are the rail ends, and closure follows the rail.
-      Dim brep_array() As Brep = Brep.CreateFromSweep(curve, sections, curve.PointAtStart, curve.PointAtEnd, SweepFrame.Freeform, Vector3d.Unset, curve.IsClosed, SweepBlend.Local, CType(miter, SweepMiter), GH_Component.DocumentTolerance, SweepRebuild.None, 0, 0.0)
+      ' No sweep-to-point ends are given, and closure follows the rail.
+      Dim brep_array() As Brep = Brep.CreateFromSweep(curve, sections, Point3d.Unset, Point3d.Unset, SweepFrame.Freeform, Vector3d.Unset, curve.IsClosed, SweepBlend.Local, CType(miter, SweepMiter), GH_Component.DocumentTolerance, SweepRebuild.None, 0, 0.0)
       If brep_array IsNot Nothing AndAlso brep_array.Length > 0 Then
         DA.SetDataList(0, brep_array)
       Else
