@@ -213,7 +213,7 @@ Skip:
 #Region "Add-in props"
     Public Overrides ReadOnly Property Exposure As Grasshopper.Kernel.GH_Exposure
         Get
-            Return CType(GH_Exposure.primary Or GH_Exposure.obscure, GH_Exposure)
+            Return GH_Exposure.primary Or GH_Exposure.obscure
         End Get
     End Property
 
