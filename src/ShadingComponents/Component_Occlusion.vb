@@ -75,7 +75,7 @@ Namespace ShadingComponents
         vex.Item(i) = v
       Next
 
-      Dim idx As New List(Of Integer)
+      Dim hits As New List(Of Integer)
       Dim tree As New GH_Structure(Of GH_Boolean)
       Dim tol As Double = GH_Component.DocumentTolerance()
 
@@ -86,7 +86,7 @@ Namespace ShadingComponents
         Dim path As GH_Path = DA.ParameterTargetPath(1).AppendElement(i)
 
         If (pts.Item(i).IsValid = False) Then
-          idx.Add(0)
+          hits.Add(0)
           ' Invalid samples still get a zero count and an empty branch, which keeps both outputs
           ' aligned with the samples.
           tree.EnsurePath(path)
@@ -110,12 +110,12 @@ Namespace ShadingComponents
               End If
             End If
           Next
-          idx.Add(ec)
+          hits.Add(ec)
           tree.AppendRange(interim, path)
         End If
       Next
 
-      DA.SetDataList(0, idx)
+      DA.SetDataList(0, hits)
       DA.SetDataTree(1, tree)
 
     End Sub
