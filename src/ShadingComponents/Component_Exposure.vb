@@ -105,8 +105,8 @@ Namespace ShadingComponents
       Next
 
       Dim exp As New List(Of Double)
-      Dim x As Double = Double.MaxValue
-      Dim y As Double = Double.MinValue
+      Dim min_sum As Double = Double.MaxValue
+      Dim max_sum As Double = Double.MinValue
       Dim tol As Double = GH_Component.DocumentTolerance()
 
       For i As Integer = 0 To m.Vertices.Count - 1
@@ -134,17 +134,17 @@ Namespace ShadingComponents
           End If
         Next
         exp.Add(vex_sum)
-        x = Math.Min(x, vex_sum)
-        y = Math.Max(y, vex_sum)
+        min_sum = Math.Min(min_sum, vex_sum)
+        max_sum = Math.Max(max_sum, vex_sum)
       Next
 
       DA.SetDataList(0, exp)
-      ' x stays at Double.MaxValue only when the shape has no vertices. The range then falls back
+      ' min_sum stays at Double.MaxValue only when the shape has no vertices. The range then falls back
       ' to 0 to 0.
-      If (x = Double.MaxValue) Then
+      If (min_sum = Double.MaxValue) Then
         DA.SetData(1, New Interval(0.0, 0.0))
       Else
-        DA.SetData(1, New Interval(x, y))
+        DA.SetData(1, New Interval(min_sum, max_sum))
       End If
 
     End Sub
