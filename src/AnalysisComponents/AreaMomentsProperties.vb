@@ -59,18 +59,18 @@ Friend Class GH_ComponentVariableParamServer
             Return Nothing
         End If
 
-        Dim test As IList(Of IGH_Param) = If(side = GH_ParameterSide.Input, server.Input, server.Output)
+        Dim current As IList(Of IGH_Param) = If(side = GH_ParameterSide.Input, server.Input, server.Output)
         Dim idx1 As Integer = -1
         Dim idx2 As Integer = pool.Count
         ' With no current parameters the whole pool is a candidate range.
-        If test.Count > 0 Then
+        If current.Count > 0 Then
             If index <= 0 Then
-                idx2 = IndexOf(pool, test(0))
-            ElseIf index >= test.Count Then
-                idx1 = IndexOf(pool, test(test.Count - 1))
+                idx2 = IndexOf(pool, current(0))
+            ElseIf index >= current.Count Then
+                idx1 = IndexOf(pool, current(current.Count - 1))
             Else
-                idx1 = IndexOf(pool, test(index - 1))
-                idx2 = IndexOf(pool, test(index))
+                idx1 = IndexOf(pool, current(index - 1))
+                idx2 = IndexOf(pool, current(index))
             End If
         End If
 
@@ -218,25 +218,25 @@ Public Class AreaMomentsPropertiesUpgrader
 
         ' Wiring is copied into new lists before the swap, because the old component's parameters
         ' leave the document with it.
-        Dim bool_source As New List(Of IGH_Param)(component.Params.Input(0).Sources)
-        Dim plane_recipients As New List(Of IGH_Param)(component.Params.Output(0).Recipients)
-        Dim units_recipients As New List(Of IGH_Param)(component.Params.Output(1).Recipients)
+        Dim geometrySources As New List(Of IGH_Param)(component.Params.Input(0).Sources)
+        Dim areaRecipients As New List(Of IGH_Param)(component.Params.Output(0).Recipients)
+        Dim centroidRecipients As New List(Of IGH_Param)(component.Params.Output(1).Recipients)
         ' Old outputs 3 and 5 are not captured, so their connections are not carried over.
-        Dim b_source As New List(Of IGH_Param)(component.Params.Output(2).Recipients)
-        Dim output4_recipients As New List(Of IGH_Param)(component.Params.Output(4).Recipients)
-        Dim output6_recipients As New List(Of IGH_Param)(component.Params.Output(6).Recipients)
+        Dim inertiaRecipients As New List(Of IGH_Param)(component.Params.Output(2).Recipients)
+        Dim secondaryRecipients As New List(Of IGH_Param)(component.Params.Output(4).Recipients)
+        Dim gyrationRecipients As New List(Of IGH_Param)(component.Params.Output(6).Recipients)
 
         '' Swap upgrade component component with the new componnent
         Dim upgraded = GH_UpgradeUtil.SwapComponents(component, UpgradeTo, False)
         If upgraded Is Nothing Then Return Nothing
 
         '' migrate input sources and recipients using stored data
-        GH_UpgradeUtil.MigrateSources(bool_source, upgraded.Params.Input(0))
-        GH_UpgradeUtil.MigrateRecipients(plane_recipients, upgraded.Params.Output(0))
-        GH_UpgradeUtil.MigrateRecipients(units_recipients, upgraded.Params.Output(1))
-        GH_UpgradeUtil.MigrateRecipients(b_source, upgraded.Params.Output(2))
-        GH_UpgradeUtil.MigrateRecipients(output4_recipients, upgraded.Params.Output(3))
-        GH_UpgradeUtil.MigrateRecipients(output6_recipients, upgraded.Params.Output(4))
+        GH_UpgradeUtil.MigrateSources(geometrySources, upgraded.Params.Input(0))
+        GH_UpgradeUtil.MigrateRecipients(areaRecipients, upgraded.Params.Output(0))
+        GH_UpgradeUtil.MigrateRecipients(centroidRecipients, upgraded.Params.Output(1))
+        GH_UpgradeUtil.MigrateRecipients(inertiaRecipients, upgraded.Params.Output(2))
+        GH_UpgradeUtil.MigrateRecipients(secondaryRecipients, upgraded.Params.Output(3))
+        GH_UpgradeUtil.MigrateRecipients(gyrationRecipients, upgraded.Params.Output(4))
 
         Return upgraded
     End Function
