@@ -379,7 +379,7 @@ Namespace AnalysisComponents
       'Temporary lists for holding source/recipient IDs.
       Dim allInputs As New List(Of IGH_Param)(old.Params.Input(0).Sources)
       Dim allArea As New List(Of IGH_Param)(old.Params.Output(0).Recipients)
-      Dim allAreaError As New List(Of IGH_Param)(old.Params.Output(1).Recipients)
+      Dim allCentroid As New List(Of IGH_Param)(old.Params.Output(1).Recipients)
 
       'Create a new object
       Dim upgraded As IGH_Component = GH_UpgradeUtil.SwapComponents(old, UpgradeTo, False)
@@ -390,7 +390,7 @@ Namespace AnalysisComponents
       ' Only the first input and the first two outputs are rewired. Wires on any other old outputs
       ' are dropped.
       GH_UpgradeUtil.MigrateRecipients(allArea, upgraded.Params.Output(0))
-      GH_UpgradeUtil.MigrateRecipients(allAreaError, upgraded.Params.Output(1))
+      GH_UpgradeUtil.MigrateRecipients(allCentroid, upgraded.Params.Output(1))
 
       Return upgraded
     End Function
