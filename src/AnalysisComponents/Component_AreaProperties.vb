@@ -205,12 +205,12 @@ Namespace AnalysisComponents
       Dim geometrySources As New List(Of IGH_Param)(component.Params.Input(0).Sources)
 
       ' Get all connections to Output Parameters
-      Dim areaRecipients As New List(Of IGH_Param)(component.Params.Output(0).Recipients)
+      Dim volumeRecipients As New List(Of IGH_Param)(component.Params.Output(0).Recipients)
       ' The old outputs used here are at positions 0, 1, 2, 4 and 6.
-      Dim areaErrorRecipients As New List(Of IGH_Param)(component.Params.Output(1).Recipients)
-      Dim centroidRecipients As New List(Of IGH_Param)(component.Params.Output(2).Recipients)
-      Dim inertiaRecipients As New List(Of IGH_Param)(component.Params.Output(4).Recipients)
-      Dim secondaryRecipients As New List(Of IGH_Param)(component.Params.Output(6).Recipients)
+      Dim centroidRecipients As New List(Of IGH_Param)(component.Params.Output(1).Recipients)
+      Dim inertiaRecipients As New List(Of IGH_Param)(component.Params.Output(2).Recipients)
+      Dim secondaryRecipients As New List(Of IGH_Param)(component.Params.Output(4).Recipients)
+      Dim gyrationRecipients As New List(Of IGH_Param)(component.Params.Output(6).Recipients)
 
       ' Get the replacement component
       Dim newcomponent = GH_UpgradeUtil.SwapComponents(component, Me.UpgradeTo, False)
@@ -220,13 +220,13 @@ Namespace AnalysisComponents
       GH_UpgradeUtil.MigrateSources(geometrySources, newcomponent.Params.Input(0))
 
       ' Old outputs 0, 1, 2, 4 and 6 map to new outputs 0, 1, 2, 3 and 4.
-      GH_UpgradeUtil.MigrateRecipients(areaRecipients, newcomponent.Params.Output(0))
-      GH_UpgradeUtil.MigrateRecipients(areaErrorRecipients, newcomponent.Params.Output(1))
-      GH_UpgradeUtil.MigrateRecipients(centroidRecipients, newcomponent.Params.Output(2))
+      GH_UpgradeUtil.MigrateRecipients(volumeRecipients, newcomponent.Params.Output(0))
+      GH_UpgradeUtil.MigrateRecipients(centroidRecipients, newcomponent.Params.Output(1))
+      GH_UpgradeUtil.MigrateRecipients(inertiaRecipients, newcomponent.Params.Output(2))
       '3
-      GH_UpgradeUtil.MigrateRecipients(inertiaRecipients, newcomponent.Params.Output(3))
+      GH_UpgradeUtil.MigrateRecipients(secondaryRecipients, newcomponent.Params.Output(3))
       '4
-      GH_UpgradeUtil.MigrateRecipients(secondaryRecipients, newcomponent.Params.Output(4))
+      GH_UpgradeUtil.MigrateRecipients(gyrationRecipients, newcomponent.Params.Output(4))
 
       Return newcomponent
 
