@@ -198,23 +198,23 @@ Namespace AnalysisComponents
 
       ' Specific wrappers are tried first, and generic conversion is used only if none of them
       ' match.
-      Dim gleamingBrep As Types.GH_Brep = TryCast(geometry, Types.GH_Brep)
-      If gleamingBrep IsNot Nothing AndAlso gleamingBrep.Value IsNot Nothing Then
-        brep = gleamingBrep.Value
+      Dim ghBrep As Types.GH_Brep = TryCast(geometry, Types.GH_Brep)
+      If ghBrep IsNot Nothing AndAlso ghBrep.Value IsNot Nothing Then
+        brep = ghBrep.Value
       Else
-        Dim gleamingSurface As Types.GH_Surface = TryCast(geometry, Types.GH_Surface)
-        If gleamingSurface IsNot Nothing AndAlso gleamingSurface.Value IsNot Nothing Then
-          brep = gleamingSurface.Value
+        Dim ghSurface As Types.GH_Surface = TryCast(geometry, Types.GH_Surface)
+        If ghSurface IsNot Nothing AndAlso ghSurface.Value IsNot Nothing Then
+          brep = ghSurface.Value
         Else
-          Dim gleamingMesh As Types.GH_Mesh = TryCast(geometry, Types.GH_Mesh)
-          If gleamingMesh IsNot Nothing AndAlso gleamingMesh.Value IsNot Nothing Then
-            mesh = gleamingMesh.Value
+          Dim ghMesh As Types.GH_Mesh = TryCast(geometry, Types.GH_Mesh)
+          If ghMesh IsNot Nothing AndAlso ghMesh.Value IsNot Nothing Then
+            mesh = ghMesh.Value
           Else
-            Dim gleamingBox As Types.GH_Box = TryCast(geometry, Types.GH_Box)
-            If gleamingBox IsNot Nothing Then
+            Dim ghBox As Types.GH_Box = TryCast(geometry, Types.GH_Box)
+            If ghBox IsNot Nothing Then
               ' An invalid box is not meshed and falls through to the generic conversion below.
-              If gleamingBox.Value.IsValid Then
-                boxMesh = gleamingBox.Mesh()
+              If ghBox.Value.IsValid Then
+                boxMesh = ghBox.Mesh()
                 ' Skips the conversions below so that the box is not converted again.
                 GoTo SkipConversions
               End If
