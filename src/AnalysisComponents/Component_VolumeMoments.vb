@@ -337,7 +337,7 @@ SkipConversions:
       ' Assumes the old component has one input and at least two outputs. Its output 1 is rewired
       ' to output 1 of the replacement.
       Dim outputVolume = New List(Of IGH_Param)(original.Params.Output(0).Recipients)
-      Dim outputMass = New List(Of IGH_Param)(original.Params.Output(1).Recipients)
+      Dim outputCentroid = New List(Of IGH_Param)(original.Params.Output(1).Recipients)
 
       ' The old component is swapped out here, so its wires were copied beforehand to be
       ' reattached below.
@@ -348,7 +348,7 @@ SkipConversions:
       ' Migrating connections
       GH_UpgradeUtil.MigrateSources(input, replacement.Params.Input(0))
       GH_UpgradeUtil.MigrateRecipients(outputVolume, replacement.Params.Output(0))
-      GH_UpgradeUtil.MigrateRecipients(outputMass, replacement.Params.Output(1))
+      GH_UpgradeUtil.MigrateRecipients(outputCentroid, replacement.Params.Output(1))
 
       Return replacement
     End Function
