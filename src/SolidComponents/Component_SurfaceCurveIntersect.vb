@@ -38,16 +38,16 @@ Namespace SolidComponents
         End Sub
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim gh_other As GH_Surface = Nothing
+            Dim gh_srf As GH_Surface = Nothing
             Dim curve As Curve = Nothing
-            If (Not DA.GetData(0, gh_other)) Then Return
+            If (Not DA.GetData(0, gh_srf)) Then Return
             If (Not DA.GetData(1, curve)) Then Return
 
             Dim curves() As Curve = Nothing
             Dim points() As Point3d = Nothing
 
             ' A false return ends the solve with an error, and nothing is output.
-            Dim rc As Boolean = Intersection.CurveBrep(curve, gh_other.Value, GH_Component.DocumentTolerance, curves, points)
+            Dim rc As Boolean = Intersection.CurveBrep(curve, gh_srf.Value, GH_Component.DocumentTolerance, curves, points)
             If (Not rc) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Intersection failed")
                 Return
@@ -71,13 +71,13 @@ Namespace SolidComponents
                     Dim u, v As Double
                     ' uv and t are found again by closest point, not taken from the intersection.
                     ' They agree with the event only to within tolerance.
-                    gh_other.Face.ClosestPoint(points(i), u, v)
+                    gh_srf.Face.ClosestPoint(points(i), u, v)
 
                     Dim t As Double
                     curve.ClosestPoint(points(i), t)
 
                     gh_points.Add(New GH_Point(New Point3d(u, v, 0)))
-                    gh_nmls.Add(New GH_Vector(gh_other.Face.NormalAt(u, v)))
+                    gh_nmls.Add(New GH_Vector(gh_srf.Face.NormalAt(u, v)))
                     gh_params.Add(New GH_Number(t))
                     gh_tangents.Add(New GH_Vector(curve.TangentAt(t)))
                 Next
