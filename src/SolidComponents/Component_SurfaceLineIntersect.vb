@@ -37,16 +37,16 @@ Namespace SolidComponents
         End Sub
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim gh_other As GH_Surface = Nothing
+            Dim gh_srf As GH_Surface = Nothing
             Dim line As Line = Nothing
             Dim first As Boolean = False
 
-            If (Not DA.GetData(0, gh_other)) Then Return
+            If (Not DA.GetData(0, gh_srf)) Then Return
             If (Not DA.GetData(1, line)) Then Return
             ' First defaults to False, so a missing value still solves with every event.
             If (Not DA.GetData(2, first)) Then Return
 
-            Dim box As BoundingBox = gh_other.Boundingbox
+            Dim box As BoundingBox = gh_srf.Boundingbox
             If (Not box.IsValid) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Bounding box computatation failed")
                 Return
@@ -63,7 +63,7 @@ Namespace SolidComponents
             Dim curves() As Curve = Nothing
             Dim points() As Point3d = Nothing
 
-            Dim rc As Boolean = Intersection.CurveBrep(New LineCurve(ray), gh_other.Value, GH_Component.DocumentTolerance, curves, points)
+            Dim rc As Boolean = Intersection.CurveBrep(New LineCurve(ray), gh_srf.Value, GH_Component.DocumentTolerance, curves, points)
             If (Not rc) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Intersection failed")
                 Return
@@ -73,11 +73,11 @@ Namespace SolidComponents
             If (first) Then
                 If (Not points Is Nothing) AndAlso (points.Length <> 0) Then
                     Dim u, v As Double
-                    gh_other.Face.ClosestPoint(points(0), u, v)
+                    gh_srf.Face.ClosestPoint(points(0), u, v)
 
                     DA.SetData(1, points(0))
                     DA.SetData(2, New GH_Point(New Point3d(u, v, 0)))
-                    DA.SetData(3, New GH_Vector(gh_other.Face.NormalAt(u, v)))
+                    DA.SetData(3, New GH_Vector(gh_srf.Face.NormalAt(u, v)))
                 End If
             Else
                 DA.SetDataList(0, curves)
@@ -89,10 +89,10 @@ Namespace SolidComponents
 
                 For Each pt As Point3d In points
                     Dim u, v As Double
-                    gh_other.Face.ClosestPoint(pt, u, v)
+                    gh_srf.Face.ClosestPoint(pt, u, v)
 
                     gh_points.Add(New GH_Point(New Point3d(u, v, 0)))
-                    gh_nmls.Add(New GH_Vector(gh_other.Face.NormalAt(u, v)))
+                    gh_nmls.Add(New GH_Vector(gh_srf.Face.NormalAt(u, v)))
                 Next
 
                 DA.SetDataList(2, gh_points)
@@ -169,13 +169,13 @@ Namespace SolidComponents
         End Sub
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim gh_other As GH_Surface = Nothing
+            Dim gh_srf As GH_Surface = Nothing
             Dim line As Line = Nothing
 
-            If (Not DA.GetData(0, gh_other)) Then Return
+            If (Not DA.GetData(0, gh_srf)) Then Return
             If (Not DA.GetData(1, line)) Then Return
 
-            Dim box As BoundingBox = gh_other.Boundingbox
+            Dim box As BoundingBox = gh_srf.Boundingbox
             If (Not box.IsValid) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Bounding box computatation failed")
                 Return
@@ -183,8 +183,8 @@ Namespace SolidComponents
             ' Grows the box on every side by a quarter of its diagonal. For example, a diagonal of
             ' 10 widens each side by 2.5. This gives a flat surface's box some thickness and keeps
             ' the ray's ends away from the surface.
-            Dim interval As Double = box.Diagonal.Length
-            box.Inflate(interval * 0.25)
+            Dim diagonal As Double = box.Diagonal.Length
+            box.Inflate(diagonal * 0.25)
 
             Dim ray As Line = Param_Line.LineThroughBox(line, box)
             If (Not ray.IsValid) Then
@@ -195,7 +195,7 @@ Namespace SolidComponents
             Dim curves() As Curve = Nothing
             Dim points() As Point3d = Nothing
 
-            Dim rc As Boolean = Intersection.CurveBrep(New LineCurve(ray), gh_other.Value, GH_Component.DocumentTolerance, curves, points)
+            Dim rc As Boolean = Intersection.CurveBrep(New LineCurve(ray), gh_srf.Value, GH_Component.DocumentTolerance, curves, points)
             If (Not rc) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Intersection failed")
                 Return
@@ -206,11 +206,11 @@ Namespace SolidComponents
             If (m_first) Then
                 If (Not points Is Nothing) AndAlso (points.Length <> 0) Then
                     Dim u, v As Double
-                    gh_other.Face.ClosestPoint(points(0), u, v)
+                    gh_srf.Face.ClosestPoint(points(0), u, v)
 
                     DA.SetData(1, points(0))
                     DA.SetData(2, New GH_Point(New Point3d(u, v, 0)))
-                    DA.SetData(3, New GH_Vector(gh_other.Face.NormalAt(u, v)))
+                    DA.SetData(3, New GH_Vector(gh_srf.Face.NormalAt(u, v)))
                 End If
             Else
                 DA.SetDataList(0, curves)
@@ -222,10 +222,10 @@ Namespace SolidComponents
 
                 For Each pt As Point3d In points
                     Dim u, v As Double
-                    gh_other.Face.ClosestPoint(pt, u, v)
+                    gh_srf.Face.ClosestPoint(pt, u, v)
 
                     gh_points.Add(New GH_Point(New Point3d(u, v, 0)))
-                    gh_nmls.Add(New GH_Vector(gh_other.Face.NormalAt(u, v)))
+                    gh_nmls.Add(New GH_Vector(gh_srf.Face.NormalAt(u, v)))
                 Next
 
                 DA.SetDataList(2, gh_points)
