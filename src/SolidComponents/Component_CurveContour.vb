@@ -126,7 +126,7 @@ Namespace SolidComponents
             Dim contourCount As Integer = 0
 
             ' Solve in upward direction from lowest point
-            For contourCount = 0 To 2147483647
+            For contourCount = 0 To Integer.MaxValue
                 ' With dist = 2 and the lowest plane at z = -6, the sections sit at z = -6, -4,
                 ' -2, ... until a plane reports TooHigh.
                 Dim plane As Plane = New Plane(org + contourCount * dist * dir, dir)
