@@ -214,7 +214,7 @@ Namespace SolidComponents
 
       Dim output As New List(Of GH_Curve)()
       For i As Integer = 0 To polylines.Length - 1
-        output.Add(New GH_Curve(New PolylineCurve(CType(polylines(i), IEnumerable(Of Point3d)))))
+        output.Add(New GH_Curve(New PolylineCurve(polylines(i))))
       Next
       Return output
     End Function
