@@ -97,8 +97,8 @@ Public Class Component_CurveBooleanIntersection
       Dim curves As New CurveSets(crvs_01(a))
       For Each crv_b As Curve In crvs_02
         For Each crv_a As Curve In curves.Generation0
-          Dim bday As Curve() = Curve.CreateBooleanIntersection(crv_a, crv_b, DocumentTolerance())
-          Call curves.AppendNewCurves(bday)
+          Dim pieces As Curve() = Curve.CreateBooleanIntersection(crv_a, crv_b, DocumentTolerance())
+          Call curves.AppendNewCurves(pieces)
         Next
         Call curves.NextGeneration()
       Next
