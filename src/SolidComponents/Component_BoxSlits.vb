@@ -247,8 +247,8 @@ Public Class Component_BoxSlits
       If cut.IsValid Then
         ' The splitting surface must reach past the box wherever the plane sits. A 30 by 40
         ' section with thickness 0 gives a diagonal of 50, so the surface spans 100 each way.
-        Dim just As Double = 2 * Me.Diagonal
-        Dim cPlane As New PlaneSurface(cut, New Interval(-just, just), New Interval(-just, just))
+        Dim reach As Double = 2 * Me.Diagonal
+        Dim cPlane As New PlaneSurface(cut, New Interval(-reach, reach), New Interval(-reach, reach))
         Dim pieces As Brep() = Brep.CreateBooleanDifference(box, cPlane.ToBrep(), 0.000001)
         box.Dispose()
         ' A failed split yields Nothing, and the caller then adds no cutter for that pair.
