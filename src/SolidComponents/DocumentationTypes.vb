@@ -321,16 +321,16 @@ Namespace SolidComponents
         End Sub
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim codes As New List(Of GH_Brep)()
-            If Not DA.GetDataList(0, codes) Then Return
+            Dim goos As New List(Of GH_Brep)()
+            If Not DA.GetDataList(0, goos) Then Return
 
             'Evaluate breps after fixing them.
-            'Discard code inputs that could not be converted into proper geometry.
+            'Discard inputs that could not be converted into proper geometry.
             Dim breps As New List(Of Brep)()
-            For Each code As GH_Brep In codes
+            For Each goo As GH_Brep In goos
                 ' The repair step is shared with the difference component so that union,
                 ' intersection and difference all prepare their inputs the same way.
-                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(code)
+                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     breps.Add(fixedBrep)
                 End If
@@ -400,23 +400,23 @@ Namespace SolidComponents
         End Sub
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim setAcodes As New List(Of GH_Brep)()
-            Dim setBcodes As New List(Of GH_Brep)()
-            If Not DA.GetDataList(0, setAcodes) Then Return
-            If Not DA.GetDataList(1, setBcodes) Then Return
+            Dim setAgoos As New List(Of GH_Brep)()
+            Dim setBgoos As New List(Of GH_Brep)()
+            If Not DA.GetDataList(0, setAgoos) Then Return
+            If Not DA.GetDataList(1, setBgoos) Then Return
 
             'Evaluate breps after fixing them.
-            'Discard code inputs that could not be converted into proper geometry.
-            Dim setA As New List(Of Brep)(setAcodes.Count)
-            For Each code As GH_Brep In setAcodes
-                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(code)
+            'Discard inputs that could not be converted into proper geometry.
+            Dim setA As New List(Of Brep)(setAgoos.Count)
+            For Each goo As GH_Brep In setAgoos
+                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     setA.Add(fixedBrep)
                 End If
             Next
-            Dim setB As New List(Of Brep)(setBcodes.Count)
-            For Each code As GH_Brep In setBcodes
-                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(code)
+            Dim setB As New List(Of Brep)(setBgoos.Count)
+            For Each goo As GH_Brep In setBgoos
+                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     setB.Add(fixedBrep)
                 End If
@@ -574,23 +574,23 @@ Namespace SolidComponents
         End Function
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim setAcodes As New List(Of GH_Brep)()
-            Dim setBcodes As New List(Of GH_Brep)()
-            If Not DA.GetDataList(0, setAcodes) Then Return
-            If Not DA.GetDataList(1, setBcodes) Then Return
+            Dim setAgoos As New List(Of GH_Brep)()
+            Dim setBgoos As New List(Of GH_Brep)()
+            If Not DA.GetDataList(0, setAgoos) Then Return
+            If Not DA.GetDataList(1, setBgoos) Then Return
 
             'Evaluate breps after fixing them.
-            'Discard code inputs that could not be converted into proper geometry.
-            Dim setA As New List(Of Brep)(setAcodes.Count)
-            For Each code As GH_Brep In setAcodes
-                Dim fixedBrep As Brep = EnsureCorrectBrep(code)
+            'Discard inputs that could not be converted into proper geometry.
+            Dim setA As New List(Of Brep)(setAgoos.Count)
+            For Each goo As GH_Brep In setAgoos
+                Dim fixedBrep As Brep = EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     setA.Add(fixedBrep)
                 End If
             Next
-            Dim setB As New List(Of Brep)(setBcodes.Count)
-            For Each code As GH_Brep In setBcodes
-                Dim fixedBrep As Brep = EnsureCorrectBrep(code)
+            Dim setB As New List(Of Brep)(setBgoos.Count)
+            For Each goo As GH_Brep In setBgoos
+                Dim fixedBrep As Brep = EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     setB.Add(fixedBrep)
                 End If
