@@ -237,22 +237,22 @@ Namespace SolidComponents
             Next
 
             Dim tolerance As Double = GH_Component.DocumentTolerance()
-            Dim sorted As New List(Of Brep)
-            sorted.Add(shape)
+            Dim fragments As New List(Of Brep)
+            fragments.Add(shape)
 
-            'We are going to split the breps in 'sorted' with the breps in 'cutters' and constantly update 'sorted' with fragments without cutter insides.
+            'We are going to split the breps in 'fragments' with the breps in 'cutters' and constantly update 'fragments' with fragments without cutter insides.
             For Each cutter As Brep In cutters
                 If cutter Is Nothing Then Continue For
                 Dim filtered As New List(Of Brep)
-                For Each cand As Brep In sorted
-                    Dim temp As Brep() = cand.[Split](cutter, tolerance)
+                For Each cand As Brep In fragments
+                    Dim pieces As Brep() = cand.[Split](cutter, tolerance)
                     ' If the split fails, the candidate is kept whole, even if it lies completely
                     ' inside the cutter.
-                    If temp Is Nothing OrElse temp.Length = 0 Then
+                    If pieces Is Nothing OrElse pieces.Length = 0 Then
                         filtered.Add(cand)
                         Continue For
                     End If
-                    For Each piece As Brep In temp
+                    For Each piece As Brep In pieces
                         ' Only fragments with every vertex inside the cutter are dropped. Cut
                         ' fragments share vertices with the cutter surface, so boundary points
                         ' must count as inside here.
@@ -262,10 +262,10 @@ Namespace SolidComponents
                     Next
                 Next
                 ' The next cutter works on the fragments that survived this one.
-                sorted = filtered
+                fragments = filtered
             Next
 
-            DA.SetDataList(0, sorted)
+            DA.SetDataList(0, fragments)
         End Sub
 
         Private Function IsInside(shape As Brep, container As Brep, tolerance As Double) As Boolean
