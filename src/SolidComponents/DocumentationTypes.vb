@@ -237,22 +237,22 @@ Namespace SolidComponents
             Next
 
             Dim tolerance As Double = GH_Component.DocumentTolerance()
-            Dim sorted As New List(Of Brep)
-            sorted.Add(shape)
+            Dim fragments As New List(Of Brep)
+            fragments.Add(shape)
 
-            'We are going to split the breps in 'sorted' with the breps in 'cutters' and constantly update 'sorted' with fragments without cutter insides.
+            'We are going to split the breps in 'fragments' with the breps in 'cutters' and constantly update 'fragments' with fragments without cutter insides.
             For Each cutter As Brep In cutters
                 If cutter Is Nothing Then Continue For
                 Dim filtered As New List(Of Brep)
-                For Each cand As Brep In sorted
-                    Dim temp As Brep() = cand.[Split](cutter, tolerance)
+                For Each cand As Brep In fragments
+                    Dim pieces As Brep() = cand.[Split](cutter, tolerance)
                     ' If the split fails, the candidate is kept whole, even if it lies completely
                     ' inside the cutter.
-                    If temp Is Nothing OrElse temp.Length = 0 Then
+                    If pieces Is Nothing OrElse pieces.Length = 0 Then
                         filtered.Add(cand)
                         Continue For
                     End If
-                    For Each piece As Brep In temp
+                    For Each piece As Brep In pieces
                         ' Only fragments with every vertex inside the cutter are dropped. Cut
                         ' fragments share vertices with the cutter surface, so boundary points
                         ' must count as inside here.
@@ -262,10 +262,10 @@ Namespace SolidComponents
                     Next
                 Next
                 ' The next cutter works on the fragments that survived this one.
-                sorted = filtered
+                fragments = filtered
             Next
 
-            DA.SetDataList(0, sorted)
+            DA.SetDataList(0, fragments)
         End Sub
 
         Private Function IsInside(shape As Brep, container As Brep, tolerance As Double) As Boolean
@@ -321,16 +321,16 @@ Namespace SolidComponents
         End Sub
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim codes As New List(Of GH_Brep)()
-            If Not DA.GetDataList(0, codes) Then Return
+            Dim goos As New List(Of GH_Brep)()
+            If Not DA.GetDataList(0, goos) Then Return
 
             'Evaluate breps after fixing them.
-            'Discard code inputs that could not be converted into proper geometry.
+            'Discard inputs that could not be converted into proper geometry.
             Dim breps As New List(Of Brep)()
-            For Each code As GH_Brep In codes
+            For Each goo As GH_Brep In goos
                 ' The repair step is shared with the difference component so that union,
                 ' intersection and difference all prepare their inputs the same way.
-                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(code)
+                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     breps.Add(fixedBrep)
                 End If
@@ -400,23 +400,23 @@ Namespace SolidComponents
         End Sub
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim setAcodes As New List(Of GH_Brep)()
-            Dim setBcodes As New List(Of GH_Brep)()
-            If Not DA.GetDataList(0, setAcodes) Then Return
-            If Not DA.GetDataList(1, setBcodes) Then Return
+            Dim setAgoos As New List(Of GH_Brep)()
+            Dim setBgoos As New List(Of GH_Brep)()
+            If Not DA.GetDataList(0, setAgoos) Then Return
+            If Not DA.GetDataList(1, setBgoos) Then Return
 
             'Evaluate breps after fixing them.
-            'Discard code inputs that could not be converted into proper geometry.
-            Dim setA As New List(Of Brep)(setAcodes.Count)
-            For Each code As GH_Brep In setAcodes
-                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(code)
+            'Discard inputs that could not be converted into proper geometry.
+            Dim setA As New List(Of Brep)(setAgoos.Count)
+            For Each goo As GH_Brep In setAgoos
+                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     setA.Add(fixedBrep)
                 End If
             Next
-            Dim setB As New List(Of Brep)(setBcodes.Count)
-            For Each code As GH_Brep In setBcodes
-                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(code)
+            Dim setB As New List(Of Brep)(setBgoos.Count)
+            For Each goo As GH_Brep In setBgoos
+                Dim fixedBrep As Brep = Component_BooleanDifference.EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     setB.Add(fixedBrep)
                 End If
@@ -574,23 +574,23 @@ Namespace SolidComponents
         End Function
 
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-            Dim setAcodes As New List(Of GH_Brep)()
-            Dim setBcodes As New List(Of GH_Brep)()
-            If Not DA.GetDataList(0, setAcodes) Then Return
-            If Not DA.GetDataList(1, setBcodes) Then Return
+            Dim setAgoos As New List(Of GH_Brep)()
+            Dim setBgoos As New List(Of GH_Brep)()
+            If Not DA.GetDataList(0, setAgoos) Then Return
+            If Not DA.GetDataList(1, setBgoos) Then Return
 
             'Evaluate breps after fixing them.
-            'Discard code inputs that could not be converted into proper geometry.
-            Dim setA As New List(Of Brep)(setAcodes.Count)
-            For Each code As GH_Brep In setAcodes
-                Dim fixedBrep As Brep = EnsureCorrectBrep(code)
+            'Discard inputs that could not be converted into proper geometry.
+            Dim setA As New List(Of Brep)(setAgoos.Count)
+            For Each goo As GH_Brep In setAgoos
+                Dim fixedBrep As Brep = EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     setA.Add(fixedBrep)
                 End If
             Next
-            Dim setB As New List(Of Brep)(setBcodes.Count)
-            For Each code As GH_Brep In setBcodes
-                Dim fixedBrep As Brep = EnsureCorrectBrep(code)
+            Dim setB As New List(Of Brep)(setBgoos.Count)
+            For Each goo As GH_Brep In setBgoos
+                Dim fixedBrep As Brep = EnsureCorrectBrep(goo)
                 If fixedBrep IsNot Nothing Then
                     setB.Add(fixedBrep)
                 End If
