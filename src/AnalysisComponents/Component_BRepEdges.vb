@@ -49,11 +49,10 @@ Public Class Component_BRepEdges
     ' When data cannot be extracted from a parameter, we should abort this method.
     If (DA.GetData(0, brp)) Then
 
-      ' crv1, crv2 and crv3 collect naked, interior and non-manifold edges, and feed outputs 0, 1
-      ' and 2 in that order.
-      Dim crv1 As New List(Of GH_Curve)()
-      Dim crv2 As New List(Of GH_Curve)()
-      Dim crv3 As New List(Of GH_Curve)()
+      ' The three lists feed outputs 0, 1 and 2 in this order.
+      Dim nakedCurves As New List(Of GH_Curve)()
+      Dim interiorCurves As New List(Of GH_Curve)()
+      Dim nonManifoldCurves As New List(Of GH_Curve)()
 
       For i As Integer = 0 To brp.Edges.Count - 1
         Dim edge As BrepEdge = brp.Edges(i)
@@ -63,11 +62,11 @@ Public Class Component_BRepEdges
         ' the lists can total fewer than Edges.Count.
         Select Case edge.Valence
           Case EdgeAdjacency.Naked
-            crv1.Add(New GH_Curve(edge.DuplicateCurve()))
+            nakedCurves.Add(New GH_Curve(edge.DuplicateCurve()))
           Case EdgeAdjacency.Interior
-            crv2.Add(New GH_Curve(edge.DuplicateCurve()))
+            interiorCurves.Add(New GH_Curve(edge.DuplicateCurve()))
           Case EdgeAdjacency.NonManifold
-            crv3.Add(New GH_Curve(edge.DuplicateCurve()))
+            nonManifoldCurves.Add(New GH_Curve(edge.DuplicateCurve()))
         End Select
 
 
@@ -75,9 +74,9 @@ Public Class Component_BRepEdges
 
       ' All three lists are set even when empty, so a closed manifold brep gives empty Naked and
       ' Non-Manifold outputs.
-      DA.SetDataList(0, crv1)
-      DA.SetDataList(1, crv2)
-      DA.SetDataList(2, crv3)
+      DA.SetDataList(0, nakedCurves)
+      DA.SetDataList(1, interiorCurves)
+      DA.SetDataList(2, nonManifoldCurves)
     End If
   End Sub
 
