@@ -30,11 +30,11 @@ Namespace AnalysisComponents
       Dim _uv As Point3d = Point3d.Unset
       If DA.GetData(0, _surface) AndAlso DA.GetData(1, _uv) Then
         ' A uv more than 1e-5 outside the domain only raises a warning, and evaluation continues.
-        Dim warnu As Boolean = _uv.X < _surface.Domain(0).Min - 0.00001
-        Dim warnv As Boolean = _uv.X > _surface.Domain(0).Max + 0.00001
-        Dim warnx As Boolean = _uv.Y < _surface.Domain(1).Min - 0.00001
-        Dim warny As Boolean = _uv.Y > _surface.Domain(1).Max + 0.00001
-        If warnu Or warnv Or warnx Or warny Then AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Domain excludes {uv} parameter. Curvature results may be unpredictable.")
+        Dim warnUMin As Boolean = _uv.X < _surface.Domain(0).Min - 0.00001
+        Dim warnUMax As Boolean = _uv.X > _surface.Domain(0).Max + 0.00001
+        Dim warnVMin As Boolean = _uv.Y < _surface.Domain(1).Min - 0.00001
+        Dim warnVMax As Boolean = _uv.Y > _surface.Domain(1).Max + 0.00001
+        If warnUMin Or warnUMax Or warnVMin Or warnVMax Then AddRuntimeMessage(GH_RuntimeMessageLevel.Warning, "Domain excludes {uv} parameter. Curvature results may be unpredictable.")
 
         Dim _result = _surface.CurvatureAt(_uv.X, _uv.Y)
         ' If curvature cannot be computed, no outputs are set and an error is shown.
