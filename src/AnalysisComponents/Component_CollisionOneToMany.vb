@@ -437,9 +437,9 @@ defined:
     Private Shared Function Collide(A As Curve, B As Mesh, tol As Double) As Boolean
         ' The curve is replaced by a polyline within tol, and the mesh is intersected with that
         ' polyline. The result therefore holds for the approximation, not the exact curve.
-        Dim B_pol As PolylineCurve = A.ToPolyline(0, 0, Math.PI, 0.0, 0.0, tol, 0.0, 0.0, True)
+        Dim A_pol As PolylineCurve = A.ToPolyline(0, 0, Math.PI, 0.0, 0.0, tol, 0.0, 0.0, True)
         Dim X_indices As Integer() = Nothing
-        Dim X_points As Point3d() = MeshPolyline(B, B_pol, X_indices)
+        Dim X_points As Point3d() = MeshPolyline(B, A_pol, X_indices)
         If X_points IsNot Nothing AndAlso X_points.Length > 0 Then
             Return True
         End If
