@@ -37,30 +37,30 @@ Namespace AnalysisComponents
 
       Dim u As Double, v As Double
       Dim n As Vector3d
-      Dim face_index As ComponentIndex
-      Dim p2d As Point3d
-      ' Value is the brep form of the surface. Despite its name, p2d holds the 3D closest point.
-      Dim rc = srf.Value.ClosestPoint(pt, p2d, face_index, u, v, [Double].MaxValue, n)
+      Dim component_index As ComponentIndex
+      Dim closest_point As Point3d
+      ' Value is the brep form of the surface.
+      Dim rc = srf.Value.ClosestPoint(pt, closest_point, component_index, u, v, [Double].MaxValue, n)
       If Not rc Then
         AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Brep.GetClosestPoint failed")
         Return
       End If
       ' When the closest component is not the face itself, u and v are not face parameters. The
       ' point is projected onto the face again to get them.
-      If face_index.ComponentIndexType = ComponentIndexType.BrepEdge OrElse face_index.ComponentIndexType = ComponentIndexType.BrepLoop OrElse face_index.ComponentIndexType = ComponentIndexType.BrepTrim OrElse face_index.ComponentIndexType = ComponentIndexType.BrepVertex Then
-        rc = srf.Face.ClosestPoint(p2d, u, v)
+      If component_index.ComponentIndexType = ComponentIndexType.BrepEdge OrElse component_index.ComponentIndexType = ComponentIndexType.BrepLoop OrElse component_index.ComponentIndexType = ComponentIndexType.BrepTrim OrElse component_index.ComponentIndexType = ComponentIndexType.BrepVertex Then
+        rc = srf.Face.ClosestPoint(closest_point, u, v)
         If Not rc Then
           AddRuntimeMessage(GH_RuntimeMessageLevel.[Error], "Surface.GetClosestPoint failed")
           Return
         End If
         ' The point is rebuilt from the new u and v so the point output and the uv output agree.
-        p2d = srf.Face.PointAt(u, v)
+        closest_point = srf.Face.PointAt(u, v)
       End If
 
-      iData.SetData(0, p2d)
+      iData.SetData(0, closest_point)
       ' The uv pair is packed into a point with Z = 0.
       iData.SetData(1, New Point3d(u, v, 0))
-      iData.SetData(2, pt.DistanceTo(p2d))
+      iData.SetData(2, pt.DistanceTo(closest_point))
     End Sub
 
     Public Overrides ReadOnly Property Exposure() As GH_Exposure
