@@ -33,7 +33,7 @@ Namespace AnalysisComponents
 
       ' Sources and recipients are copied before the swap, because the old component is replaced
       ' and its parameters can no longer be read afterwards.
-      Dim uvsources As New List(Of IGH_Param)(old.Params.Input(0).Sources)
+      Dim srfsources As New List(Of IGH_Param)(old.Params.Input(0).Sources)
       Dim ptsources As New List(Of IGH_Param)(old.Params.Input(1).Sources)
       Dim ptrecipient As New List(Of IGH_Param)(old.Params.Output(0).Recipients)
       Dim nmlrecipient As New List(Of IGH_Param)(old.Params.Output(1).Recipients)
@@ -41,7 +41,7 @@ Namespace AnalysisComponents
       Dim c As IGH_Component = GH_UpgradeUtil.SwapComponents(old, UpgradeTo, False)
       If c Is Nothing Then Return Nothing
 
-      GH_UpgradeUtil.MigrateSources(uvsources, c.Params.Input(0))
+      GH_UpgradeUtil.MigrateSources(srfsources, c.Params.Input(0))
       GH_UpgradeUtil.MigrateSources(ptsources, c.Params.Input(1))
       GH_UpgradeUtil.MigrateRecipients(ptrecipient, c.Params.Output(0))
       GH_UpgradeUtil.MigrateRecipients(nmlrecipient, c.Params.Output(1))
