@@ -49,12 +49,12 @@ Namespace AnalysisComponents
           AddRuntimeMessage(GH_RuntimeMessageLevel.Error, String.Format("Surface could not be evaluated at ({0:R},{1:R})", UV.X, UV.Y))
           Return
         End If
-        Dim udiru As Vector3d = ptDerivatives(0)
-        Dim vdirv As Vector3d = ptDerivatives(1)
+        Dim udirUV As Vector3d = ptDerivatives(0)
+        Dim vdirUV As Vector3d = ptDerivatives(1)
         ' Directions are unitized so that only the tangent direction is output, not the
         ' derivative's magnitude.
-        udiru.Unitize()
-        vdirv.Unitize()
+        udirUV.Unitize()
+        vdirUV.Unitize()
 
         'plane evaluation
         Dim frmUV As Plane
@@ -66,8 +66,8 @@ Namespace AnalysisComponents
         ' Return values
         If ptUV.IsValid Then DA.SetData(0, ptUV)
         If nrmUV.IsValid Then DA.SetData(1, nrmUV)
-        If udiru.IsValid Then DA.SetData(2, udiru)
-        If vdirv.IsValid Then DA.SetData(3, vdirv)
+        If udirUV.IsValid Then DA.SetData(2, udirUV)
+        If vdirUV.IsValid Then DA.SetData(3, vdirUV)
         If frmUV.IsValid Then DA.SetData(4, frmUV)
 
       End If
