@@ -27,7 +27,7 @@ Namespace AnalysisComponents
       Dim uSize, vSize As Double
       ' Only Faces(0) is measured, so a multi-face brep reports just its first face. A False
       ' return adds an error and leaves both outputs empty.
-      If Not CType(srf.Faces(0), Rhino.Geometry.Surface).GetSurfaceSize(uSize, vSize) Then
+      If Not srf.Faces(0).GetSurfaceSize(uSize, vSize) Then
         AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Surface size could not be measured")
       Else
         DA.SetData(0, uSize)
