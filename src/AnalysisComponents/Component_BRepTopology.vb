@@ -268,25 +268,25 @@ Public Class Component_BRepTopology : Inherits GH_Component
       For i = 0 To Math.Min(500, (mesh.Faces.Count * 2))
         ' Generate three unit points.
         Dim faceIdx As Int32 = rand.Next(mesh.Faces.Count)
-        Dim crazyFace As MeshFace = mesh.Faces(faceIdx)
+        Dim randomFace As MeshFace = mesh.Faces(faceIdx)
         Dim point0 As Point3d
         Dim point1 As Point3d
         Dim point2 As Point3d
-        If (crazyFace.IsQuad) Then
+        If (randomFace.IsQuad) Then
           ' Randomly choose between two possibland triangles for the face.
           If (rand.NextDouble < 0.5) Then
-            point0 = mesh.Vertices.Point3dAt(crazyFace.A)
-            point1 = mesh.Vertices.Point3dAt(crazyFace.B)
-            point2 = mesh.Vertices.Point3dAt(crazyFace.C)
+            point0 = mesh.Vertices.Point3dAt(randomFace.A)
+            point1 = mesh.Vertices.Point3dAt(randomFace.B)
+            point2 = mesh.Vertices.Point3dAt(randomFace.C)
           Else
-            point0 = mesh.Vertices.Point3dAt(crazyFace.A)
-            point1 = mesh.Vertices.Point3dAt(crazyFace.C)
-            point2 = mesh.Vertices.Point3dAt(crazyFace.D)
+            point0 = mesh.Vertices.Point3dAt(randomFace.A)
+            point1 = mesh.Vertices.Point3dAt(randomFace.C)
+            point2 = mesh.Vertices.Point3dAt(randomFace.D)
           End If
         Else
-          point0 = mesh.Vertices.Point3dAt(crazyFace.A)
-          point1 = mesh.Vertices.Point3dAt(crazyFace.B)
-          point2 = mesh.Vertices.Point3dAt(crazyFace.C)
+          point0 = mesh.Vertices.Point3dAt(randomFace.A)
+          point1 = mesh.Vertices.Point3dAt(randomFace.B)
+          point2 = mesh.Vertices.Point3dAt(randomFace.C)
         End If
 
         ' Generate two random degrees.
@@ -593,12 +593,12 @@ Public Class Component_BRepTopology : Inherits GH_Component
       If Not RhinoMath.IsValidDouble(iLength) Then Return True
       ' Exclude backward intersections, may happen when the camera is inside a mesh'
       If iLength <= 0 Then Return True
-      Dim screenItem As Point3d = iRay.PointAt(iLength)
+      Dim hitPoint As Point3d = iRay.PointAt(iLength)
       Dim worldDistance As Double = frustumPoint.DistanceTo(point)
       ' The point is hidden only when the mesh hit lies more than 0.1 model units nearer than the
       ' point. For example, with the point 50 units away and a hit at 30 units, it returns False.
       ' The slack stops a surface from hiding its own edges and vertices.
-      If ((frustumPoint.DistanceTo(screenItem) < (worldDistance - 0.1))) Then
+      If ((frustumPoint.DistanceTo(hitPoint) < (worldDistance - 0.1))) Then
         Return False
       End If
       Return True
@@ -677,16 +677,16 @@ Public Class Component_BRepTopology : Inherits GH_Component
   Protected Overrides Sub AppendAdditionalComponentMenuItems( _
     ByVal menu As System.Windows.Forms.ToolStripDropDown)
 
-    Dim BrepTopologytem As System.Windows.Forms.ToolStripMenuItem = GH_DocumentObject.Menu_AppendItem( _
+    Dim perspectiveOnlyItem As System.Windows.Forms.ToolStripMenuItem = GH_DocumentObject.Menu_AppendItem( _
      menu, _
      "Perspective only", _
      AddressOf Menu_PerspectiveOnlyClicked, _
      True, _
      DrawInPerspectiveOnly)
-    BrepTopologytem.ToolTipText = _
+    perspectiveOnlyItem.ToolTipText = _
      "Only draw the topology preview in Perspective viewports"
 
-    GH_DocumentObject.Menu_MoveItem(BrepTopologytem, New String() {"Preview"})
+    GH_DocumentObject.Menu_MoveItem(perspectiveOnlyItem, New String() {"Preview"})
   End Sub
 
   Private Sub Menu_PerspectiveOnlyClicked(ByVal sender As Object, ByVal e As EventArgs)
