@@ -52,8 +52,8 @@ Public Class Component_MeshColourSpray
   End Property
 
   Protected Overrides Sub SolveInstance(access As IGH_DataAccess)
-    Dim shdw As Mesh = Nothing : Dim points As New List(Of Point3d) : Dim colours As New List(Of Drawing.Color)
-    If Not access.GetData(0, shdw) Then Return
+    Dim mesh As Mesh = Nothing : Dim points As New List(Of Point3d) : Dim colours As New List(Of Drawing.Color)
+    If Not access.GetData(0, mesh) Then Return
     If Not access.GetDataList(1, points) Then Return
     If Not access.GetDataList(2, colours) Then Return
 
@@ -65,32 +65,32 @@ Public Class Component_MeshColourSpray
 
     ' Without points the mesh passes through unchanged. A single point colours every vertex alike.
     If points.Count = 0 Then
-      access.SetData(0, shdw)
+      access.SetData(0, mesh)
       Return
     End If
 
-    shdw = shdw.DuplicateMesh()
+    mesh = mesh.DuplicateMesh()
     If points.Count = 1 Then
-      shdw.VertexColors.CreateMonotoneMesh(colours(0))
-      access.SetData(0, shdw)
+      mesh.VertexColors.CreateMonotoneMesh(colours(0))
+      access.SetData(0, mesh)
       Return
     End If
 
 
     ' Resets the colour array to one white entry per vertex, so the modes below can assign by
     ' vertex index.
-    shdw.VertexColors.CreateMonotoneMesh(Drawing.Color.White)
+    mesh.VertexColors.CreateMonotoneMesh(Drawing.Color.White)
 
     Select Case SprayModeAlgorithm
-      Case SprayMode.Nearest : SprayNearest(shdw, points, colours)
-      Case SprayMode.Furthest : SprayFurthest(shdw, points, colours)
-      Case SprayMode.Group : SprayGroup(shdw, points, colours)
-      Case SprayMode.BlendLinear : SprayBlend(shdw, points, colours, 1.0)
-      Case SprayMode.BlendSquare : SprayBlend(shdw, points, colours, 2.0)
-      Case SprayMode.BlendRoot : SprayBlend(shdw, points, colours, 0.5)
+      Case SprayMode.Nearest : SprayNearest(mesh, points, colours)
+      Case SprayMode.Furthest : SprayFurthest(mesh, points, colours)
+      Case SprayMode.Group : SprayGroup(mesh, points, colours)
+      Case SprayMode.BlendLinear : SprayBlend(mesh, points, colours, 1.0)
+      Case SprayMode.BlendSquare : SprayBlend(mesh, points, colours, 2.0)
+      Case SprayMode.BlendRoot : SprayBlend(mesh, points, colours, 0.5)
     End Select
 
-    access.SetData(0, shdw)
+    access.SetData(0, mesh)
   End Sub
 
   Private Shared Sub SprayNearest(mesh As Mesh, points As List(Of Point3d), colours As List(Of Drawing.Color))
