@@ -167,37 +167,35 @@ ContinuePointLoop:
   ''' </summary>
   Private Function BlendColours(colours As List(Of Drawing.Color), weights As List(Of Double)) As Drawing.Color
     ' Get average components
-    Dim a As Double = 0.0 : Dim r As Double = 0.0 : Dim g As Double = 0.0 : Dim b As Double = 0.0
+    Dim r As Double = 0.0 : Dim g As Double = 0.0 : Dim b As Double = 0.0 : Dim a As Double = 0.0
     Dim total As Double = 0.0
     For i As Integer = 0 To colours.Count - 1
       Dim c As Drawing.Color = colours(i)
       Dim w As Double = weights(i)
 
-      ' The accumulators are shifted: a holds red, r green, g blue and b alpha, which matches the
-      ' argument order of FromArgb below.
-      a += c.R * w
-      r += c.G * w
-      g += c.B * w
-      b += c.A * w
+      r += c.R * w
+      g += c.G * w
+      b += c.B * w
+      a += c.A * w
 
       total += w
     Next
     Dim norm As Double = 1.0 / total
-    a *= norm
     r *= norm
     g *= norm
     b *= norm
+    a *= norm
 
     ' Build composite colour
-    Dim ai As Integer = CInt(a)
     Dim ri As Integer = CInt(r)
     Dim gi As Integer = CInt(g)
     Dim bi As Integer = CInt(b)
+    Dim ai As Integer = CInt(a)
     ' Rounded channels are clamped to 0..255 before FromArgb, which rejects values outside that
     ' range.
-    GH_GraphicsUtil.LimitIntegers(ai, ri, gi)
-    GH_GraphicsUtil.LimitInteger(bi)
-    Return Drawing.Color.FromArgb(bi, ai, ri, gi)
+    GH_GraphicsUtil.LimitIntegers(ri, gi, bi)
+    GH_GraphicsUtil.LimitInteger(ai)
+    Return Drawing.Color.FromArgb(ai, ri, gi, bi)
   End Function
 #End Region
 
