@@ -308,8 +308,8 @@ ContinuePointLoop:
   End Function
 
   Public Overrides Function Read(reader As GH_IO.Serialization.GH_IReader) As Boolean
-    ' 10 is BlendLinear, the value kept when the file holds no SprayMode entry.
-    Dim mode As Integer = 10
+    ' BlendLinear is the value kept when the file holds no SprayMode entry.
+    Dim mode As Integer = SprayMode.BlendLinear
     reader.TryGetInt32("SprayMode", mode)
     Me.SprayModeAlgorithm = CType(mode, SprayMode)
     Return MyBase.Read(reader)
