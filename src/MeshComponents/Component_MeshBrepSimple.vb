@@ -152,7 +152,7 @@ Namespace MeshComponents
         ' follow the loop order for face winding.
         kinks.Sort(New Comparison(Of Kink)(AddressOf CompareKinkAngle))
         kinks.RemoveRange(4, kinks.Count - 4)
-        kinks.Sort(New Comparison(Of Kink)(AddressOf CompareKindParameter))
+        kinks.Sort(New Comparison(Of Kink)(AddressOf CompareKinkParameter))
       End If
       Dim corners As New List(Of Point3d)(4)
       For Each kink As Kink In kinks : corners.Add(kink.Point) : Next
@@ -162,7 +162,7 @@ Namespace MeshComponents
       ' Negated to give descending order.
       Return -A.Angle.CompareTo(B.Angle)
     End Function
-    Private Shared Function CompareKindParameter(ByVal A As Kink, ByVal B As Kink) As Integer
+    Private Shared Function CompareKinkParameter(ByVal A As Kink, ByVal B As Kink) As Integer
       Return A.Param.CompareTo(B.Param)
     End Function
 #End Region
