@@ -51,10 +51,10 @@ Namespace MeshComponents
 
       Dim ngonFaces As HashSet(Of Integer) = New HashSet(Of Integer)()
       For Each ngon In m.Ngons
-        For Each vertId In ngon.FaceIndexList()
+        For Each faceId In ngon.FaceIndexList()
           ' FaceIndexList returns unsigned values. They are converted so they compare with the
           ' Integer loop index.
-          ngonFaces.Add(Convert.ToInt32(vertId))
+          ngonFaces.Add(Convert.ToInt32(faceId))
         Next
       Next
 
