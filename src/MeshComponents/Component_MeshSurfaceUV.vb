@@ -181,31 +181,31 @@ Namespace MeshComponents
         ''' Samples every reference curve at the same length fraction and interpolates a UV curve
         ''' through those points with tolerance 0.01.
         ''' </summary>
-        Protected Function FitEqualizedIsoCurve(ByVal srf As Surface, ByVal c_set As List(Of Curve), ByVal dydx As Double) As Curve
+        Protected Function FitEqualizedIsoCurve(ByVal srf As Surface, ByVal c_set As List(Of Curve), ByVal ratio As Double) As Curve
             Dim pts As New List(Of Point2d)
             For i As Integer = 0 To c_set.Count - 1
                 Dim c0 As Curve = c_set(i)
-                Dim p As Point2d = PointAtRatio(srf, c0, dydx)
+                Dim p As Point2d = PointAtRatio(srf, c0, ratio)
                 pts.Add(p)
             Next
             Return srf.InterpolatedCurveOnSurfaceUV(pts, 0.01)
         End Function
 
-        Protected Function PointAtRatio(ByVal srf As Surface, ByVal c As Curve, ByVal dydx As Double) As Point2d
+        Protected Function PointAtRatio(ByVal srf As Surface, ByVal c As Curve, ByVal ratio As Double) As Point2d
             Dim tc As Double
             ' For a Structure, Nothing is the default Point2d (0,0), which the caller adds like
             ' any other point.
-            If Not c.NormalizedLengthParameter(dydx, tc) Then Return Nothing
+            If Not c.NormalizedLengthParameter(ratio, tc) Then Return Nothing
             Dim tu, tv As Double
             If Not srf.ClosestPoint(c.PointAt(tc), tu, tv) Then Return Nothing
             ' On a surface closed in u, the closest point at the seam can land at either end of
             ' the domain. Fractions near 0 are forced to Min and near 1 to Max, so the curve does
             ' not jump across the seam.
-            If dydx < 0.00001 AndAlso srf.IsClosed(0) Then
+            If ratio < 0.00001 AndAlso srf.IsClosed(0) Then
                 Dim dom As Interval = srf.Domain(0)
                 If (Math.Abs(tu - dom.Min)) > (Math.Abs(tu - dom.Max)) Then tu = dom.Min
             End If
-            If dydx > 0.99999 AndAlso srf.IsClosed(0) Then
+            If ratio > 0.99999 AndAlso srf.IsClosed(0) Then
                 Dim dom As Interval = srf.Domain(0)
                 If (Math.Abs(tu - dom.Min)) < (Math.Abs(tu - dom.Max)) Then tu = dom.Max
             End If
