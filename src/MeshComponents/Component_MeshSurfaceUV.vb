@@ -108,7 +108,7 @@ Namespace MeshComponents
             Dim face As BrepFace = srf.Face
             ' Only a trimmed face tests each sample against its trim; a plain surface includes
             ' every sample.
-            Dim inc_anyway As Boolean = Not srf.Value.IsSurface
+            Dim is_trimmed As Boolean = Not srf.Value.IsSurface
             For u As Integer = 0 To Nu
                 ' In VB, / on integers gives a Double, so u / Nu runs from 0 to 1 and is not
                 ' truncated.
@@ -117,7 +117,7 @@ Namespace MeshComponents
                     Dim tv As Double = face.Domain(1).ParameterAt(v / Nv)
                     pts.Add(face.PointAt(tu, tv))
                     nor.Add(face.NormalAt(tu, tv))
-                    If inc_anyway Then
+                    If is_trimmed Then
                         inc.Add(srf.IsPointOnFace(tu, tv))
                     Else
                         inc.Add(True)
@@ -132,7 +132,7 @@ Namespace MeshComponents
         ''' </summary>
         Protected Function UVGridEqualized(ByVal srf As GH_Surface, ByVal Nu As Integer, ByVal Nv As Integer, ByVal pts As List(Of Point3d), ByVal nor As List(Of Vector3d), ByVal inc As List(Of Boolean)) As Boolean
             Dim face As BrepFace = srf.Face
-            Dim inc_anyway As Boolean = Not srf.Value.IsSurface
+            Dim is_trimmed As Boolean = Not srf.Value.IsSurface
             ' Reference iso curves: two per v span, plus one more to reach the far end of the
             ' domain.
             Dim iso_set As List(Of Curve) = GenerateUIsoSeries(face, 2)
@@ -151,7 +151,7 @@ Namespace MeshComponents
                     If Not face.ClosestPoint(pt, tu, tw) Then Return False
                     pts.Add(face.PointAt(tu, tw))
                     nor.Add(face.NormalAt(tu, tw))
-                    If inc_anyway Then
+                    If is_trimmed Then
                         inc.Add(srf.IsPointOnFace(tu, tw))
                     Else
                         inc.Add(True)
