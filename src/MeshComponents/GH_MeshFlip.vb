@@ -56,7 +56,7 @@ Public Class GH_MeshFlip
     If access.GetData(0, mesh) AndAlso access.GetData(1, vnorm) AndAlso access.GetData(2, fnorm) AndAlso access.GetData(3, forient) Then
       ' Flip changes the mesh it is called on, so it works on a copy and the upstream mesh is left
       ' untouched.
-      mesh = DirectCast(mesh.DuplicateMesh(), Mesh)
+      mesh = mesh.DuplicateMesh()
       mesh.Flip(vnorm, fnorm, forient)
       access.SetData(0, mesh)
     End If

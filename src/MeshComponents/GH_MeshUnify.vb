@@ -49,7 +49,7 @@ Public Class GH_MeshUnify
     Dim mesh As Mesh = Nothing
     If access.GetData(0, mesh) Then
       ' UnifyNormals works in place, so it runs on a copy.
-      mesh = DirectCast(mesh.DuplicateMesh(), Mesh)
+      mesh = mesh.DuplicateMesh()
       Dim flip_count As Integer = mesh.UnifyNormals()
       ' Normals are recomputed after faces have been reversed, so that the stored normals match
       ' the new face orientation.
