@@ -88,24 +88,24 @@ Namespace MeshComponents
             ' Rotations are cumulative: each one turns the patch from where the previous one left
             ' it. Faces come in the order +Z, +X, -Z, -X, -Y, +Y. Reordering or changing an axis
             ' leaves a gap or doubles a face.
-            Dim patch As New Mesh()
-            patch.Append(mesh)
+            Dim result As New Mesh()
+            result.Append(mesh)
             mesh.Rotate(Math.PI / 2.0, Vector3d.YAxis, Point3d.Origin)
-            patch.Append(mesh)
+            result.Append(mesh)
             mesh.Rotate(Math.PI / 2.0, Vector3d.YAxis, Point3d.Origin)
-            patch.Append(mesh)
+            result.Append(mesh)
             mesh.Rotate(Math.PI / 2.0, Vector3d.YAxis, Point3d.Origin)
-            patch.Append(mesh)
+            result.Append(mesh)
             mesh.Rotate(Math.PI / 2.0, Vector3d.ZAxis, Point3d.Origin)
-            patch.Append(mesh)
+            result.Append(mesh)
             mesh.Rotate(Math.PI, Vector3d.ZAxis, Point3d.Origin)
-            patch.Append(mesh)
+            result.Append(mesh)
 
             ' World origin maps to the base plane origin, which becomes the sphere centre.
             Dim xform As Transform = Transform.PlaneToPlane(Plane.WorldXY, bas)
-            patch.Transform(xform)
+            result.Transform(xform)
 
-            DA.SetData(0, patch)
+            DA.SetData(0, result)
         End Sub
 
         Public Overrides ReadOnly Property Exposure() As GH_Exposure
