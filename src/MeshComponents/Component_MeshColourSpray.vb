@@ -52,8 +52,8 @@ Public Class Component_MeshColourSpray
   End Property
 
   Protected Overrides Sub SolveInstance(access As IGH_DataAccess)
-    Dim shdw As Mesh = Nothing : Dim points As New List(Of Point3d) : Dim colours As New List(Of Drawing.Color)
-    If Not access.GetData(0, shdw) Then Return
+    Dim mesh As Mesh = Nothing : Dim points As New List(Of Point3d) : Dim colours As New List(Of Drawing.Color)
+    If Not access.GetData(0, mesh) Then Return
     If Not access.GetDataList(1, points) Then Return
     If Not access.GetDataList(2, colours) Then Return
 
@@ -65,32 +65,32 @@ Public Class Component_MeshColourSpray
 
     ' Without points the mesh passes through unchanged. A single point colours every vertex alike.
     If points.Count = 0 Then
-      access.SetData(0, shdw)
+      access.SetData(0, mesh)
       Return
     End If
 
-    shdw = shdw.DuplicateMesh()
+    mesh = mesh.DuplicateMesh()
     If points.Count = 1 Then
-      shdw.VertexColors.CreateMonotoneMesh(colours(0))
-      access.SetData(0, shdw)
+      mesh.VertexColors.CreateMonotoneMesh(colours(0))
+      access.SetData(0, mesh)
       Return
     End If
 
 
     ' Resets the colour array to one white entry per vertex, so the modes below can assign by
     ' vertex index.
-    shdw.VertexColors.CreateMonotoneMesh(Drawing.Color.White)
+    mesh.VertexColors.CreateMonotoneMesh(Drawing.Color.White)
 
     Select Case SprayModeAlgorithm
-      Case SprayMode.Nearest : SprayNearest(shdw, points, colours)
-      Case SprayMode.Furthest : SprayFurthest(shdw, points, colours)
-      Case SprayMode.Group : SprayGroup(shdw, points, colours)
-      Case SprayMode.BlendLinear : SprayBlend(shdw, points, colours, 1.0)
-      Case SprayMode.BlendSquare : SprayBlend(shdw, points, colours, 2.0)
-      Case SprayMode.BlendRoot : SprayBlend(shdw, points, colours, 0.5)
+      Case SprayMode.Nearest : SprayNearest(mesh, points, colours)
+      Case SprayMode.Furthest : SprayFurthest(mesh, points, colours)
+      Case SprayMode.Group : SprayGroup(mesh, points, colours)
+      Case SprayMode.BlendLinear : SprayBlend(mesh, points, colours, 1.0)
+      Case SprayMode.BlendSquare : SprayBlend(mesh, points, colours, 2.0)
+      Case SprayMode.BlendRoot : SprayBlend(mesh, points, colours, 0.5)
     End Select
 
-    access.SetData(0, shdw)
+    access.SetData(0, mesh)
   End Sub
 
   Private Shared Sub SprayNearest(mesh As Mesh, points As List(Of Point3d), colours As List(Of Drawing.Color))
@@ -167,37 +167,35 @@ ContinuePointLoop:
   ''' </summary>
   Private Function BlendColours(colours As List(Of Drawing.Color), weights As List(Of Double)) As Drawing.Color
     ' Get average components
-    Dim a As Double = 0.0 : Dim r As Double = 0.0 : Dim g As Double = 0.0 : Dim b As Double = 0.0
+    Dim r As Double = 0.0 : Dim g As Double = 0.0 : Dim b As Double = 0.0 : Dim a As Double = 0.0
     Dim total As Double = 0.0
     For i As Integer = 0 To colours.Count - 1
       Dim c As Drawing.Color = colours(i)
       Dim w As Double = weights(i)
 
-      ' The accumulators are shifted: a holds red, r green, g blue and b alpha, which matches the
-      ' argument order of FromArgb below.
-      a += c.R * w
-      r += c.G * w
-      g += c.B * w
-      b += c.A * w
+      r += c.R * w
+      g += c.G * w
+      b += c.B * w
+      a += c.A * w
 
       total += w
     Next
     Dim norm As Double = 1.0 / total
-    a *= norm
     r *= norm
     g *= norm
     b *= norm
+    a *= norm
 
     ' Build composite colour
-    Dim ai As Integer = CInt(a)
     Dim ri As Integer = CInt(r)
     Dim gi As Integer = CInt(g)
     Dim bi As Integer = CInt(b)
+    Dim ai As Integer = CInt(a)
     ' Rounded channels are clamped to 0..255 before FromArgb, which rejects values outside that
     ' range.
-    GH_GraphicsUtil.LimitIntegers(ai, ri, gi)
-    GH_GraphicsUtil.LimitInteger(bi)
-    Return Drawing.Color.FromArgb(bi, ai, ri, gi)
+    GH_GraphicsUtil.LimitIntegers(ri, gi, bi)
+    GH_GraphicsUtil.LimitInteger(ai)
+    Return Drawing.Color.FromArgb(ai, ri, gi, bi)
   End Function
 #End Region
 
@@ -310,8 +308,8 @@ ContinuePointLoop:
   End Function
 
   Public Overrides Function Read(reader As GH_IO.Serialization.GH_IReader) As Boolean
-    ' 10 is BlendLinear, the value kept when the file holds no SprayMode entry.
-    Dim mode As Integer = 10
+    ' BlendLinear is the value kept when the file holds no SprayMode entry.
+    Dim mode As Integer = SprayMode.BlendLinear
     reader.TryGetInt32("SprayMode", mode)
     Me.SprayModeAlgorithm = CType(mode, SprayMode)
     Return MyBase.Read(reader)
