@@ -48,9 +48,9 @@ Namespace SurfaceComponents
             End If
 
             ' It is recommended to save a list of _all_ original sources and recipients
-            Dim sources2 As New List(Of IGH_Param)(original_object.Params.Input(0).Sources)
-            Dim sources3 As New List(Of IGH_Param)(original_object.Params.Input(1).Sources)
-            Dim sources4 As New List(Of IGH_Param)(original_object.Params.Input(2).Sources)
+            Dim curveSources As New List(Of IGH_Param)(original_object.Params.Input(0).Sources)
+            Dim radiusSources As New List(Of IGH_Param)(original_object.Params.Input(1).Sources)
+            Dim capSources As New List(Of IGH_Param)(original_object.Params.Input(2).Sources)
             Dim targets As New List(Of IGH_Param)(original_object.Params.Output(0).Recipients)
 
             ' Swap out components and reselect them
@@ -61,9 +61,9 @@ Namespace SurfaceComponents
             End If
 
             'Migrate input/output wiring to new object.
-            GH_UpgradeUtil.MigrateSources(sources2, new_object.Params.Input(0))
-            GH_UpgradeUtil.MigrateSources(sources3, new_object.Params.Input(1))
-            GH_UpgradeUtil.MigrateSources(sources4, new_object.Params.Input(2))
+            GH_UpgradeUtil.MigrateSources(curveSources, new_object.Params.Input(0))
+            GH_UpgradeUtil.MigrateSources(radiusSources, new_object.Params.Input(1))
+            GH_UpgradeUtil.MigrateSources(capSources, new_object.Params.Input(2))
             GH_UpgradeUtil.MigrateRecipients(targets, new_object.Params.Output(0))
 
             Return new_object
