@@ -112,7 +112,7 @@ Namespace SurfaceComponents
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Patch could not be created")
                 Return
             End If
-            Dim bps As Brep = Brep.CreatePatch(go, DirectCast(ns.Faces(0), Surface), spans, spans, trim, False, avgLen, flex, 0.01, tweaks, GH_Component.DocumentTolerance())
+            Dim bps As Brep = Brep.CreatePatch(go, ns.Faces(0), spans, spans, trim, False, avgLen, flex, 0.01, tweaks, GH_Component.DocumentTolerance())
             DA.SetData(0, bps)
         End Sub
     End Class

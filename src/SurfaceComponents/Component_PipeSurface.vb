@@ -25,7 +25,7 @@ Namespace SurfaceComponents
     Protected Overrides Sub RegisterInputParams(pManager As Grasshopper.Kernel.GH_Component.GH_InputParamManager)
       pManager.AddCurveParameter("Curve", "C", "Base curve", GH_ParamAccess.item)
       pManager.AddNumberParameter("Radius", "R", "Pipe radius", GH_ParamAccess.item, 1.0R)
-      pManager.AddIntegerParameter("Caps", "E", "Specifies the type of caps (0=None, 1=Flat, 2=Round)", GH_ParamAccess.item, CInt(0))
+      pManager.AddIntegerParameter("Caps", "E", "Specifies the type of caps (0=None, 1=Flat, 2=Round)", GH_ParamAccess.item, 0)
 
       Dim p As Grasshopper.Kernel.Parameters.Param_Integer
       ' Index 2 must stay the Caps input. If the inputs are reordered, TryCast yields Nothing and
@@ -209,7 +209,7 @@ Namespace SurfaceComponents
       pManager.AddCurveParameter("Curve", "C", "Base curve", GH_ParamAccess.item)
       pManager.AddNumberParameter("Parameters", "t", "Curve parameters for radii", GH_ParamAccess.list)
       pManager.AddNumberParameter("Radii", "R", "A list of radii for every defined parameter", GH_ParamAccess.list)
-      pManager.AddIntegerParameter("Caps", "E", "Specifies the type of caps (0=None, 1=Flat, 2=Round)", GH_ParamAccess.item, CInt(0))
+      pManager.AddIntegerParameter("Caps", "E", "Specifies the type of caps (0=None, 1=Flat, 2=Round)", GH_ParamAccess.item, 0)
       pManager.AddBooleanParameter("Fit Rail", "Fr", "If the rail curve is a polycurve of lines and arcs, the curve is fit and a single surface is created; otherwise the result is a Brep with joined surfaces created from the polycurve segments.", GH_ParamAccess.item, False)
 
       Dim p As Grasshopper.Kernel.Parameters.Param_Integer
@@ -339,7 +339,7 @@ Namespace SurfaceComponents
       pManager.AddCurveParameter("Curve", "C", "Base curve", GH_ParamAccess.item)
       pManager.AddNumberParameter("Parameters", "t", "Curve parameters for radii", GH_ParamAccess.list)
       pManager.AddNumberParameter("Radii", "R", "A list of radii for every defined parameter", GH_ParamAccess.list)
-      pManager.AddIntegerParameter("Caps", "E", "Specifies the type of caps (0=None, 1=Flat, 2=Round)", GH_ParamAccess.item, CInt(0))
+      pManager.AddIntegerParameter("Caps", "E", "Specifies the type of caps (0=None, 1=Flat, 2=Round)", GH_ParamAccess.item, 0)
 
       Dim p As Grasshopper.Kernel.Parameters.Param_Integer
       p = TryCast(pManager(3), Grasshopper.Kernel.Parameters.Param_Integer)

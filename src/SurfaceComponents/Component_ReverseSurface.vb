@@ -125,7 +125,7 @@ Namespace SurfaceComponents
 
         Public Overrides Sub AppendAdditionalMenuItems(ByVal menu As ToolStripDropDown)
             MyBase.AppendAdditionalMenuItems(menu)
-            GH_DocumentObject.Menu_AppendItem(CType(menu, System.Windows.Forms.ToolStrip), "Show Arrows", AddressOf ShowArrowsClicked, True, showArrows)
+            GH_DocumentObject.Menu_AppendItem(menu, "Show Arrows", AddressOf ShowArrowsClicked, True, showArrows)
         End Sub
 
         Private Sub ShowArrowsClicked(sender As Object, e As EventArgs)

@@ -23,7 +23,7 @@ Namespace SurfaceComponents
     Protected Overrides Sub RegisterInputParams(pManager As GH_InputParamManager)
       pManager.AddCurveParameter("Rail", "R", "Rail curve", GH_ParamAccess.item)
       pManager.AddCurveParameter("Sections", "S", "Section curves", GH_ParamAccess.list)
-      pManager.AddIntegerParameter("Miter", "M", "Kink miter type (0=None, 1=Trim, 2=Rotate)", GH_ParamAccess.item, CInt(1))
+      pManager.AddIntegerParameter("Miter", "M", "Kink miter type (0=None, 1=Trim, 2=Rotate)", GH_ParamAccess.item, 1)
 
       Dim p As Grasshopper.Kernel.Parameters.Param_Integer
       p = TryCast(pManager(2), Grasshopper.Kernel.Parameters.Param_Integer)
