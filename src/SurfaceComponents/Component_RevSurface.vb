@@ -36,7 +36,7 @@ Namespace SurfaceComponents
 
       Dim pRs As Surface = RevSurface.Create(pCv, ln, dom.T0, dom.T1)
       If (Not pRs Is Nothing) Then
-        Dim split_kinky_faces As Boolean = False
+        Dim convert_to_nurbs As Boolean = False
         If (pCv.IsPlanar()) Then
           ' 2015 12 18 New check on plane of rotation
           Dim plane As New Plane(ln.From, ln.To, pCv.PointAtStart)
@@ -55,13 +55,13 @@ Namespace SurfaceComponents
           ' A planar profile that does not lie in a plane with the axis is treated like a
           ' non-planar one.
           If (Not pCv.IsInPlane(plane)) Then
-            split_kinky_faces = True
+            convert_to_nurbs = True
           End If
         Else
-          split_kinky_faces = True
+          convert_to_nurbs = True
         End If
         ' Only off-axis-plane profiles are converted to NURBS; coplanar ones keep the RevSurface.
-        If (split_kinky_faces) Then pRs = pRs.ToNurbsSurface()
+        If (convert_to_nurbs) Then pRs = pRs.ToNurbsSurface()
         Dim surface_brep As Brep = pRs.ToBrep()
         ' The angle tolerance is clamped to 0.1°..2° in radians, so 5° becomes 2° and 0.01°
         ' becomes 0.1°.
