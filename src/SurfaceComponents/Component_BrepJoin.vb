@@ -27,13 +27,13 @@ Namespace SurfaceComponents
     End Sub
 
     Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
-      Dim cpts As New List(Of GH_Brep)
-      If (DA.GetDataList(0, cpts)) Then
+      Dim brepGoos As New List(Of GH_Brep)
+      If (DA.GetDataList(0, brepGoos)) Then
         Dim breps As New List(Of Brep)
         Dim gh_closed As New List(Of GH_Boolean)
-        For Each cpt As GH_Brep In cpts
+        For Each brepGoo As GH_Brep In brepGoos
           ' Null entries are skipped, so the output count need not match the input count.
-          If (Not cpt Is Nothing) Then breps.Add(cpt.Value)
+          If (Not brepGoo Is Nothing) Then breps.Add(brepGoo.Value)
         Next
         ' An empty list gives no output.
         If breps.Count = 0 Then Return
