@@ -136,10 +136,10 @@ Namespace SurfaceComponents
       srfs.Add(brp)
 
       For i As Integer = 0 To crvs.Count - 1
-        Dim offsurf = Surface.CreateExtrusionToPoint(crvs(i), tip)
+        Dim edgeSurf = Surface.CreateExtrusionToPoint(crvs(i), tip)
         ' An edge that cannot be extruded is skipped, and the join continues without that piece.
-        If offsurf IsNot Nothing Then
-          Dim addsurf As Rhino.Geometry.Brep = offsurf.ToBrep()
+        If edgeSurf IsNot Nothing Then
+          Dim addsurf As Rhino.Geometry.Brep = edgeSurf.ToBrep()
           addsurf.Faces.SplitKinkyFaces(RhinoMath.Clamp(DocumentAngleTolerance(), RhinoMath.ToRadians(0.1), RhinoMath.ToRadians(2.0)))
           srfs.Add(addsurf)
         End If
