@@ -103,7 +103,7 @@ Namespace SurfaceComponents
             avgLen *= 0.01
 
             ' One flag per edge of the starting surface. All False means no edge is held fixed.
-            Dim tweaks As Boolean() = New Boolean(3) {}
+            Dim fixEdges As Boolean() = New Boolean(3) {}
 
             ' The first patch only provides a starting surface. The second call refines it with
             ' trim, spacing and flexibility.
@@ -112,7 +112,7 @@ Namespace SurfaceComponents
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Patch could not be created")
                 Return
             End If
-            Dim bps As Brep = Brep.CreatePatch(go, ns.Faces(0), spans, spans, trim, False, avgLen, flex, 0.01, tweaks, GH_Component.DocumentTolerance())
+            Dim bps As Brep = Brep.CreatePatch(go, ns.Faces(0), spans, spans, trim, False, avgLen, flex, 0.01, fixEdges, GH_Component.DocumentTolerance())
             DA.SetData(0, bps)
         End Sub
     End Class
