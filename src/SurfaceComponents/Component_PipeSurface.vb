@@ -168,21 +168,21 @@ Namespace SurfaceComponents
       Dim pipeRecipients = New List(Of IGH_Param)(source.Params.Output(0).Recipients)
 
       ' Nothing is returned if the swap fails, and nothing is migrated.
-      Dim target_ = GH_UpgradeUtil.SwapComponents(source, UpgradeTo, False)
+      Dim upgraded = GH_UpgradeUtil.SwapComponents(source, UpgradeTo, False)
 
-      If target_ Is Nothing Then
+      If upgraded Is Nothing Then
         Return Nothing
       End If
 
       ' Inputs 0 to 3 map one to one. The new Fit Rail input (index 4) gets no source and keeps
       ' its default False.
-      GH_UpgradeUtil.MigrateSources(curveSources, target_.Params.Input(0))
-      GH_UpgradeUtil.MigrateSources(parameterSources, target_.Params.Input(1))
-      GH_UpgradeUtil.MigrateSources(radiusSources, target_.Params.Input(2))
-      GH_UpgradeUtil.MigrateSources(capSources, target_.Params.Input(3))
-      GH_UpgradeUtil.MigrateRecipients(pipeRecipients, target_.Params.Output(0))
+      GH_UpgradeUtil.MigrateSources(curveSources, upgraded.Params.Input(0))
+      GH_UpgradeUtil.MigrateSources(parameterSources, upgraded.Params.Input(1))
+      GH_UpgradeUtil.MigrateSources(radiusSources, upgraded.Params.Input(2))
+      GH_UpgradeUtil.MigrateSources(capSources, upgraded.Params.Input(3))
+      GH_UpgradeUtil.MigrateRecipients(pipeRecipients, upgraded.Params.Output(0))
 
-      Return target_
+      Return upgraded
     End Function
   End Class
 
