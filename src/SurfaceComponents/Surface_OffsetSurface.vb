@@ -46,10 +46,10 @@ Namespace SurfaceComponents
 
             ' AndAlso stops at the first missing input, so nothing is output if any input has no
             ' data.
-            Dim X = (DA.GetData(0, SurfaceGoo) AndAlso DA.GetData(1, distance) AndAlso DA.GetData(2, trim))
+            Dim inputsRead = (DA.GetData(0, SurfaceGoo) AndAlso DA.GetData(1, distance) AndAlso DA.GetData(2, trim))
 
             ' NaN or infinite distances leave the output empty without a message.
-            If X AndAlso RhinoMath.IsValidDouble(distance) Then
+            If inputsRead AndAlso RhinoMath.IsValidDouble(distance) Then
 
                 'adjust for zero:
                 If distance = 0 Then
@@ -130,8 +130,8 @@ Namespace SurfaceComponents
             Dim distance As Double = Double.NaN
             Dim trim As Boolean = True
 
-            Dim f = DA.GetData(0, SurfaceGoo) AndAlso DA.GetData(1, distance) AndAlso DA.GetData(2, trim)
-            If f AndAlso RhinoMath.IsValidDouble(distance) Then
+            Dim inputsRead = DA.GetData(0, SurfaceGoo) AndAlso DA.GetData(1, distance) AndAlso DA.GetData(2, trim)
+            If inputsRead AndAlso RhinoMath.IsValidDouble(distance) Then
 
                 'adjust for zero:
                 If distance = 0 Then
