@@ -71,26 +71,26 @@ Public Class Component_MeshBlur
     ' Holds one neighbour list per vertex. The loop below walks these lists, so it assumes one
     ' vertex colour per vertex.
     Dim topology As Integer()() = TopologyFaces(mesh)
-    Dim nextColours As New List(Of Drawing.Color)
+    Dim currColours As New List(Of Drawing.Color)
     For i As Integer = 0 To mesh.VertexColors.Count - 1
-      nextColours.Add(mesh.VertexColors(i))
+      currColours.Add(mesh.VertexColors(i))
     Next
 
     For k As Integer = 0 To iterations - 1
       ' Each pass reads only the previous pass's colours and writes a new list, so the order in
       ' which vertices are visited does not change the result.
-      Dim currColours As New List(Of Drawing.Color)
+      Dim nextColours As New List(Of Drawing.Color)
       For i As Integer = 0 To topology.Count - 1
-        Dim r As Integer = nextColours(i).R
-        Dim g As Integer = nextColours(i).G
-        Dim b As Integer = nextColours(i).B
-        Dim a As Integer = nextColours(i).A
+        Dim r As Integer = currColours(i).R
+        Dim g As Integer = currColours(i).G
+        Dim b As Integer = currColours(i).B
+        Dim a As Integer = currColours(i).A
 
         For j As Integer = 0 To topology(i).Length - 1
-          r += nextColours(topology(i)(j)).R
-          g += nextColours(topology(i)(j)).G
-          b += nextColours(topology(i)(j)).B
-          a += nextColours(topology(i)(j)).A
+          r += currColours(topology(i)(j)).R
+          g += currColours(topology(i)(j)).G
+          b += currColours(topology(i)(j)).B
+          a += currColours(topology(i)(j)).A
         Next
 
         ' The vertex counts itself plus its neighbours. With 3 neighbours, each channel is summed
@@ -104,14 +104,14 @@ Public Class Component_MeshBlur
         GH_GraphicsUtil.LimitInteger(g)
         GH_GraphicsUtil.LimitInteger(b)
         GH_GraphicsUtil.LimitInteger(a)
-        currColours.Add(System.Drawing.Color.FromArgb(a, r, g, b))
+        nextColours.Add(System.Drawing.Color.FromArgb(a, r, g, b))
       Next
-      nextColours = currColours
+      currColours = nextColours
     Next
 
     mesh = mesh.DuplicateMesh()
     For i As Integer = 0 To mesh.VertexColors.Count - 1
-      mesh.VertexColors(i) = nextColours(i)
+      mesh.VertexColors(i) = currColours(i)
     Next
     access.SetData(0, mesh)
   End Sub
