@@ -114,8 +114,8 @@ Namespace SurfaceComponents
       If result.GetProfileTransformation(0.0).TryGetInverse(p1) = False Then Return Nothing
       If result.GetProfileTransformation(1.0).TryGetInverse(p2) = False Then Return Nothing
 
-      Dim phere = result.GetPathPlane(0.0)
-      outer = Curve.ProjectToPlane(outer, phere)
+      Dim pathPlane = result.GetPathPlane(0.0)
+      outer = Curve.ProjectToPlane(outer, pathPlane)
       If outer Is Nothing Then Return Nothing
 
       If outer.Transform(p1) = False Then Return Nothing
@@ -123,7 +123,7 @@ Namespace SurfaceComponents
       If result.SetOuterProfile(outer, solid) = False Then Return Nothing
 
       For Each crv As Curve In inner
-        Dim dup = Curve.ProjectToPlane(crv, phere)
+        Dim dup = Curve.ProjectToPlane(crv, pathPlane)
         If dup Is Nothing Then Return Nothing
         If dup.Transform(p1) = False Then Return Nothing
         If dup.IsValid() = False Then Return Nothing
